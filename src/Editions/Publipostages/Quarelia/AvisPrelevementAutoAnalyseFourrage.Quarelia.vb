@@ -1,0 +1,41 @@
+Imports GallaTor.Objets.References
+Imports Lordaren.Facturation.Editions
+Imports Lordaren.Facturation.Editions.GroupeDocuments.Quarelia
+Imports Lordaren.Facturation.Objets
+
+Namespace Editions.Publipostages.Quarelia
+''' <summary>
+''' Repr�sente un <see cref="Quarelia.AvisPrelevementAutoAnalyseFourrage"/> pour publipostage.
+''' </summary>
+Public NotInheritable Class AvisPrelevementAutoAnalyseFourrage : Inherits BaseAvisPrelevementAuto
+
+#Region "Constructeurs"
+	''' <summary>
+	''' DO NOT USE.
+	''' </summary>
+	<Obsolete("Cette surcharge de Sub New() ne doit pas être utilisée directement.")>
+	Public Sub New()
+		Me.New(Nothing, New Annee(1950))
+	End Sub
+	''' <summary>
+	''' Crée une nouvelle instance du groupe de documents.
+	''' </summary>
+	''' <param name="services">Un fournisseur de services.</param>
+	''' <param name="annee">Réference à l'année d'édition.</param>
+	''' <exception cref="ArgumentNullException">Si la référence annuelle est <see langword="Nothing"/>.</exception>
+	Public Sub New(services As IServiceProvider, annee As Annee)
+		' Binds this mailing to the fodder analysis debit-notice group.
+		MyBase.New(New Grp_AvisPrelevementAuto_AnalyseFourrage(services, annee))
+	End Sub
+#End Region
+
+	Protected Overrides Function CheckElementValidity(entity As Facture) As Boolean
+		Global.System.ArgumentNullException.ThrowIfNull(entity)
+		' Only ANFOU passes to the base check. A Nothing code compares as empty and is refused.
+		' Prestation must be set, since it is read unchecked.
+		If entity.Prestation.CodeCategorie <> "ANFOU" Then Return False
+		Return MyBase.CheckElementValidity(entity)
+	End Function
+
+End Class
+End Namespace

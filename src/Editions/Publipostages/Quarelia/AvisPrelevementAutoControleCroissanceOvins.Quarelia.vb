@@ -1,0 +1,41 @@
+Imports GallaTor.Objets.References
+Imports Lordaren.Facturation.Editions
+Imports Lordaren.Facturation.Editions.GroupeDocuments.Quarelia
+Imports Lordaren.Facturation.Objets
+
+Namespace Editions.Publipostages.Quarelia
+''' <summary>
+''' Repr�sente un <see cref="AvisPrelevementAutoControleCroissanceOvins"/> pour publipostage.
+''' </summary>
+Public NotInheritable Class AvisPrelevementAutoControleCroissanceOvins : Inherits BaseAvisPrelevementAuto
+
+#Region "Constructeurs"
+	''' <summary>
+	''' DO NOT USE.
+	''' </summary>
+	<Obsolete("Cette surcharge de Sub New() ne doit pas être utilisée directement.")>
+	Public Sub New()
+		Me.New(Nothing, New Annee(1950))
+	End Sub
+	''' <summary>
+	''' Cr�e une nouvelle instance du groupe de documents.
+	''' </summary>
+	''' <param name="services">Un fournisseur de services.</param>
+	''' <param name="annee">R�f�rence � l'ann�e d'�dition.</param>
+	''' <exception cref="ArgumentNullException">Si la r�f�rence annuelle est <see langword="Nothing"/>.</exception>
+	Public Sub New(services As IServiceProvider, annee As Annee)
+		' Binds this mailing to the sheep growth-control debit-notice group.
+		MyBase.New(New Grp_AvisPrelevementAuto_ControleCroissanceOvins(services, annee))
+	End Sub
+#End Region
+
+	Protected Overrides Function CheckElementValidity(entity As Facture) As Boolean
+		Global.System.ArgumentNullException.ThrowIfNull(entity)
+		' Exact match on CCOVI. Any other code, or a Nothing code that compares as empty, is
+		' refused before the base check. Prestation must be set.
+		If entity.Prestation.CodeCategorie <> "CCOVI" Then Return False
+		Return MyBase.CheckElementValidity(entity)
+	End Function
+
+End Class
+End Namespace
