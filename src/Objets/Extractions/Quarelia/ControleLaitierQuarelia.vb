@@ -379,7 +379,7 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
             Next
 
             If typeProtocoles.Count > 1 Then
-                Dim message As New Text.StringBuilder
+                Dim message As New System.Text.StringBuilder
                 For Each contrat As ContratPeseeCL In _Contrats
                     If contrat.ContratClos Then
                         message.Append(CRLF & $"Protocole {contrat.LibelleTypeProtocolePeseeCL}: {contrat.DateDebutContrat.ToShortDateString} -> {contrat.DateFinContrat.ToShortDateString} / Agent : {contrat.Secteur}")

@@ -1,0 +1,98 @@
+Imports GallaTor.Data
+Imports Lordaren.InterServices.Objets
+Imports Microsoft.Data.SqlClient
+
+Namespace Objets
+
+    ''' <summary>
+    ''' A billable service of an organisation (table PRESTATION).
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class Prestation
+
+        Private Sub New(row As DataRow)
+            IdPrestation = row.GetInteger("IdPrestation")
+            CodeOrganisme = row.GetString("CodeOrganisme")
+            CodePrestation = row.GetString("CodePrestation")
+            CodeCategorie = row.GetString("CodeCategorie")
+            LibellePrestationForPrint = row.GetString("LibellePrestationForPrint")
+            TypeSpecial = row.GetString("TypeSpecial")
+        End Sub
+
+        Public ReadOnly Property IdPrestation As Integer
+        Public ReadOnly Property CodeOrganisme As String
+        Public ReadOnly Property CodePrestation As String
+        Public ReadOnly Property CodeCategorie As String
+        Public ReadOnly Property LibellePrestationForPrint As String
+        Public ReadOnly Property TypeSpecial As String
+
+        ''' <summary>
+        ''' The service of that code in the organisation, or Nothing.
+        ''' </summary>
+        Public Shared Function Load(codeOrganisme As String, codePrestation As String) As Prestation
+            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
+                "SELECT * FROM PRESTATION WHERE CodeOrganisme = @CodeOrganisme AND CodePrestation = @CodePrestation",
+                New SqlParameter("@CodeOrganisme", codeOrganisme), New SqlParameter("@CodePrestation", codePrestation))
+            If t.Rows.Count = 0 Then Return Nothing
+            Return New Prestation(t.Rows(0))
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' A category of services of an organisation (table CATEGORIE_PRESTATION).
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class CategoriePrestation
+
+        Private Sub New(row As DataRow)
+            CodeOrganisme = row.GetString("CodeOrganisme")
+            CodeCategorie = row.GetString("CodeCategorie")
+        End Sub
+
+        Public ReadOnly Property CodeOrganisme As String
+        Public ReadOnly Property CodeCategorie As String
+
+        ''' <summary>
+        ''' The category of that code in the organisation, or Nothing (also without organisation).
+        ''' </summary>
+        Public Shared Function GetCategoriePrestation(org As Organisme, codeCategorie As String) As CategoriePrestation
+            If org Is Nothing Then Return Nothing
+            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
+                "SELECT * FROM CATEGORIE_PRESTATION WHERE CodeOrganisme = @CodeOrganisme AND CodeCategorie = @CodeCategorie",
+                New SqlParameter("@CodeOrganisme", org.CodeOrganisme), New SqlParameter("@CodeCategorie", codeCategorie))
+            If t.Rows.Count = 0 Then Return Nothing
+            Return New CategoriePrestation(t.Rows(0))
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' A direct-debit mandate of a tiers for a category of services (table ADHESION_PREL_AUTO).
+    ''' </summary>
+    Public NotInheritable Class AdhesionPrelAuto
+
+        Private Sub New()
+        End Sub
+
+        ''' <summary>
+        ''' Mandates of the tiers for the category; those active on dateRef only when asked. A herd
+        ''' number counts only the mandates signed by its current holder, a tiers number every one.
+        ''' </summary>
+        Public Shared Function GetCount(id As IdentifiantTiers, cat As CategoriePrestation, dateRef As DateOnly, actifsSeulement As Boolean) As Integer
+            ArgumentNullException.ThrowIfNull(id)
+            ArgumentNullException.ThrowIfNull(cat)
+            Dim detenteur As String = If(TypeOf id Is Lordaren.Elevage.Objets.Arsoe.IdentifiantCheptel, id.NumeroDetenteur, Nothing)
+            Return Convert.ToInt32(Lordaren.Data.NewInterServicesDataWorker.NewInstance().ExecuteScalar(CommandType.Text,
+                "SELECT COUNT(*) FROM ADHESION_PREL_AUTO WHERE Numero = @Numero AND TypeTiers = @TypeTiers" &
+                " AND CodeOrganisme = @CodeOrganisme AND CodeCategorie = @CodeCategorie" &
+                " AND (@Detenteur IS NULL OR NumeroDetenteur = @Detenteur)" &
+                " AND (@Actifs = 0 OR (DateDebut <= @Date AND (DateFin IS NULL OR DateFin >= @Date)))",
+                New SqlParameter("@Numero", id.Numero), New SqlParameter("@TypeTiers", CInt(id.TypeTiers)),
+                New SqlParameter("@CodeOrganisme", cat.CodeOrganisme), New SqlParameter("@CodeCategorie", cat.CodeCategorie),
+                New SqlParameter("@Detenteur", detenteur), New SqlParameter("@Actifs", actifsSeulement), New SqlParameter("@Date", dateRef)))
+        End Function
+
+    End Class
+
+End Namespace

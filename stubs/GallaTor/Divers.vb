@@ -1,0 +1,95 @@
+' Stand-in for the maker's GallaTor helpers: today's date, number formatting extensions and the
+' user messages, which go to the console (standard error, answers read from standard input).
+Imports System.Globalization
+Imports System.Runtime.CompilerServices
+
+Namespace GallaTor.TimeDateHelpers
+
+    Public NotInheritable Class DateOnlyHelper
+
+        Private Sub New()
+        End Sub
+
+        Public Shared ReadOnly Property Now As DateOnly
+            Get
+                Return DateOnly.FromDateTime(DateTime.Now)
+            End Get
+        End Property
+
+    End Class
+
+End Namespace
+
+Namespace GallaTor.Extensions
+
+    Public Module DecimalExtensions
+
+        <Extension>
+        Public Function ToNumberString(value As Decimal, decimals As Integer) As String
+            Return value.ToString("N" & decimals, CultureInfo.CurrentCulture)
+        End Function
+
+    End Module
+
+    Public Module Int32Extensions
+
+        <Extension>
+        Public Function ToNumberString(value As Integer) As String
+            Return value.ToString("N0", CultureInfo.CurrentCulture)
+        End Function
+
+        <Extension>
+        Public Function ToNumberInvariantString(value As Integer) As String
+            Return value.ToString(CultureInfo.InvariantCulture)
+        End Function
+
+    End Module
+
+    Public Module StringExtensions
+
+        <Extension>
+        Public Function ToFormatInvariant(format As String, ParamArray args() As Object) As String
+            Return String.Format(CultureInfo.InvariantCulture, format, args)
+        End Function
+
+    End Module
+
+End Namespace
+
+Namespace GallaTor.UI.Core
+
+    Public Enum MessageQuestionType
+        Information
+        Warning
+    End Enum
+
+    Public Enum UserMessageResponse
+        No
+        Yes
+    End Enum
+
+    Public NotInheritable Class UserMessage
+
+        Private Sub New()
+        End Sub
+
+        Public Shared Sub MessageCritical(title As String, format As String, ParamArray args() As Object)
+            Console.Error.WriteLine($"ERREUR - {title} : {String.Format(format, args)}")
+        End Sub
+
+        Public Shared Sub MessageWarning(title As String, message As String)
+            Console.Error.WriteLine($"ATTENTION - {title} : {message}")
+        End Sub
+
+        ''' <summary>
+        ''' Asks on the console; any answer but yes (o, oui, y, yes) is No.
+        ''' </summary>
+        Public Shared Function MessageQuestion(type As MessageQuestionType, title As String, message As String) As UserMessageResponse
+            Console.Error.Write($"QUESTION - {title} : {message} (o/n) ")
+            Dim reponse As String = Console.In.ReadLine()?.Trim().ToLowerInvariant()
+            Return If(reponse = "o" OrElse reponse = "oui" OrElse reponse = "y" OrElse reponse = "yes", UserMessageResponse.Yes, UserMessageResponse.No)
+        End Function
+
+    End Class
+
+End Namespace

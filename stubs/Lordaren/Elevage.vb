@@ -1,0 +1,343 @@
+' Stand-in for the maker's Lordaren.Elevage.Objets library: herds, dairy units, milk-recording
+' (CL) weighing contracts and visits, the yearly service cards and the herd complements, read
+' from the InfoCentre tables of Sql/InfoCentre.sql.
+Imports GallaTor.Data
+Imports GallaTor.Objets.Core
+Imports GallaTor.Objets.References
+Imports Lordaren.Core.Entities
+Imports Lordaren.InterServices.Objets
+Imports Microsoft.Data.SqlClient
+
+Namespace Lordaren.Elevage.Objets.Arsoe
+
+    Public Enum TypageProtocolePeseeCL
+        Vide = 1
+        Robot = 2
+        RobotCapteur = 3
+        simple_total = 4
+        simple_SICT = 5
+        Robot_SICT = 6
+        Controle_laitier_robot_RSX = 7
+    End Enum
+
+    Public Enum TypageConseilCL
+        Vide = 1
+        SimagriJP = 2
+        ValorMPM = 3
+    End Enum
+
+    ''' <summary>
+    ''' A herd number; it carries the number of the holder active when it was read, which takes no
+    ''' part in equality.
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class IdentifiantCheptel
+        Inherits IdentifiantTiers
+
+        Private ReadOnly _NumeroDetenteur As String
+
+        Public Sub New(numero As String, Optional numeroDetenteur As String = Nothing)
+            MyBase.New(numero, TypeTiersEnum.Eleveur)
+            _NumeroDetenteur = numeroDetenteur
+        End Sub
+
+        Public Overrides ReadOnly Property NumeroDetenteur As String
+            Get
+                Return If(_NumeroDetenteur, Numero)
+            End Get
+        End Property
+
+    End Class
+
+    Friend Module Lecture
+
+        Friend Function Lire(texte As String, ParamArray parameters() As SqlParameter) As DataTable
+            Return Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text, texte, parameters)
+        End Function
+
+    End Module
+
+    ''' <summary>
+    ''' A herd with its holder as of a date (one row of TIERS per activity period).
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class Cheptel
+        Inherits Tiers
+
+        Private Sub New(row As DataRow)
+            MyBase.New(New IdentifiantCheptel(row.GetString("Numero"), row.GetString("NumeroDetenteur")), row)
+            DateDebutActivite = row.GetDateOnly("DateDebutActivite")
+        End Sub
+
+        Public ReadOnly Property NumeroCheptel As IdentifiantCheptel
+            Get
+                Return CType(NumeroTiers, IdentifiantCheptel)
+            End Get
+        End Property
+
+        Public ReadOnly Property DateDebutActivite As DateOnly
+
+        Public Shared Function Load(id As IdentifiantCheptel, dateRef As DateOnly) As Cheptel
+            Dim t As DataTable = Lire("SELECT * FROM TIERS WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND DateDebutActivite <= @Date AND (DateFinActivite IS NULL OR DateFinActivite >= @Date) ORDER BY DateDebutActivite DESC LIMIT 1",
+                                      New SqlParameter("@Numero", id.Numero), New SqlParameter("@TypeTiers", CInt(id.TypeTiers)), New SqlParameter("@Date", dateRef))
+            If t.Rows.Count = 0 Then Return Nothing
+            Return New Cheptel(t.Rows(0))
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The dairy unit of a herd (view CL_UL), with the planned passes of its advisory type.
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class UniteLaitiere
+
+        Private Sub New(row As DataRow)
+            TypeAdhesion = CType(row.GetInteger("TypeAdhesion"), TypageConseilCL)
+            LibelleTypeAdhesion = row.GetString("LibelleTypeAdhesion")
+            NombrePassage = row.GetInteger("NombrePassage")
+            ConseilNombrePassages = row.GetInteger("ConseilNombrePassages")
+            CodeNombreTraiteObserve = row.GetString("CodeNombreTraiteObserve")
+        End Sub
+
+        Public ReadOnly Property TypeAdhesion As TypageConseilCL
+        Public ReadOnly Property LibelleTypeAdhesion As String
+        Public ReadOnly Property NombrePassage As Integer
+        Public ReadOnly Property ConseilNombrePassages As Integer
+        Public ReadOnly Property CodeNombreTraiteObserve As String
+
+        Public Shared Function Load(id As IdentifiantCheptel) As UniteLaitiere
+            Dim t As DataTable = Lire("SELECT ul.*, COALESCE(tc.NombrePassages, 0) AS ConseilNombrePassages FROM CL_UL ul LEFT JOIN TYPE_CONSEIL_CL tc ON tc.Code = ul.TypeAdhesion WHERE ul.NumeroCheptel = @Numero",
+                                      New SqlParameter("@Numero", id.Numero))
+            If t.Rows.Count = 0 Then Return Nothing
+            Return New UniteLaitiere(t.Rows(0))
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' A weighing contract (view V_CONTRAT_PESEE_CL): its protocol is the one whose raw fields
+    ''' match in TYPE_PROTOCOLE_PESEE_CL, else 0.
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class ContratPeseeCL
+        Inherits DataEntity
+
+        Private Sub New()
+        End Sub
+
+        Public Property NumeroCheptel As IdentifiantCheptel
+        Public Property DateDebutContrat As DateOnly
+        Public Property DateFinContrat As DateOnly
+        Public Property Secteur As String
+        Public Property ResponsableMesure As String
+        Public Property CodeNombreTraiteObserve As String
+        Public Property FrequencePassage As String
+        Public Property PresenceRobot As Boolean
+        Public Property TypeProtocolePeseeCL As TypageProtocolePeseeCL
+        Public Property LibelleTypeProtocolePeseeCL As String
+
+        Public ReadOnly Property ContratClos As Boolean
+            Get
+                Return DateFinContrat <> Nothing
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property IdentiteEntiteMetier As String
+            Get
+                Return $"{NumeroCheptel} {DateDebutContrat}"
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property TypeEntiteMetier As String
+            Get
+                Return "Contrat de pesée CL"
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property ReloadDataRow As DataRow
+            Get
+                ThrowNoReloadSupportException()
+                Return Nothing
+            End Get
+        End Property
+
+        Protected Overrides Sub FillEntityFromDataRow(dRow As DataRow, rowPosition As Integer)
+            NumeroCheptel = New IdentifiantCheptel(dRow.GetString("NumeroCheptel"))
+            DateDebutContrat = dRow.GetDateOnly("DateDebutContrat")
+            DateFinContrat = dRow.GetDateOnly("DateFinContrat")
+            Secteur = dRow.GetString("Secteur")
+            ResponsableMesure = dRow.GetString("ResponsableMesure")
+            CodeNombreTraiteObserve = dRow.GetString("CodeNombreTraiteObserve")
+            FrequencePassage = dRow.GetString("FrequencePassage")
+            PresenceRobot = dRow.GetBoolean("PresenceRobot")
+            TypeProtocolePeseeCL = CType(dRow.GetInteger("TypeProtocole"), TypageProtocolePeseeCL)
+            LibelleTypeProtocolePeseeCL = dRow.GetString("LibelleTypeProtocole")
+        End Sub
+
+        ''' <summary>
+        ''' The herd's contract in force on that day (the latest started), or Nothing.
+        ''' </summary>
+        Public Shared Function Load(id As IdentifiantCheptel, d As DateOnly) As ContratPeseeCL
+            Dim c As ContratPeseeCLCollection = ContratPeseeCLCollection.NewInstance()
+            c.Fill(False, Lire("SELECT * FROM V_CONTRAT_PESEE_CL WHERE NumeroCheptel = @Numero AND DateDebutContrat <= @Date AND (DateFinContrat IS NULL OR DateFinContrat >= @Date) ORDER BY DateDebutContrat DESC LIMIT 1",
+                                 New SqlParameter("@Numero", id.Numero), New SqlParameter("@Date", d)))
+            Return c.FirstOrDefault()
+        End Function
+
+    End Class
+
+    <Serializable>
+    Public NotInheritable Class ContratPeseeCLCollection
+        Inherits BaseDataEntityCollection(Of ContratPeseeCL)
+
+        Private Sub New()
+        End Sub
+
+        Public Shared Function NewInstance() As ContratPeseeCLCollection
+            Return New ContratPeseeCLCollection()
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' One milk-recording visit of a herd.
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class RefletCL
+        Inherits DataEntity
+
+        Private Sub New()
+        End Sub
+
+        Public Property NumeroCheptel As IdentifiantCheptel
+        Public Property DateControle As DateOnly
+        Public Property NombreVachesPresentes As Integer
+
+        Public Overrides ReadOnly Property IdentiteEntiteMetier As String
+            Get
+                Return $"{NumeroCheptel} {DateControle}"
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property TypeEntiteMetier As String
+            Get
+                Return "Contrôle laitier"
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property ReloadDataRow As DataRow
+            Get
+                ThrowNoReloadSupportException()
+                Return Nothing
+            End Get
+        End Property
+
+        Protected Overrides Sub FillEntityFromDataRow(dRow As DataRow, rowPosition As Integer)
+            NumeroCheptel = New IdentifiantCheptel(dRow.GetString("NumeroCheptel"))
+            DateControle = dRow.GetDateOnly("DateControle")
+            NombreVachesPresentes = dRow.GetInteger("NombreVachesPresentes")
+        End Sub
+
+    End Class
+
+    <Serializable>
+    Public NotInheritable Class RefletCLCollection
+        Inherits BaseDataEntityCollection(Of RefletCL)
+
+        Private Sub New()
+        End Sub
+
+        Public Shared Function NewInstance(items As IEnumerable(Of RefletCL)) As RefletCLCollection
+            Dim c As New RefletCLCollection()
+            c.InitializeCollection(items)
+            Return c
+        End Function
+
+        ''' <summary>
+        ''' The herd's visits between the two dates, both included.
+        ''' </summary>
+        Public Shared Function Load(ch As Cheptel, dtDeb As DateOnly, dtFin As DateOnly, raiseEvents As Boolean) As RefletCLCollection
+            Dim c As New RefletCLCollection()
+            c.Fill(raiseEvents, Lire("SELECT * FROM REFLET_CL WHERE NumeroCheptel = @Numero AND DateControle BETWEEN @Debut AND @Fin",
+                                      New SqlParameter("@Numero", ch.NumeroCheptel.Numero), New SqlParameter("@Debut", dtDeb), New SqlParameter("@Fin", dtFin)))
+            Return c
+        End Function
+
+    End Class
+
+End Namespace
+
+Namespace Lordaren.Elevage.Objets.Arsoe.DictionarySpecialized
+
+    ''' <summary>
+    ''' Labels of the weighing protocols: all of them, or those of a year's service card.
+    ''' </summary>
+    Public NotInheritable Class TypeProtocolePeseeCLDictionary
+        Inherits Dictionary(Of TypageProtocolePeseeCL, String)
+
+        Public Sub New()
+            Remplir(Me, "TYPE_PROTOCOLE_PESEE_CL", "PROTOCOLE", Nothing)
+        End Sub
+
+        Public Sub New(an As Annee)
+            Remplir(Me, "TYPE_PROTOCOLE_PESEE_CL", "PROTOCOLE", an)
+        End Sub
+
+        Friend Shared Sub Remplir(Of TCle)(d As Dictionary(Of TCle, String), table As String, nature As String, an As Annee)
+            Dim texte As String = $"SELECT Code, MIN(Libelle) AS Libelle FROM {table}" &
+                If(an Is Nothing, String.Empty, " WHERE Code IN (SELECT Code FROM CARTE_SERVICE_CL WHERE Annee = @Annee AND Nature = @Nature)") & " GROUP BY Code"
+            For Each row As DataRow In Lire(texte, New SqlParameter("@Annee", If(an Is Nothing, 0, an.Valeur)), New SqlParameter("@Nature", nature)).Rows
+                d.Add(CType([Enum].ToObject(GetType(TCle), row.GetInteger("Code")), TCle), row.GetString("Libelle"))
+            Next
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' Labels of the advisory types: all of them, or those of a year's service card.
+    ''' </summary>
+    Public NotInheritable Class TypeConseilCLDictionary
+        Inherits Dictionary(Of TypageConseilCL, String)
+
+        Public Sub New()
+            TypeProtocolePeseeCLDictionary.Remplir(Me, "TYPE_CONSEIL_CL", "CONSEIL", Nothing)
+        End Sub
+
+        Public Sub New(an As Annee)
+            TypeProtocolePeseeCLDictionary.Remplir(Me, "TYPE_CONSEIL_CL", "CONSEIL", an)
+        End Sub
+
+    End Class
+
+End Namespace
+
+Namespace Lordaren.Elevage.Objets.GestionCheptel
+
+    ''' <summary>
+    ''' A kind of complement an organisation records on herds for a period.
+    ''' </summary>
+    Public NotInheritable Class TypeComplementCheptel
+
+        Private ReadOnly _Code As String
+        Private ReadOnly _CodeOrganisme As String
+
+        Private Sub New(code As String, codeOrganisme As String)
+            _Code = code
+            _CodeOrganisme = codeOrganisme
+        End Sub
+
+        Public Shared Function Load(code As String, codeOrganisme As String) As TypeComplementCheptel
+            If Arsoe.Lire("SELECT Code FROM TYPE_COMPLEMENT_CHEPTEL WHERE Code = @Code AND CodeOrganisme = @Organisme",
+                    New SqlParameter("@Code", code), New SqlParameter("@Organisme", codeOrganisme)).Rows.Count = 0 Then Return Nothing
+            Return New TypeComplementCheptel(code, codeOrganisme)
+        End Function
+
+        Public Function IsComplementActif(ch As Arsoe.Cheptel, d As DateOnly) As Boolean
+            Return Arsoe.Lire("SELECT 1 FROM CHEPTEL_COMPLEMENT WHERE NumeroCheptel = @Numero AND Code = @Code AND CodeOrganisme = @Organisme AND DateDebut <= @Date AND (DateFin IS NULL OR DateFin >= @Date)",
+                        New SqlParameter("@Numero", ch.NumeroCheptel.Numero), New SqlParameter("@Code", _Code), New SqlParameter("@Organisme", _CodeOrganisme), New SqlParameter("@Date", d)).Rows.Count > 0
+        End Function
+
+    End Class
+
+End Namespace
