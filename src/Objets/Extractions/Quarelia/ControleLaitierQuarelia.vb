@@ -1279,9 +1279,9 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
         If e.PropertyName = "DateControle" Then
             OnPropertyChanging($"DatePassage{nCtrl}")
             OnPropertyChanging($"LibelleDatePassage{nCtrl}")
-        ElseIf e.PropertyName = "TypeContrat" Then
-            OnPropertyChanging($"ContratPassage{nCtrl}")
-            OnPropertyChanging($"LibelleContratPassage{nCtrl}")
+        ElseIf e.PropertyName = "TypeProtocole" Then
+            OnPropertyChanging($"ProtocolePassage{nCtrl}")
+            OnPropertyChanging($"LibelleProtocolePassage{nCtrl}")
         ElseIf e.PropertyName = "NombreVachesPresentes" Then
             OnPropertyChanging($"NombreVPPassage{nCtrl}")
             OnPropertyChanging($"LibelleNombreVPPassage{nCtrl}")
@@ -1291,8 +1291,8 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
             OnPropertyChanging($"DatePassage{nCtrl}")
             OnPropertyChanging($"LibelleDatePassage{nCtrl}")
 
-            OnPropertyChanging($"LibelleContratPassage{nCtrl}")
-            OnPropertyChanging($"ContratPassage{nCtrl}")
+            OnPropertyChanging($"LibelleProtocolePassage{nCtrl}")
+            OnPropertyChanging($"ProtocolePassage{nCtrl}")
 
             OnPropertyChanging($"NombreVPPassage{nCtrl}")
             OnPropertyChanging($"LibelleNombreVPPassage{nCtrl}")
@@ -1308,9 +1308,9 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
         If e.PropertyName = "DateControle" Then
             OnPropertyChanged($"DatePassage{nCtrl}")
             OnPropertyChanged($"LibelleDatePassage{nCtrl}")
-        ElseIf e.PropertyName = "TypeContrat" Then
-            OnPropertyChanged($"ContratPassage{nCtrl}")
-            OnPropertyChanged($"LibelleContratPassage{nCtrl}")
+        ElseIf e.PropertyName = "TypeProtocole" Then
+            OnPropertyChanged($"ProtocolePassage{nCtrl}")
+            OnPropertyChanged($"LibelleProtocolePassage{nCtrl}")
         ElseIf e.PropertyName = "NombreVachesPresentes" Then
             OnPropertyChanged($"NombreVPPassage{nCtrl}")
             OnPropertyChanged($"LibelleNombreVPPassage{nCtrl}")
@@ -1320,8 +1320,8 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
             OnPropertyChanged($"DatePassage{nCtrl}")
             OnPropertyChanged($"LibelleDatePassage{nCtrl}")
 
-            OnPropertyChanged($"ContratPassage{nCtrl}")
-            OnPropertyChanged($"LibelleContratPassage{nCtrl}")
+            OnPropertyChanged($"ProtocolePassage{nCtrl}")
+            OnPropertyChanged($"LibelleProtocolePassage{nCtrl}")
 
             OnPropertyChanged($"NombreVPPassage{nCtrl}")
             OnPropertyChanged($"LibelleNombreVPPassage{nCtrl}")
