@@ -1,8 +1,14 @@
--- Example data for the README: two herds in milk recording, their services, a C.P.B tariff.
-INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1, Commune, NombreBovins) VALUES
-    ('67000001', 1, '67000001', '2010-01-01', NULL, 'EARL DU TILLEUL', 'OBERNAI', 45),
-    ('68000002', 1, '68000002', '2010-01-01', '2015-02-14', 'M. MARTIN', 'SOPPE', 80),
-    ('68000002', 1, '68000099', '2015-02-15', NULL, 'GAEC DES PRES', 'SOPPE', 80);
+-- Example data for the README: two herds in milk recording, their services, a C.P.B tariff,
+-- invoices of 2015 (a paid receipt, direct debits with and without discount, a bovine levy) and an order.
+INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1, AdresseSeule, CodePostal, Commune, CodeOctagri, NombreBovins) VALUES
+    ('67000001', 1, '67000001', '2010-01-01', NULL, 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', '411067001', 45),
+    ('68000002', 1, '68000002', '2010-01-01', '2015-02-14', 'M. MARTIN', '1 place de la Mairie', '68780', 'SOPPE', NULL, 80),
+    ('68000002', 1, '68000099', '2015-02-15', NULL, 'GAEC DES PRES', '1 place de la Mairie', '68780', 'SOPPE', NULL, 80);
+INSERT INTO ADRESSE (Numero, TypeTiers, TypeAdresse, Destinataire1, AdresseSeule, CodePostal, Commune) VALUES
+    ('67000001', 1, 'COURRIER', 'EARL DU TILLEUL - M. HOFFMANN', 'Ferme du Tilleul
+Lieu-dit Bruch', '67210', 'OBERNAI');
+INSERT INTO SECTEUR_CL (NumeroSecteur, NomControleur) VALUES ('S12', 'M. DUPONT');
+INSERT INTO CHEPTEL_PRODUCTION (NumeroCheptel, CodeEspece, DateDebut, DateFin) VALUES ('67000001', 'B', '2000-01-01', NULL);
 INSERT INTO ADHESION_SERVICE (NumeroCheptel, CodeService, DateDebut, DateFin) VALUES
     ('67000001', 'ECB', '2000-01-01', NULL), ('67000001', 'CL', '2000-01-01', NULL),
     ('68000002', 'ECB', '2000-01-01', NULL), ('68000002', 'CPV', '2005-01-01', NULL);
@@ -18,9 +24,37 @@ INSERT INTO REFLET_CL (NumeroCheptel, DateControle, NombreVachesPresentes) VALUE
     ('67000001', '2015-01-12', 40), ('67000001', '2015-02-10', 42), ('67000001', '2015-03-09', 45),
     ('68000002', '2015-01-20', 60), ('68000002', '2015-03-02', 0);
 INSERT INTO CHEPTEL_COMPLEMENT (NumeroCheptel, Code, CodeOrganisme, DateDebut, DateFin) VALUES ('68000002', 'FACL_DPRLO', 'CRAEL', '2014-01-01', NULL);
-INSERT INTO PRESTATION (IdPrestation, CodeOrganisme, CodePrestation, CodeCategorie, LibellePrestationForPrint) VALUES
-    (1, 'CRAEL', 'CL_FACT', 'CLAIT', 'Contrôle laitier'), (2, 'CRAEL', 'CPB_COT', 'CPB', 'Cotisation C.P.B');
-INSERT INTO ADHESION_PREL_AUTO (Numero, TypeTiers, NumeroDetenteur, CodeOrganisme, CodeCategorie, DateDebut, DateFin) VALUES
-    ('67000001', 1, '67000001', 'CRAEL', 'CLAIT', '2012-01-01', NULL), ('68000002', 1, '68000002', 'CRAEL', 'CLAIT', '2012-01-01', NULL);
-INSERT INTO TARIF_ARTICLE (CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, TauxTva, DateDebut, DateFin) VALUES
-    ('CRAEL', 'CPB', 'COTIS', 'Cotisation C.P.B', 25.50, 0.20, '2009-01-01', NULL);
+INSERT INTO PRESTATION (IdPrestation, CodeOrganisme, CodePrestation, CodeCategorie, LibellePrestationForPrint, TypeSpecial) VALUES
+    (1, 'CRAEL', 'CL_FACT', 'CLAIT', 'Contrôle laitier', NULL), (2, 'CRAEL', 'CPB_COT', 'CPB', 'Cotisation C.P.B', NULL),
+    (3, 'CRAEL', 'IPG_BOV', 'IPGBO', 'Identification bovine', NULL), (4, 'CRAEL', 'COT_BOV', 'IPGBO', 'Cotisation bovine', 'COBO');
+INSERT INTO ADHESION_PREL_AUTO (Numero, TypeTiers, NumeroDetenteur, CodeOrganisme, CodeCategorie, DateDebut, DateFin, NomBanque, Rib) VALUES
+    ('67000001', 1, '67000001', 'CRAEL', 'CLAIT', '2012-01-01', NULL, 'Crédit Exemple Obernai', '12345 67890 00011122233 44'),
+    ('68000002', 1, '68000002', 'CRAEL', 'CLAIT', '2012-01-01', NULL, 'Banque Exemple', '99999 00000 11122233344 55');
+INSERT INTO TARIF_ARTICLE (IdTarifArticle, CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, CodeTva, TauxTva, DateDebut, DateFin) VALUES
+    (1, 'CRAEL', 'CPB', 'COTIS', 'Cotisation C.P.B', 25.50, '2', 0.20, '2009-01-01', NULL),
+    (2, 'CRAEL', 'CL', 'PASSAGE', 'Passage du contrôleur', 12.50, '1', 0.055, '2009-01-01', NULL),
+    (3, 'CRAEL', 'CL', 'COTBASE', 'Cotisation de base', 80, '2', 0.20, '2009-01-01', NULL),
+    (4, 'CRAEL', 'BOV', 'BOUCLE', 'Boucle électronique', 3.20, '2', 0.20, '2009-01-01', NULL),
+    (5, 'CRAEL', 'CL', 'FORFAIT', 'Forfait contrôle', 40, '2', 0.20, '2009-01-01', NULL),
+    (6, 'CRAEL', 'CL', 'VISITE', 'Visite supplémentaire', 30, '2', 0.20, '2009-01-01', NULL);
+INSERT INTO DEMANDE_FACTURATION (IdDemande, NumeroDemande, DateValidation, DateReglement) VALUES (1, 12, '2015-04-01', '2015-04-15');
+INSERT INTO FACTURE (IdFacture, IdCommande, IdDemande, IdAdhesion, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, NumeroOrdre, NumeroTitre, DateCreation,
+                     Destinataire1, AdresseSeule, CodePostal, Commune, TauxRemiseFacture, SecteurCL, MoisCL) VALUES
+    (1, NULL, NULL, NULL, 2015, '67000001', 1, 3, 'CRAEL', 'R', 15, 0, '2015-03-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
+    (2, 1, 1, 1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 16, 0, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, 'S12', '03'),
+    (3, NULL, 1, 1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 17, 41, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.03, 'S12', '03'),
+    (4, NULL, 1, 1, 2015, '67000001', 1, 4, 'CRAEL', 'P', 18, 42, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.02, NULL, NULL);
+INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations) VALUES
+    (1, 1, 4, 10, 3.20, 'Lot de mars'), (2, 1, 2, 3, 12.50, 'Mars'), (2, 2, 3, 1, 80, NULL), (3, 1, 2, 2.5, 12.50, NULL), (4, 1, 3, 1, 80, NULL);
+INSERT INTO PAIEMENT (IdFacture, DatePaiement, TypePaiement, Montant) VALUES (1, '2015-03-05', 'Chèque', 38.40);
+INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne) VALUES (1, 'CRAEL', 2015);
+INSERT INTO COTISATION (IdFacture, IdTypeCotisation) VALUES (4, 1);
+INSERT INTO BON_COMMANDE (IdBonCommande, UniqueId, NomClasse) VALUES
+    (1, 'CL_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonControleLaitierQuarelia'),
+    (2, 'CMAT_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonControleMachineATraireQuarelia');
+INSERT INTO COMMANDE (IdCommande, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, TypePaiement, DateValeur, DateCreation, MoisCL, SecteurCL, IdBonCommande) VALUES
+    (1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 'PRE', '2015-04-01', '2015-04-01', '03', NULL, 1),
+    (2, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '05', NULL, 1),
+    (3, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '00', NULL, 2);
+INSERT INTO CDE_ARTICLE (IdCommande, IdTarifArticle, NombreElement, RangGroupe, RangArticle) VALUES
+    (1, 2, 3, 1, 1), (1, 3, 1, 1, 2), (2, 2, 1, 1, 1), (3, 5, 0, 1, 1), (3, 6, 2, 1, 2);

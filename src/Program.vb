@@ -1,13 +1,17 @@
 Imports System.Globalization
 Imports System.IO
+Imports System.Reflection
+Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
+Imports Lordaren.Facturation.Editions
+Imports Lordaren.Facturation.Editions.Publipostages
 Imports Lordaren.Facturation.Objets
+Imports Lordaren.Facturation.Objets.ModeleCommande
 Imports Lordaren.Facturation.Objets.Extractions.Quarelia
 Imports Lordaren.Facturation.Process.Extractions.Quarelia
 
 ''' <summary>
-''' The start: one command per job. The database file is the setting LORDAREN_BASE (default
-''' lordaren.db in the current folder).
+''' The start: one command per job; the settings are read by Parametres.Charger.
 ''' </summary>
 Public Module Program
 
@@ -15,10 +19,14 @@ Public Module Program
         "Commandes :" & vbLf &
         "  creer-base [script.sql ...]" & vbLf &
         "  extraire-cl PRESTATION ANNEE PERIODE DEBUT FIN [--departement N] [--max N] [CHEPTEL:Propriete=valeur ...]" & vbLf &
-        "  commandes-cpb ANNEE [--departement N] [--max N] [--hcp] [--cpl] [--cpv] [--cplv]"
+        "  commandes-cpb ANNEE [--departement N] [--max N] [--hcp] [--cpl] [--cpv] [--cplv]" & vbLf &
+        "  editions" & vbLf &
+        "  editer EDITION ANNEE MODE ID ... [--facture]" & vbLf &
+        "  reediter EDITION ID_HISTORIQUE MODE" & vbLf &
+        "  bon-commande ID_COMMANDE"
 
     Public Function Main(args() As String) As Integer
-        Lordaren.Core.Data.NewLordarenDataWorker.ConnectionString = "Data Source=" & If(Environment.GetEnvironmentVariable("LORDAREN_BASE"), "lordaren.db")
+        Parametres.Charger()
         Dim options As New Dictionary(Of String, String)
         Dim valeurs As New List(Of String)
         Dim i As Integer = 1
@@ -40,6 +48,14 @@ Public Module Program
             ExtraireCl(valeurs, options)
         ElseIf commande = "commandes-cpb" AndAlso valeurs.Count >= 1 Then
             CommandesCpb(valeurs, options)
+        ElseIf commande = "editions" Then
+            ListerEditions()
+        ElseIf commande = "editer" AndAlso valeurs.Count >= 4 Then
+            Editer(valeurs, options.ContainsKey("facture"))
+        ElseIf commande = "reediter" AndAlso valeurs.Count = 3 Then
+            Reediter(valeurs)
+        ElseIf commande = "bon-commande" AndAlso valeurs.Count = 1 Then
+            BonCommande(Integer.Parse(valeurs(0), CultureInfo.InvariantCulture))
         Else
             Console.Error.WriteLine(Usage)
             Return 1
@@ -110,6 +126,102 @@ Public Module Program
         extracteur.GenerateCommandes(an, String.Empty)
         For Each cheptel As CotisationCpb In trouves.Except(CType(extracteur.Data, CotisationCpbCollection))
             Console.WriteLine($"Commande enregistrée : {cheptel.NumCheptel} {cheptel.NomEleveur}")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The type of entity of an edition class, or Nothing when the class is not an edition.
+    ''' </summary>
+    Private Function TypeEntite(t As Type) As Type
+        Dim b As Type = t
+        While b IsNot Nothing
+            If b.IsGenericType AndAlso b.GetGenericTypeDefinition() Is GetType(FacturationBasePublipostage(Of )) Then Return b.GetGenericArguments()(0)
+            b = b.BaseType
+        End While
+        Return Nothing
+    End Function
+
+    Private Function Editions() As IEnumerable(Of Type)
+        Return GetType(Program).Assembly.GetTypes().Where(Function(t) Not t.IsAbstract AndAlso TypeEntite(t) IsNot Nothing).OrderBy(Function(t) t.Name)
+    End Function
+
+    Private Function Edition(nom As String, annee As Annee) As Object
+        Dim t As Type = Editions().FirstOrDefault(Function(e) e.Name = nom)
+        If t Is Nothing Then Throw New ArgumentException($"Édition inconnue : {nom}")
+        Return Activator.CreateInstance(t, New Object() {Nothing, annee})
+    End Function
+
+    Private Function Mode(nom As String) As ModeEditionDocument
+        Return CType([Enum].Parse(GetType(ModeEditionDocument), nom), ModeEditionDocument)
+    End Function
+
+    Private Sub ListerEditions()
+        For Each t As Type In Editions()
+            Dim e As Object = Activator.CreateInstance(t)
+            Console.WriteLine($"{t.Name} | {e.CodeModele} | {e.Titre} | {e.Annees(0)}-{e.Annees(e.Annees.Count - 1)} | {If(e.ShowInList, "dans la liste", "hors liste")}")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The entity of that id for an edition: an invoice or the levy of an invoice.
+    ''' </summary>
+    Private Function Entite(t As Type, id As String) As Object
+        Dim numero As Integer = Integer.Parse(id, CultureInfo.InvariantCulture)
+        Dim e As Object = If(t Is GetType(Cotisation), Cotisation.Load(numero), CObj(Facture.Load(numero)))
+        If e Is Nothing Then Throw New ArgumentException($"Aucun élément {id} de type {t.Name}.")
+        Return e
+    End Function
+
+    Private Sub Imprimer(pub As Object, fichiers As IReadOnlyList(Of String))
+        For Each f As String In fichiers
+            Console.WriteLine($"Document écrit : {f}")
+        Next
+        For Each e As Object In pub.Elements
+            Dim histo As EditHistoFact = EditHistoFact.Charger(e, pub.TypeDocument)
+            If histo IsNot Nothing Then Console.WriteLine($"Historique {histo.IdEditHisto} ({e}) : " & String.Join(", ", histo.EditHistoViewCollection.Select(Function(v) $"rang {v.Rang} le {v.DateHeureEdition:g}")))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs an edition for a year and a mode on the entities given by id, each added through
+    ''' AjouterElement (by invoice with --facture when the edition takes them).
+    ''' </summary>
+    Private Sub Editer(valeurs As List(Of String), parFacture As Boolean)
+        Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+        Dim t As Type = If(parFacture, GetType(Facture), TypeEntite(pub.GetType()))
+        Dim ajouter As MethodInfo = GetType(IEditionPonctuelle(Of )).MakeGenericType(t).GetMethod("AjouterElement")
+        For Each id As String In valeurs.Skip(3)
+            ajouter.Invoke(pub, {Entite(t, id)})
+        Next
+        Imprimer(pub, pub.Editer(Mode(valeurs(2))))
+    End Sub
+
+    Private Sub Reediter(valeurs As List(Of String))
+        Dim histo As EditHistoFact = EditHistoFact.Load(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture))
+        If histo Is Nothing Then Throw New ArgumentException($"Historique inconnu : {valeurs(1)}")
+        Dim pub As Object = Edition(valeurs(0), histo.Annee)
+        pub.AjouterElementHistorique(histo)
+        Imprimer(pub, pub.Editer(Mode(valeurs(2))))
+    End Sub
+
+    ''' <summary>
+    ''' Runs the model of the order's form: recomputes its articles, validates it, saves it when
+    ''' valid, and names the notice and receipt editions of its invoice.
+    ''' </summary>
+    Private Sub BonCommande(idCommande As Integer)
+        Dim cde As Commande = Commande.Load(idCommande)
+        If cde Is Nothing Then Throw New ArgumentException($"Commande inconnue : {idCommande}")
+        Dim modele As ElevageQuareliaBonCommande = ElevageQuareliaBonCommande.NewInstance(Objets.ModeleCommande.BonCommande.Load(cde.IdBonCommande))
+        modele.MajArticles(cde)
+        If modele.ValidateCommande(cde) Then
+            cde.SaveToDatabase()
+            Console.WriteLine($"Commande {cde.LibelleNumeroCommandeComplet} enregistrée : secteur CL {cde.SecteurCL}, {String.Join(", ", cde.Articles.Select(Function(a) $"{a.TarifArticle.CodeReference} x{a.NombreElement}"))}, total TTC {cde.MontantTtc}")
+        Else
+            Console.WriteLine($"Commande {cde.LibelleNumeroCommandeComplet} non valide : non enregistrée")
+        End If
+        Dim fact As Facture = Facture.LoadParCommande(idCommande)
+        For Each edition As Type In {modele.EditionAvisPrelevement(fact), modele.EditionRecu(fact)}
+            Console.WriteLine($"Édition : {edition.Name} | {Activator.CreateInstance(edition).Titre}")
         Next
     End Sub
 

@@ -30,11 +30,14 @@ Namespace Objets
         ''' The service of that code in the organisation, or Nothing.
         ''' </summary>
         Public Shared Function Load(codeOrganisme As String, codePrestation As String) As Prestation
-            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
-                "SELECT * FROM PRESTATION WHERE CodeOrganisme = @CodeOrganisme AND CodePrestation = @CodePrestation",
-                New SqlParameter("@CodeOrganisme", codeOrganisme), New SqlParameter("@CodePrestation", codePrestation))
-            If t.Rows.Count = 0 Then Return Nothing
-            Return New Prestation(t.Rows(0))
+            Dim row As DataRow = LireLigne("SELECT * FROM PRESTATION WHERE CodeOrganisme = @CodeOrganisme AND CodePrestation = @CodePrestation",
+                                           New SqlParameter("@CodeOrganisme", codeOrganisme), New SqlParameter("@CodePrestation", codePrestation))
+            Return If(row Is Nothing, Nothing, New Prestation(row))
+        End Function
+
+        Public Shared Function Load(idPrestation As Integer) As Prestation
+            Dim row As DataRow = LireLigne("SELECT * FROM PRESTATION WHERE IdPrestation = @Id", New SqlParameter("@Id", idPrestation))
+            Return If(row Is Nothing, Nothing, New Prestation(row))
         End Function
 
     End Class
@@ -58,11 +61,9 @@ Namespace Objets
         ''' </summary>
         Public Shared Function GetCategoriePrestation(org As Organisme, codeCategorie As String) As CategoriePrestation
             If org Is Nothing Then Return Nothing
-            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
-                "SELECT * FROM CATEGORIE_PRESTATION WHERE CodeOrganisme = @CodeOrganisme AND CodeCategorie = @CodeCategorie",
-                New SqlParameter("@CodeOrganisme", org.CodeOrganisme), New SqlParameter("@CodeCategorie", codeCategorie))
-            If t.Rows.Count = 0 Then Return Nothing
-            Return New CategoriePrestation(t.Rows(0))
+            Dim row As DataRow = LireLigne("SELECT * FROM CATEGORIE_PRESTATION WHERE CodeOrganisme = @CodeOrganisme AND CodeCategorie = @CodeCategorie",
+                                           New SqlParameter("@CodeOrganisme", org.CodeOrganisme), New SqlParameter("@CodeCategorie", codeCategorie))
+            Return If(row Is Nothing, Nothing, New CategoriePrestation(row))
         End Function
 
     End Class
@@ -70,10 +71,21 @@ Namespace Objets
     ''' <summary>
     ''' A direct-debit mandate of a tiers for a category of services (table ADHESION_PREL_AUTO).
     ''' </summary>
+    <Serializable>
     Public NotInheritable Class AdhesionPrelAuto
 
-        Private Sub New()
+        Private Sub New(row As DataRow)
+            NomBanque = row.GetString("NomBanque")
+            RibComplet = row.GetString("Rib")
         End Sub
+
+        Public ReadOnly Property NomBanque As String
+        Public ReadOnly Property RibComplet As String
+
+        Public Shared Function Load(idAdhesion As Integer) As AdhesionPrelAuto
+            Dim row As DataRow = LireLigne("SELECT * FROM ADHESION_PREL_AUTO WHERE IdAdhesion = @Id", New SqlParameter("@Id", idAdhesion))
+            Return If(row Is Nothing, Nothing, New AdhesionPrelAuto(row))
+        End Function
 
         ''' <summary>
         ''' Mandates of the tiers for the category; those active on dateRef only when asked. A herd

@@ -7,20 +7,50 @@ CREATE TABLE IF NOT EXISTS PRESTATION (
 
 CREATE TABLE IF NOT EXISTS TARIF_ARTICLE (
     IdTarifArticle INTEGER PRIMARY KEY, CodeOrganisme TEXT NOT NULL, CodeGroupe TEXT NOT NULL, CodeReference TEXT NOT NULL,
-    Libelle TEXT, MontantUnitHT NUMERIC NOT NULL, TauxTva NUMERIC NOT NULL DEFAULT 0, DateDebut TEXT NOT NULL, DateFin TEXT);
+    Libelle TEXT, MontantUnitHT NUMERIC NOT NULL, CodeTva TEXT, TauxTva NUMERIC NOT NULL DEFAULT 0, DateDebut TEXT NOT NULL, DateFin TEXT);
 
 -- Direct-debit mandates: Numero/TypeTiers is the herd or tiers, NumeroDetenteur the holder who signed.
 CREATE TABLE IF NOT EXISTS ADHESION_PREL_AUTO (
     IdAdhesion INTEGER PRIMARY KEY, Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, NumeroDetenteur TEXT,
-    CodeOrganisme TEXT NOT NULL, CodeCategorie TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);
+    CodeOrganisme TEXT NOT NULL, CodeCategorie TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT, NomBanque TEXT, Rib TEXT);
 
+-- Order forms: UniqueId of the form and the model class (full name) that handles its orders.
+CREATE TABLE IF NOT EXISTS BON_COMMANDE (IdBonCommande INTEGER PRIMARY KEY, UniqueId TEXT NOT NULL, NomClasse TEXT NOT NULL);
+
+-- Orders; MoisCL is the milk-recording reference month ('00' none, 'B0' no date check).
 CREATE TABLE IF NOT EXISTS COMMANDE (
     IdCommande INTEGER PRIMARY KEY AUTOINCREMENT, Annee INTEGER, Numero TEXT, TypeTiers INTEGER, IdPrestation INTEGER,
-    CodeOrganisme TEXT, TypeFacture TEXT, TypePaiement TEXT, DateValeur TEXT, DateCreation TEXT,
-    MontantHT NUMERIC, MontantTva NUMERIC, MontantTtc NUMERIC);
+    CodeOrganisme TEXT, TypeFacture TEXT, TypePaiement TEXT, DateValeur TEXT, DateCreation TEXT, MoisCL TEXT, SecteurCL TEXT,
+    IdBonCommande INTEGER REFERENCES BON_COMMANDE (IdBonCommande), MontantHT NUMERIC, MontantTva NUMERIC, MontantTtc NUMERIC);
 
 CREATE TABLE IF NOT EXISTS CDE_ARTICLE (
     IdCdeArticle INTEGER PRIMARY KEY AUTOINCREMENT, IdCommande INTEGER NOT NULL REFERENCES COMMANDE (IdCommande),
-    IdTarifArticle INTEGER, NombreElement NUMERIC NOT NULL, MontantHT NUMERIC);
+    IdTarifArticle INTEGER, NombreElement NUMERIC NOT NULL, MontantHT NUMERIC, RangGroupe INTEGER, RangArticle INTEGER);
+
+CREATE TABLE IF NOT EXISTS DEMANDE_FACTURATION (IdDemande INTEGER PRIMARY KEY, NumeroDemande INTEGER, DateValidation TEXT, DateReglement TEXT);
+
+-- Invoices: TypeFacture 'F' invoice, 'P' direct debit, 'R' receipt; the postal block is the invoice's own.
+CREATE TABLE IF NOT EXISTS FACTURE (
+    IdFacture INTEGER PRIMARY KEY, IdCommande INTEGER, IdDemande INTEGER, IdAdhesion INTEGER, Annee INTEGER NOT NULL,
+    Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, IdPrestation INTEGER, CodeOrganisme TEXT, TypeFacture TEXT NOT NULL,
+    NumeroOrdre INTEGER, NumeroTitre INTEGER, DateCreation TEXT, Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT,
+    TauxRemiseFacture NUMERIC NOT NULL DEFAULT 0, SecteurCL TEXT, MoisCL TEXT);
+
+CREATE TABLE IF NOT EXISTS FACTURE_ARTICLE (
+    IdFacture INTEGER NOT NULL REFERENCES FACTURE (IdFacture), Ligne INTEGER NOT NULL, IdTarifArticle INTEGER NOT NULL,
+    NombreElement NUMERIC NOT NULL, MontantUnitBrutHT NUMERIC NOT NULL, Observations TEXT);
+
+CREATE TABLE IF NOT EXISTS PAIEMENT (IdFacture INTEGER NOT NULL REFERENCES FACTURE (IdFacture), DatePaiement TEXT NOT NULL, TypePaiement TEXT, Montant NUMERIC);
+
+-- Annual levies: one COTISATION row per levy invoice.
+CREATE TABLE IF NOT EXISTS TYPE_COTISATION (IdTypeCotisation INTEGER PRIMARY KEY, CodeOrganisme TEXT, Campagne INTEGER NOT NULL);
+CREATE TABLE IF NOT EXISTS COTISATION (IdFacture INTEGER PRIMARY KEY REFERENCES FACTURE (IdFacture), IdTypeCotisation INTEGER REFERENCES TYPE_COTISATION (IdTypeCotisation));
+
+-- Edition history: one entry per billing object and kind of document, one row per edition (rank 0) and reminder.
+CREATE TABLE IF NOT EXISTS EDIT_HISTO (
+    IdEditHisto INTEGER PRIMARY KEY AUTOINCREMENT, TypeDocument INTEGER NOT NULL, CodeModele INTEGER, CodeOrganisme TEXT, Annee INTEGER,
+    IdFacture INTEGER);
+CREATE TABLE IF NOT EXISTS EDIT_HISTO_SUIVI (
+    IdEditHisto INTEGER NOT NULL REFERENCES EDIT_HISTO (IdEditHisto), Rang INTEGER NOT NULL, DateHeureEdition TEXT NOT NULL, CodeReponse TEXT);
 
 INSERT OR IGNORE INTO CATEGORIE_PRESTATION (CodeOrganisme, CodeCategorie, Libelle) VALUES ('CRAEL', 'CLAIT', 'Contrôle laitier');

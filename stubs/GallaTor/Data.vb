@@ -90,6 +90,12 @@ Namespace GallaTor.Data
             Return Not IsDBNull(row(column)) AndAlso Convert.ToInt64(row(column), CultureInfo.InvariantCulture) <> 0
         End Function
 
+        <Extension>
+        Public Function GetDateTime(row As DataRow, column As String) As Date
+            If IsDBNull(row(column)) Then Return Nothing
+            Return Date.Parse(Convert.ToString(row(column), CultureInfo.InvariantCulture), CultureInfo.InvariantCulture)
+        End Function
+
         ''' <summary>
         ''' A missing date reads as Nothing (DateOnly.MinValue).
         ''' </summary>

@@ -29,6 +29,24 @@ Namespace GallaTor.Extensions
             Return value.ToString("N" & decimals, CultureInfo.CurrentCulture)
         End Function
 
+        <Extension>
+        Public Function ToCurrencyString(value As Decimal, decimals As Integer) As String
+            Return value.ToString("N" & decimals, CultureInfo.CurrentCulture) & " €"
+        End Function
+
+        ''' <summary>
+        ''' A rate held as a fraction, printed as a percentage (0.055 gives 5.50 %).
+        ''' </summary>
+        <Extension>
+        Public Function ToPourcentString(value As Decimal, decimals As Integer) As String
+            Return value.ToString("P" & decimals, CultureInfo.CurrentCulture)
+        End Function
+
+        <Extension>
+        Public Function ToCustomString(value As Decimal, format As String) As String
+            Return value.ToString(format, CultureInfo.CurrentCulture)
+        End Function
+
     End Module
 
     Public Module Int32Extensions
@@ -50,6 +68,19 @@ Namespace GallaTor.Extensions
         <Extension>
         Public Function ToFormatInvariant(format As String, ParamArray args() As Object) As String
             Return String.Format(CultureInfo.InvariantCulture, format, args)
+        End Function
+
+        <Extension>
+        Public Function ToFormat(format As String, ParamArray args() As Object) As String
+            Return String.Format(CultureInfo.CurrentCulture, format, args)
+        End Function
+
+        ''' <summary>
+        ''' An address block on one line: its non-empty lines joined by ", ".
+        ''' </summary>
+        <Extension>
+        Public Function ToPrintString(value As String) As String
+            Return String.Join(", ", If(value, String.Empty).Split({vbCrLf, vbLf, vbCr}, StringSplitOptions.RemoveEmptyEntries Or StringSplitOptions.TrimEntries))
         End Function
 
     End Module

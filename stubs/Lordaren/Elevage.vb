@@ -58,11 +58,12 @@ Namespace Lordaren.Elevage.Objets.Arsoe
     End Module
 
     ''' <summary>
-    ''' A herd with its holder as of a date (one row of TIERS per activity period).
+    ''' A herd with its holder as of a date (one row of TIERS per activity period), with its
+    ''' milk-recording and production data.
     ''' </summary>
     <Serializable>
     Public NotInheritable Class Cheptel
-        Inherits Tiers
+        Inherits Belterex.Cheptel
 
         Private Sub New(row As DataRow)
             MyBase.New(New IdentifiantCheptel(row.GetString("Numero"), row.GetString("NumeroDetenteur")), row)
@@ -77,11 +78,60 @@ Namespace Lordaren.Elevage.Objets.Arsoe
 
         Public ReadOnly Property DateDebutActivite As DateOnly
 
-        Public Shared Function Load(id As IdentifiantCheptel, dateRef As DateOnly) As Cheptel
-            Dim t As DataTable = Lire("SELECT * FROM TIERS WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND DateDebutActivite <= @Date AND (DateFinActivite IS NULL OR DateFinActivite >= @Date) ORDER BY DateDebutActivite DESC LIMIT 1",
-                                      New SqlParameter("@Numero", id.Numero), New SqlParameter("@TypeTiers", CInt(id.TypeTiers)), New SqlParameter("@Date", dateRef))
-            If t.Rows.Count = 0 Then Return Nothing
-            Return New Cheptel(t.Rows(0))
+        Public ReadOnly Property UniteLaitiereActive As UniteLaitiere
+            Get
+                Return UniteLaitiere.Load(NumeroCheptel)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The herd's production of that species active today, or Nothing.
+        ''' </summary>
+        Public Function GetProductionActive(codeEspece As String) As ProductionCheptel
+            Dim t As DataTable = Lire("SELECT * FROM CHEPTEL_PRODUCTION WHERE NumeroCheptel = @Numero AND CodeEspece = @Espece AND DateDebut <= @Date AND (DateFin IS NULL OR DateFin >= @Date)",
+                                      New SqlParameter("@Numero", NumeroCheptel.Numero), New SqlParameter("@Espece", codeEspece), New SqlParameter("@Date", DateOnly.FromDateTime(Date.Today)))
+            Return If(t.Rows.Count = 0, Nothing, New ProductionCheptel(codeEspece, t.Rows(0).GetDateOnly("DateDebut")))
+        End Function
+
+        Public Overloads Shared Function Load(id As IdentifiantCheptel, dateRef As DateOnly) As Cheptel
+            Dim row As DataRow = LireTiers(id, dateRef)
+            Return If(row Is Nothing, Nothing, New Cheptel(row))
+        End Function
+
+    End Class
+
+    Public NotInheritable Class ProductionCheptel
+
+        Friend Sub New(codeEspece As String, dateDebut As DateOnly)
+            Me.CodeEspece = codeEspece
+            Me.DateDebut = dateDebut
+        End Sub
+
+        Public ReadOnly Property CodeEspece As String
+        Public ReadOnly Property DateDebut As DateOnly
+
+    End Class
+
+    ''' <summary>
+    ''' A milk-recording sector and its controller (table SECTEUR_CL).
+    ''' </summary>
+    Public NotInheritable Class Secteur
+
+        Private Sub New(row As DataRow)
+            NumeroSecteur = row.GetString("NumeroSecteur")
+            NomControleur = row.GetString("NomControleur")
+        End Sub
+
+        Public ReadOnly Property NumeroSecteur As String
+        Public ReadOnly Property NomControleur As String
+
+        Public Shared Function SecteurExists(code As String) As Boolean
+            Return GetSecteur(code) IsNot Nothing
+        End Function
+
+        Public Shared Function GetSecteur(code As String) As Secteur
+            Dim t As DataTable = Lire("SELECT * FROM SECTEUR_CL WHERE NumeroSecteur = @Code", New SqlParameter("@Code", code))
+            Return If(t.Rows.Count = 0, Nothing, New Secteur(t.Rows(0)))
         End Function
 
     End Class
@@ -98,6 +148,7 @@ Namespace Lordaren.Elevage.Objets.Arsoe
             NombrePassage = row.GetInteger("NombrePassage")
             ConseilNombrePassages = row.GetInteger("ConseilNombrePassages")
             CodeNombreTraiteObserve = row.GetString("CodeNombreTraiteObserve")
+            NumSecteur = row.GetString("NumSecteur")
         End Sub
 
         Public ReadOnly Property TypeAdhesion As TypageConseilCL
@@ -105,6 +156,7 @@ Namespace Lordaren.Elevage.Objets.Arsoe
         Public ReadOnly Property NombrePassage As Integer
         Public ReadOnly Property ConseilNombrePassages As Integer
         Public ReadOnly Property CodeNombreTraiteObserve As String
+        Public ReadOnly Property NumSecteur As String
 
         Public Shared Function Load(id As IdentifiantCheptel) As UniteLaitiere
             Dim t As DataTable = Lire("SELECT ul.*, COALESCE(tc.NombrePassages, 0) AS ConseilNombrePassages FROM CL_UL ul LEFT JOIN TYPE_CONSEIL_CL tc ON tc.Code = ul.TypeAdhesion WHERE ul.NumeroCheptel = @Numero",
@@ -263,6 +315,23 @@ Namespace Lordaren.Elevage.Objets.Arsoe
                                       New SqlParameter("@Numero", ch.NumeroCheptel.Numero), New SqlParameter("@Debut", dtDeb), New SqlParameter("@Fin", dtFin)))
             Return c
         End Function
+
+    End Class
+
+End Namespace
+
+Namespace Lordaren.Elevage.Objets.Belterex
+
+    ''' <summary>
+    ''' A herd as a billed tiers; the milk-recording herd of Arsoe derives from it.
+    ''' </summary>
+    <Serializable>
+    Public MustInherit Class Cheptel
+        Inherits Tiers
+
+        Protected Sub New(numeroTiers As IdentifiantTiers, row As DataRow)
+            MyBase.New(numeroTiers, row)
+        End Sub
 
     End Class
 

@@ -70,26 +70,79 @@ Namespace Lordaren.InterServices.Objets
     End Class
 
     ''' <summary>
-    ''' A tiers as recorded in the TIERS table for one activity period.
+    ''' A postal block of a tiers (table ADRESSE).
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class Adresse
+        Implements GallaTor.Domain.Entities.IAdresse
+
+        Friend Sub New(row As DataRow)
+            Destinataire1 = row.GetString("Destinataire1")
+            AdresseSeuleFormatted = row.GetString("AdresseSeule")
+            CodePostalCommune = $"{row.GetString("CodePostal")} {row.GetString("Commune")}".Trim()
+        End Sub
+
+        Public ReadOnly Property Destinataire1 As String Implements GallaTor.Domain.Entities.IAdresse.Destinataire1
+        Public ReadOnly Property AdresseSeuleFormatted As String Implements GallaTor.Domain.Entities.IAdresse.AdresseSeuleFormatted
+        Public ReadOnly Property CodePostalCommune As String Implements GallaTor.Domain.Entities.IAdresse.CodePostalCommune
+
+    End Class
+
+    ''' <summary>
+    ''' A tiers as recorded in the TIERS table for one activity period, with its own postal block.
     ''' </summary>
     <Serializable>
     Public Class Tiers
+        Implements GallaTor.Domain.Entities.IAdresse
 
         Protected Sub New(numeroTiers As IdentifiantTiers, row As DataRow)
             Me.NumeroTiers = numeroTiers
             Destinataire1 = row.GetString("Destinataire1")
             Commune = row.GetString("Commune")
+            AdresseSeuleFormatted = row.GetString("AdresseSeule")
+            CodePostalCommune = $"{row.GetString("CodePostal")} {Commune}".Trim()
+            CodeOctagri = row.GetString("CodeOctagri")
         End Sub
 
         Public ReadOnly Property NumeroTiers As IdentifiantTiers
-        Public ReadOnly Property Destinataire1 As String
+        Public ReadOnly Property Destinataire1 As String Implements GallaTor.Domain.Entities.IAdresse.Destinataire1
         Public ReadOnly Property Commune As String
+        Public ReadOnly Property AdresseSeuleFormatted As String Implements GallaTor.Domain.Entities.IAdresse.AdresseSeuleFormatted
+        Public ReadOnly Property CodePostalCommune As String Implements GallaTor.Domain.Entities.IAdresse.CodePostalCommune
+        Public ReadOnly Property CodeOctagri As String
 
         Public ReadOnly Property FormattedNumeroTiers As String
             Get
                 Return NumeroTiers.Numero
             End Get
         End Property
+
+        ''' <summary>
+        ''' The mailing address recorded for the tiers, or Nothing.
+        ''' </summary>
+        Public ReadOnly Property AdresseCourrier As GallaTor.Domain.Entities.IAdresse
+            Get
+                Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
+                    "SELECT * FROM ADRESSE WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND TypeAdresse = 'COURRIER'",
+                    New SqlParameter("@Numero", NumeroTiers.Numero), New SqlParameter("@TypeTiers", CInt(NumeroTiers.TypeTiers)))
+                Return If(t.Rows.Count = 0, Nothing, New Adresse(t.Rows(0)))
+            End Get
+        End Property
+
+        Protected Shared Function LireTiers(id As IdentifiantTiers, dateRef As DateOnly) As DataRow
+            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
+                "SELECT * FROM TIERS WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND DateDebutActivite <= @Date AND (DateFinActivite IS NULL OR DateFinActivite >= @Date) ORDER BY DateDebutActivite DESC LIMIT 1",
+                New SqlParameter("@Numero", id.Numero), New SqlParameter("@TypeTiers", CInt(id.TypeTiers)), New SqlParameter("@Date", dateRef))
+            Return If(t.Rows.Count = 0, Nothing, t.Rows(0))
+        End Function
+
+        ''' <summary>
+        ''' The tiers as recorded on that day, or Nothing.
+        ''' </summary>
+        Public Shared Function Load(id As IdentifiantTiers, dateRef As DateOnly) As Tiers
+            Dim row As DataRow = LireTiers(id, dateRef)
+            Return If(row Is Nothing, Nothing, New Tiers(id, row))
+        End Function
 
     End Class
 

@@ -5,8 +5,15 @@ CREATE TABLE IF NOT EXISTS ORGANISME (CodeOrganisme TEXT PRIMARY KEY, Libelle TE
 CREATE TABLE IF NOT EXISTS TIERS (
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, NumeroDetenteur TEXT,
     DateDebutActivite TEXT NOT NULL, DateFinActivite TEXT,
-    Destinataire1 TEXT, Commune TEXT, NombreBovins INTEGER,
+    Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT, CodeOctagri TEXT, NombreBovins INTEGER,
     PRIMARY KEY (Numero, TypeTiers, DateDebutActivite));
+
+CREATE TABLE IF NOT EXISTS ADRESSE (
+    Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, TypeAdresse TEXT NOT NULL,
+    Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT);
+
+-- Productions of a herd by species ('B' bovine, 'P' pig, ...).
+CREATE TABLE IF NOT EXISTS CHEPTEL_PRODUCTION (NumeroCheptel TEXT NOT NULL, CodeEspece TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);
 
 -- Services a herd adheres to ('ECB', 'CL', 'CPV').
 CREATE TABLE IF NOT EXISTS ADHESION_SERVICE (NumeroCheptel TEXT NOT NULL, CodeService TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);
@@ -34,6 +41,8 @@ SELECT c.*, COALESCE(p.Code, 0) AS TypeProtocole, p.Libelle AS LibelleTypeProtoc
 FROM CONTRAT_PESEE_CL c
 LEFT JOIN TYPE_PROTOCOLE_PESEE_CL p ON p.ResponsableMesure = c.ResponsableMesure AND p.CodeNombreTraiteObserve = c.CodeNombreTraiteObserve
     AND p.FrequencePassage = c.FrequencePassage AND p.PresenceRobot = c.PresenceRobot;
+
+CREATE TABLE IF NOT EXISTS SECTEUR_CL (NumeroSecteur TEXT PRIMARY KEY, NomControleur TEXT);
 
 CREATE TABLE IF NOT EXISTS REFLET_CL (NumeroCheptel TEXT NOT NULL, DateControle TEXT NOT NULL, NombreVachesPresentes INTEGER NOT NULL);
 

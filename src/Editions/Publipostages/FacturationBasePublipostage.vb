@@ -1,0 +1,229 @@
+Imports System.IO
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Facturation.Editions.GroupeDocuments
+
+Namespace Editions.Publipostages
+
+    ''' <summary>
+    ''' An edition of billing documents: its entities are added one by one after a validity check,
+    ''' or from their edition history; a run in a mode fills every document of its groups for each
+    ''' entity, writes the result and records the edition in the history.
+    ''' </summary>
+    Public MustInherit Class FacturationBasePublipostage(Of T As Class)
+        Implements IEditionPonctuelle(Of T)
+
+        Private ReadOnly _Elements As New List(Of T)
+        Private ReadOnly _Vues As New Dictionary(Of T, EditHistoView)
+
+        Protected Sub New(services As IServiceProvider, annee As Annee)
+            ArgumentNullException.ThrowIfNull(annee)
+            Me.Services = services
+            Me.Annee = annee
+        End Sub
+
+        Protected ReadOnly Property Services As IServiceProvider
+        Protected ReadOnly Property Annee As Annee
+
+        Public MustOverride ReadOnly Property CodeModele As Integer
+        Public MustOverride ReadOnly Property Titre As String
+        Public MustOverride ReadOnly Property TypeDocument As TypeDocEdit
+        Public MustOverride ReadOnly Property Annees As AnneeCollection
+        Public MustOverride ReadOnly Property CodeOrganisme As String
+        Public MustOverride ReadOnly Property ShowInList As Boolean
+        Public MustOverride ReadOnly Property HasReedition As Boolean
+        Protected MustOverride ReadOnly Property AllowChooseDocuments As Boolean
+
+        ''' <summary>
+        ''' True writes one output document per entity rather than one for the whole run.
+        ''' </summary>
+        Protected Overridable ReadOnly Property OpenExternalApplicationOnEachElement As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        Protected MustOverride Function LoadEntity(edit As IEditHisto) As T
+
+        ''' <summary>
+        ''' The groups of documents printed in that mode, in order.
+        ''' </summary>
+        Protected MustOverride Function GroupesDocuments(mode As ModeEditionDocument) As IEnumerable(Of FacturationBaseGroupeDocument(Of T))
+
+        Public ReadOnly Property Elements As IReadOnlyList(Of T)
+            Get
+                Return _Elements
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The base check: an entity is taken once.
+        ''' </summary>
+        Protected Overridable Function CheckElementValidity(entity As T) As Boolean
+            Return entity IsNot Nothing AndAlso Not _Elements.Contains(entity)
+        End Function
+
+        Protected Sub InternalAjouterElement(entity As T)
+            If CheckElementValidity(entity) Then
+                _Elements.Add(entity)
+            Else
+                GallaTor.UI.Core.UserMessage.MessageWarning(Titre, $"{If(entity?.ToString(), "L'élément")} n'est pas valide pour cette édition.")
+            End If
+        End Sub
+
+        Protected Sub InternalSupprimerElement(entity As T)
+            _Elements.Remove(entity)
+            _Vues.Remove(entity)
+        End Sub
+
+        Private Sub AjouterElement(entity As T) Implements IEditionPonctuelle(Of T).AjouterElement
+            InternalAjouterElement(entity)
+        End Sub
+
+        Private Sub SupprimerElement(entity As T) Implements IEditionPonctuelle(Of T).SupprimerElement
+            InternalSupprimerElement(entity)
+        End Sub
+
+        ''' <summary>
+        ''' Adds the entity of a history entry as it was last edited, for a re-edition or a reminder.
+        ''' </summary>
+        Public Sub AjouterElementHistorique(edit As IEditHisto)
+            ArgumentNullException.ThrowIfNull(edit)
+            Dim entity As T = LoadEntity(edit)
+            If entity Is Nothing Then Throw New ArgumentException("L'entité de cet historique n'existe plus.", NameOf(edit))
+            If Not _Elements.Contains(entity) Then _Elements.Add(entity)
+            _Vues(entity) = edit.EditHistoViewCollection.Last()
+        End Sub
+
+        ''' <summary>
+        ''' Runs the edition: a first edition records rank 0, a reminder the next rank, a re-edition
+        ''' nothing and shows the rank and date last recorded. Returns the files written.
+        ''' </summary>
+        Public Function Editer(mode As ModeEditionDocument) As IReadOnlyList(Of String)
+            Dim reedition As Boolean = (mode = ModeEditionDocument.Reedition OrElse mode = ModeEditionDocument.RéeditionRappel)
+            Dim vues As New Dictionary(Of T, EditHistoView)
+            Dim aEnregistrer As New List(Of T)
+            For Each entity As T In _Elements
+                Dim histo As EditHistoFact = EditHistoFact.Charger(entity, TypeDocument)
+                If reedition Then
+                    vues(entity) = If(_Vues.GetValueOrDefault(entity), histo?.DernierSuivi)
+                ElseIf mode = ModeEditionDocument.Rappel Then
+                    vues(entity) = New EditHistoView(If(histo Is Nothing, CByte(0), CByte(histo.DernierSuivi.Rang + 1)), Date.Now)
+                    aEnregistrer.Add(entity)
+                ElseIf histo Is Nothing Then
+                    vues(entity) = New EditHistoView(0, Date.Now)
+                    aEnregistrer.Add(entity)
+                Else
+                    vues(entity) = histo.SuiviInitial
+                End If
+            Next
+
+            Dim textes As New Dictionary(Of T, Text.StringBuilder)
+            For Each groupe As FacturationBaseGroupeDocument(Of T) In GroupesDocuments(mode)
+                For Each document In groupe.Documents
+                    Using document
+                        For Each entity As T In _Elements
+                            Dim texte As String = document.Fusionner(entity, mode, vues(entity))
+                            If texte Is Nothing Then Continue For
+                            If Not textes.ContainsKey(entity) Then textes(entity) = New Text.StringBuilder
+                            For i As Integer = 1 To document.NombreExemplaires
+                                textes(entity).AppendLine($"===== {document.Description} =====").Append(texte)
+                            Next
+                        Next
+                    End Using
+                Next
+            Next
+
+            Dim fichiers As New List(Of String)
+            Dim produits As List(Of T) = _Elements.Where(Function(x) textes.ContainsKey(x)).ToList()
+            If produits.Count > 0 Then
+                Directory.CreateDirectory(Parametres.DossierSortie)
+                Dim nom As String = Path.Combine(Parametres.DossierSortie, $"{CodeModele}_{Date.Now:yyyyMMdd-HHmmss-fffffff}")
+                If OpenExternalApplicationOnEachElement Then
+                    For i As Integer = 0 To produits.Count - 1
+                        fichiers.Add($"{nom}_{i + 1}.txt")
+                        File.WriteAllText(fichiers.Last(), textes(produits(i)).ToString())
+                    Next
+                Else
+                    fichiers.Add($"{nom}.txt")
+                    File.WriteAllText(fichiers.Last(), String.Concat(produits.Select(Function(x) textes(x).ToString())))
+                End If
+            End If
+
+            For Each entity As T In aEnregistrer.Intersect(produits)
+                EditHistoFact.Enregistrer(entity, TypeDocument, CodeModele, CodeOrganisme, Annee, vues(entity))
+            Next
+            Return fichiers
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' An edition with a single group of documents, whose metadata are the edition's.
+    ''' </summary>
+    Public MustInherit Class ElevageFacturationBaseMonoGroupPublipostage(Of T As Class)
+        Inherits FacturationBasePublipostage(Of T)
+
+        Private ReadOnly _Groupe As FacturationBaseGroupeDocument(Of T)
+
+        ''' <param name="uniqueGroup">La définition du groupe de documents publipostable unique supporté par cette édition. Ne peut pas être Nothing.</param>
+        ''' <exception cref="ArgumentNullException">Levée si uniqueGroup vaut Nothing.</exception>
+        Protected Sub New(uniqueGroup As FacturationBaseGroupeDocument(Of T))
+            MyBase.New(Nothing, Verifier(uniqueGroup).Annee)
+            _Groupe = uniqueGroup
+        End Sub
+
+        Private Shared Function Verifier(uniqueGroup As FacturationBaseGroupeDocument(Of T)) As FacturationBaseGroupeDocument(Of T)
+            ArgumentNullException.ThrowIfNull(uniqueGroup)
+            Return uniqueGroup
+        End Function
+
+        Public Overrides ReadOnly Property CodeModele As Integer
+            Get
+                Return _Groupe.CodeModele
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property Titre As String
+            Get
+                Return _Groupe.Titre
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
+            Get
+                Return _Groupe.TypeDocument
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property Annees As AnneeCollection
+            Get
+                Return _Groupe.Annees
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property CodeOrganisme As String
+            Get
+                Return _Groupe.CodeOrganisme
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ShowInList As Boolean
+            Get
+                Return _Groupe.ShowInList
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property HasReedition As Boolean
+            Get
+                Return _Groupe.HasReedition
+            End Get
+        End Property
+
+        Protected Overrides Function GroupesDocuments(mode As ModeEditionDocument) As IEnumerable(Of FacturationBaseGroupeDocument(Of T))
+            Return {_Groupe}
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,37 @@
+Imports Lordaren.Elevage.Objets.Arsoe
+Imports Lordaren.InterServices.Objets
+Imports Microsoft.Data.SqlClient
+
+Namespace Objets
+
+    ''' <summary>
+    ''' Reads of the billing objects through the data worker.
+    ''' </summary>
+    Friend Module Lecture
+
+        Friend Function Lire(texte As String, ParamArray parameters() As SqlParameter) As DataTable
+            Return Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text, texte, parameters)
+        End Function
+
+        ''' <summary>
+        ''' The first row of the query, or Nothing.
+        ''' </summary>
+        Friend Function LireLigne(texte As String, ParamArray parameters() As SqlParameter) As DataRow
+            Dim t As DataTable = Lire(texte, parameters)
+            Return If(t.Rows.Count = 0, Nothing, t.Rows(0))
+        End Function
+
+        ''' <summary>
+        ''' The tiers of a billing object as recorded today: a herd for a breeder, a plain tiers
+        ''' otherwise.
+        ''' </summary>
+        Friend Function ChargerTiers(id As IdentifiantTiers) As Tiers
+            If id Is Nothing Then Return Nothing
+            Dim aujourdhui As DateOnly = DateOnly.FromDateTime(Date.Today)
+            If id.TypeTiers = Lordaren.Core.Entities.TypeTiersEnum.Eleveur Then Return Cheptel.Load(New IdentifiantCheptel(id.Numero), aujourdhui)
+            Return Tiers.Load(id, aujourdhui)
+        End Function
+
+    End Module
+
+End Namespace
