@@ -10,10 +10,23 @@ Public MustInherit Class Base
     Implements IDisposable
 
     Private ReadOnly _Fichier As String = Path.Combine(Path.GetTempPath(), $"lordaren-{Guid.NewGuid():N}.db")
+    Protected ReadOnly Sortie As String = Path.Combine(Path.GetTempPath(), $"lordaren-{Guid.NewGuid():N}")
 
     Protected Sub New()
         Environment.SetEnvironmentVariable("LORDAREN_BASE", _Fichier)
+        Environment.SetEnvironmentVariable("LORDAREN_SORTIE", Sortie)
         Assert.Equal(0, Lancer("creer-base").Code)
+    End Sub
+
+    ''' <summary>
+    ''' The README's example data (exemple.sql at the root of the repository).
+    ''' </summary>
+    Protected Shared Sub Exemple()
+        Dim dossier As DirectoryInfo = New DirectoryInfo(AppContext.BaseDirectory)
+        While Not File.Exists(Path.Combine(dossier.FullName, "exemple.sql"))
+            dossier = dossier.Parent
+        End While
+        Executer(File.ReadAllText(Path.Combine(dossier.FullName, "exemple.sql")))
     End Sub
 
     ''' <summary>
@@ -42,6 +55,7 @@ Public MustInherit Class Base
     Public Sub Dispose() Implements IDisposable.Dispose
         Microsoft.Data.Sqlite.SqliteConnection.ClearAllPools()
         File.Delete(_Fichier)
+        If Directory.Exists(Sortie) Then Directory.Delete(Sortie, True)
     End Sub
 
 End Class

@@ -19,7 +19,7 @@ Public Class ControleLaitierTests
     ''' empty when open, protocole A4, Robot, AT4 or another code) and visits ("date=vaches").
     ''' </summary>
     Private Shared Sub Cheptel(numero As String, contrats As String, visites As String, Optional conseil As Integer = 20, Optional passages As Integer = 3)
-        Executer($"INSERT INTO TIERS VALUES ('{numero}', 1, '{numero}', '2010-01-01', NULL, 'ELEVEUR {numero}', 'COMMUNE', 50);
+        Executer($"INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1, Commune, NombreBovins) VALUES ('{numero}', 1, '{numero}', '2010-01-01', NULL, 'ELEVEUR {numero}', 'COMMUNE', 50);
                    INSERT INTO CL_UL VALUES ('{numero}', {conseil}, 'Conseil {conseil}', {passages}, '2', 'S1');")
         For Each contrat As String In contrats.Split(" "c, StringSplitOptions.RemoveEmptyEntries)
             Dim c() As String = contrat.Split("/"c)
@@ -144,7 +144,7 @@ Public Class ControleLaitierTests
         Cheptel("67000003", "2014-01-01//Robot", "2015-01-05=30")
         Cheptel("67000004", "2014-01-01//A4", "2015-01-05=30")
         Executer("UPDATE TIERS SET DateFinActivite = '2015-01-31' WHERE Numero = '67000002';
-                  INSERT INTO TIERS VALUES ('67000002', 1, '67999999', '2015-02-01', NULL, 'REPRENEUR', 'COMMUNE', 50);
+                  INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1, Commune, NombreBovins) VALUES ('67000002', 1, '67999999', '2015-02-01', NULL, 'REPRENEUR', 'COMMUNE', 50);
                   INSERT INTO ADHESION_PREL_AUTO (Numero, TypeTiers, NumeroDetenteur, CodeOrganisme, CodeCategorie, DateDebut) VALUES
                       ('67000001', 1, '67000001', 'CRAEL', 'CLAIT', '2012-01-01'), ('67000002', 1, '67000002', 'CRAEL', 'CLAIT', '2012-01-01');
                   INSERT INTO CHEPTEL_COMPLEMENT VALUES ('67000002', 'FACL_DPRLO', 'CRAEL', '2014-01-01', NULL), ('67000003', 'FACL_PRXLO', 'CRAEL', '2014-01-01', NULL),

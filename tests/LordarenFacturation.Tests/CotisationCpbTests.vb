@@ -10,7 +10,7 @@ Public Class CotisationCpbTests
     ''' 68000004 in neither, 67000005 out of the E.C.B in 2015.
     ''' </summary>
     Public Sub New()
-        Executer("INSERT INTO TIERS VALUES ('67000001', 1, NULL, '2010-01-01', NULL, 'A', 'X', 10), ('67000002', 1, NULL, '2010-01-01', NULL, 'B', 'X', 20),
+        Executer("INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1, Commune, NombreBovins) VALUES ('67000001', 1, NULL, '2010-01-01', NULL, 'A', 'X', 10), ('67000002', 1, NULL, '2010-01-01', NULL, 'B', 'X', 20),
                       ('67000003', 1, NULL, '2010-01-01', NULL, 'C', 'X', 30), ('68000004', 1, NULL, '2010-01-01', NULL, 'D', 'X', 40), ('67000005', 1, NULL, '2010-01-01', NULL, 'E', 'X', 50);
                   INSERT INTO ADHESION_SERVICE VALUES ('67000001', 'ECB', '2000-01-01', NULL), ('67000001', 'CL', '2000-01-01', NULL),
                       ('67000002', 'ECB', '2000-01-01', NULL), ('67000002', 'CPV', '2015-06-01', NULL),

@@ -1,0 +1,136 @@
+Imports System.IO
+Imports GallaTor.Objets.Editions
+Imports GallaTor.Objets.References
+Imports Lordaren.Facturation.Editions
+Imports Lordaren.Facturation.Editions.Publipostages.Quarelia
+Imports Lordaren.Facturation.Objets
+
+Public Class EditionTests
+    Inherits Base
+
+    Public Sub New()
+        Exemple()
+    End Sub
+
+    ''' <summary>
+    ''' The documents written by a run of the start, in order.
+    ''' </summary>
+    Private Function Documents(sortie As String) As String()
+        Return sortie.Split(Environment.NewLine).Where(Function(l) l.StartsWith("Document écrit : ")).Select(Function(l) File.ReadAllText(l.Substring(17))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Editions_ListeLesEditionsAvecLeurModeleEtLeursAnnees()
+        Dim r = Lancer("editions")
+        Assert.Contains("RecuBovin | 20103 | Reçu - Bovins | 2009-2013 | hors liste", r.Sortie)
+        Assert.Contains("AvisPrelevementAutoCotisationBovine | 20105 | Avis de prélèvement - Cotisation Bovins | 2010-2013 | hors liste", r.Sortie)
+    End Sub
+
+    <Fact>
+    Public Sub Recu_ImprimeUneFoisPuisSeReimprimeDepuisLHistoriqueALaPremiereDate()
+        Dim doc As String = Documents(Lancer("editer", "RecuBovin", "2015", "Normal", "1").Sortie).Single()
+        Assert.Contains("NumRecu : CRAEL/2015/000015", doc)
+        Assert.Contains("NomEleveur : EARL DU TILLEUL - M. HOFFMANN" & vbLf & "Adresse : Ferme du Tilleul, Lieu-dit Bruch", doc.Replace(vbCr, ""))
+        Assert.Contains($"DtPaiement : {New DateOnly(2015, 3, 5).ToShortDateString()}" & vbLf & "ModePaiement : Chèque", doc.Replace(vbCr, ""))
+        Assert.Contains("10 | Boucle électronique\n(Lot de mars) | 3.20 € | 32.00 € | 2", doc)
+        Assert.Contains("Total TTC | 38.40 €", doc)
+
+        Assert.Empty(Documents(Lancer("editer", "RecuBovin", "2015", "Normal", "1").Sortie))
+        Executer("UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2015-03-10 09:00:00'")
+        Dim r = Lancer("reediter", "RecuBovin", "1", "Reedition")
+        Assert.Contains($"DtEdition : {New Date(2015, 3, 10).ToShortDateString()}", Documents(r.Sortie).Single())
+        Assert.Equal(1, Lire("SELECT * FROM EDIT_HISTO_SUIVI").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AvisPrelevement_ModeleSimpleOuRemiseAvecLeControleurLaitier()
+        Dim docs() As String = Documents(Lancer("editer", "AvisPrelevementAutoControleLaitier", "2015", "Normal", "2", "3").Sortie)
+        Assert.Equal(2, docs.Length)
+        Assert.StartsWith("===== Avis de pr", docs(0))
+        Assert.DoesNotContain("Remise", docs(0))
+        Assert.Contains("ControleurLaitier : Votre contr", docs(0))
+        Assert.Contains("S12 - M. DUPONT", docs(0))
+        Assert.Contains("TypeAvis : Contrôle laitier - 2015-03", docs(0))
+        Assert.Contains("InfoBanque : Crédit Exemple Obernai", docs(0))
+        Assert.Contains("1 | 37.50 € | 5.50 % | 2.06 €", docs(0))
+        Assert.Contains("Remise : Remise 3.00 %", docs(1))
+        Assert.Contains("2.50 | Passage du contrôleur | 12.50 € | 12.125 € | 30.31 € | 1", docs(1))
+        Assert.Single(Lire("SELECT * FROM EDIT_HISTO WHERE TypeDocument = 2 AND IdFacture = 3").Rows)
+    End Sub
+
+    <Fact>
+    Public Sub AvisPrelevementCotisation_ParCotisationOuParFacture()
+        Assert.Contains("TypeAvis : Cotisation bovine - Campagne 2015", Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2015", "Normal", "4", "--facture").Sortie).Single())
+        Assert.Empty(Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2015", "Normal", "4").Sortie))
+
+        Dim avis As New AvisPrelevementAutoCotisationOC(Nothing, New Annee(2015))
+        avis.AjouterElement(Facture.Load(4))
+        Assert.Empty(avis.Elements)
+    End Sub
+
+    <Fact>
+    Public Sub Regles_ValiditeDesElementsParEdition()
+        Dim recus As New RecuControleLaitier(Nothing, New Annee(2015))
+        recus.AjouterElement(Facture.Load(2))
+        Assert.Empty(recus.Elements)
+        Dim recusBovins As New RecuBovin(Nothing, New Annee(2014))
+        recusBovins.AjouterElement(Facture.Load(1))
+        Assert.Empty(recusBovins.Elements)
+        Dim ovins As New AvisPrelevementAutoOvinCaprin(Nothing, New Annee(2015))
+        ovins.AjouterElement(Facture.Load(2))
+        Assert.Empty(ovins.Elements)
+        Dim avis As New AvisPrelevementAutoBovin(Nothing, New Annee(2015))
+        avis.AjouterElement(Facture.Load(2))
+        avis.AjouterElement(Facture.Load(4))
+        avis.AjouterElement(Facture.Load(2))
+        Assert.Equal({2, 4}, avis.Elements.Select(Function(f) f.IdFacture))
+    End Sub
+
+    <Fact>
+    Public Sub Regles_RangsDeLHistoriqueSelonLeMode()
+        Dim avis As New AvisPrelevementAutoControleLaitier(Nothing, New Annee(2015))
+        avis.AjouterElement(Facture.Load(2))
+        Assert.Single(avis.Editer(ModeEditionDocument.Preview))
+        Assert.Null(EditHistoFact.Charger(Facture.Load(2), TypeDocEdit.AvisPrelevement))
+        Assert.Single(avis.Editer(ModeEditionDocument.Normal))
+        Assert.Single(avis.Editer(ModeEditionDocument.Rappel))
+        Assert.Single(avis.Editer(ModeEditionDocument.RéeditionRappel))
+        Assert.Equal({0, 1}, EditHistoFact.Charger(Facture.Load(2), TypeDocEdit.AvisPrelevement).EditHistoViewCollection.Select(Function(v) CInt(v.Rang)))
+    End Sub
+
+    <Fact>
+    Public Sub BonCommande_MetAJourValideEnregistreEtNommeLesEditions()
+        Dim r = Lancer("bon-commande", "1")
+        Assert.Contains("Commande CRAEL/2015/000001 enregistrée : secteur CL S12, PASSAGE x3, COTBASE x1, total TTC 135.56", r.Sortie)
+        Assert.Contains("Édition : AvisPrelevementAutoControleLaitier | Avis de prélèvement - Contrôle Laitier", r.Sortie)
+        Assert.Contains("Édition : RecuControleLaitier | Reçu - Contrôle Laitier", r.Sortie)
+        Assert.Equal("S12", CStr(Lire("SELECT SecteurCL FROM COMMANDE WHERE IdCommande = 1").Rows(0)(0)))
+
+        Assert.Contains("non valide", Lancer("bon-commande", "2").Sortie)
+        Executer("UPDATE COMMANDE SET MoisCL = '00' WHERE IdCommande = 2")
+        Assert.Contains("non valide", Lancer("bon-commande", "2").Sortie)
+        Executer("UPDATE COMMANDE SET MoisCL = 'B0', SecteurCL = 'S12' WHERE IdCommande = 2")
+        Assert.Contains("enregistrée", Lancer("bon-commande", "2").Sortie)
+
+        Assert.Contains("FORFAIT x1, VISITE x2, total TTC 120", Lancer("bon-commande", "3").Sortie)
+        Executer("UPDATE CDE_ARTICLE SET NombreElement = 0 WHERE IdCommande = 3 AND RangArticle = 2")
+        Assert.Contains("FORFAIT x0, VISITE x0", Lancer("bon-commande", "3").Sortie)
+    End Sub
+
+    <Fact>
+    Public Sub BonCommande_SansProductionBovineDemandeConfirmation()
+        Executer("INSERT INTO BON_COMMANDE VALUES (3, 'IB_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonInterventionsBovins');
+                  UPDATE COMMANDE SET IdBonCommande = 3 WHERE IdCommande = 2;
+                  DELETE FROM CHEPTEL_PRODUCTION;")
+        Dim entree As TextReader = Console.In
+        Try
+            Console.SetIn(New StringReader("n" & vbLf & "oui" & vbLf))
+            Assert.Contains("non valide", Lancer("bon-commande", "2").Sortie)
+            Assert.Contains("Édition : AvisPrelevementAutoBovin", Lancer("bon-commande", "2").Sortie)
+            Assert.Contains("enregistrée", Lancer("bon-commande", "2").Sortie)
+        Finally
+            Console.SetIn(entree)
+        End Try
+    End Sub
+
+End Class
