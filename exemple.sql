@@ -1,12 +1,14 @@
 -- Example data for the README: two herds in milk recording, their services, a C.P.B tariff,
--- invoices of 2015 (a paid receipt, direct debits with and without discount, a bovine levy) and an order.
+-- invoices (a paid receipt, direct debits with and without discount, a bovine levy, an invoice with a title, a 2011
+-- levy whose CVO debt went to the A.T.M) and orders.
 INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1, AdresseSeule, CodePostal, Commune, CodeOctagri, NombreBovins) VALUES
     ('67000001', 1, '67000001', '2010-01-01', NULL, 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', '411067001', 45),
     ('68000002', 1, '68000002', '2010-01-01', '2015-02-14', 'M. MARTIN', '1 place de la Mairie', '68780', 'SOPPE', NULL, 80),
     ('68000002', 1, '68000099', '2015-02-15', NULL, 'GAEC DES PRES', '1 place de la Mairie', '68780', 'SOPPE', NULL, 80);
 INSERT INTO ADRESSE (Numero, TypeTiers, TypeAdresse, Destinataire1, AdresseSeule, CodePostal, Commune) VALUES
     ('67000001', 1, 'COURRIER', 'EARL DU TILLEUL - M. HOFFMANN', 'Ferme du Tilleul
-Lieu-dit Bruch', '67210', 'OBERNAI');
+Lieu-dit Bruch', '67210', 'OBERNAI'),
+    ('67000001', 1, 'FACTURATION', 'EARL DU TILLEUL (comptabilité)', 'BP 12', '67211', 'OBERNAI CEDEX');
 INSERT INTO SECTEUR_CL (NumeroSecteur, NomControleur) VALUES ('S12', 'M. DUPONT');
 INSERT INTO CHEPTEL_PRODUCTION (NumeroCheptel, CodeEspece, DateDebut, DateFin) VALUES ('67000001', 'B', '2000-01-01', NULL);
 INSERT INTO ADHESION_SERVICE (NumeroCheptel, CodeService, DateDebut, DateFin) VALUES
@@ -29,32 +31,56 @@ INSERT INTO PRESTATION (IdPrestation, CodeOrganisme, CodePrestation, CodeCategor
     (3, 'CRAEL', 'IPG_BOV', 'IPGBO', 'Identification bovine', NULL), (4, 'CRAEL', 'COT_BOV', 'IPGBO', 'Cotisation bovine', 'COBO');
 INSERT INTO ADHESION_PREL_AUTO (Numero, TypeTiers, NumeroDetenteur, CodeOrganisme, CodeCategorie, DateDebut, DateFin, NomBanque, Rib) VALUES
     ('67000001', 1, '67000001', 'CRAEL', 'CLAIT', '2012-01-01', NULL, 'Crédit Exemple Obernai', '12345 67890 00011122233 44'),
-    ('68000002', 1, '68000002', 'CRAEL', 'CLAIT', '2012-01-01', NULL, 'Banque Exemple', '99999 00000 11122233344 55');
-INSERT INTO TARIF_ARTICLE (IdTarifArticle, CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, CodeTva, TauxTva, DateDebut, DateFin) VALUES
-    (1, 'CRAEL', 'CPB', 'COTIS', 'Cotisation C.P.B', 25.50, '2', 0.20, '2009-01-01', NULL),
-    (2, 'CRAEL', 'CL', 'PASSAGE', 'Passage du contrôleur', 12.50, '1', 0.055, '2009-01-01', NULL),
-    (3, 'CRAEL', 'CL', 'COTBASE', 'Cotisation de base', 80, '2', 0.20, '2009-01-01', NULL),
-    (4, 'CRAEL', 'BOV', 'BOUCLE', 'Boucle électronique', 3.20, '2', 0.20, '2009-01-01', NULL),
-    (5, 'CRAEL', 'CL', 'FORFAIT', 'Forfait contrôle', 40, '2', 0.20, '2009-01-01', NULL),
-    (6, 'CRAEL', 'CL', 'VISITE', 'Visite supplémentaire', 30, '2', 0.20, '2009-01-01', NULL);
+    ('68000002', 1, '68000002', 'CRAEL', 'CLAIT', '2012-01-01', NULL, 'Banque Exemple', '99999 00000 11122233344 55'),
+    ('67000001', 1, '67000001', 'CRAEL', 'IPGBO', '2010-01-01', '2014-12-31', 'Ancienne Banque', '11111 22222 33333333333 66');
+INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, Destinataire1, AdresseSeule, CodePostal, Commune) VALUES
+    ('90000001', 2, NULL, '2000-01-01', 'FOURNITURES EXEMPLE', '5 rue du Commerce', '67000', 'STRASBOURG');
+INSERT INTO CHEPTEL_ENTITE (NumeroCheptel, CodeEspece, PaysEntite, NumEntite, DateDebut, DateFin) VALUES ('67000001', 'P', 'FR', '67AKX', '2005-01-01', NULL);
+INSERT INTO TVA_SECTEUR (IdSecteurTva, CodeTva, TauxTva) VALUES (1, '1', 0.055), (2, '2', 0.20);
+INSERT INTO TARIF_ARTICLE (IdTarifArticle, CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, IdSecteurTva, RefTypeSpecial, DateDebut, DateFin) VALUES
+    (1, 'CRAEL', 'CPB', 'COTIS', 'Cotisation C.P.B', 25.50, 2, NULL, '2009-01-01', NULL),
+    (2, 'CRAEL', 'CL', 'PASSAGE', 'Passage du contrôleur', 12.50, 1, NULL, '2009-01-01', NULL),
+    (3, 'CRAEL', 'CL', 'COTBASE', 'Cotisation de base', 80, 2, NULL, '2009-01-01', NULL),
+    (4, 'CRAEL', 'BOV', 'BOUCLE', 'Boucle électronique', 3.20, 2, NULL, '2009-01-01', NULL),
+    (5, 'CRAEL', 'CL', 'FORFAIT', 'Forfait contrôle', 40, 2, NULL, '2009-01-01', NULL),
+    (6, 'CRAEL', 'CL', 'VISITE', 'Visite supplémentaire', 30, 2, NULL, '2009-01-01', NULL),
+    (7, 'CRAEL', 'COT', 'CVO', 'C.V.O bovine', 12, 2, 'CVOV', '2009-01-01', NULL),
+    (8, 'ALSVO', 'COT', 'CVOATM', 'C.V.O transférée à l''A.T.M', 12, 2, NULL, '2009-01-01', NULL),
+    (9, 'CRAEL', 'POR', 'BOUCLE_100', 'Boucles porcines (100)', 18, 2, NULL, '2009-01-01', NULL),
+    (10, 'CRAEL', 'POR', 'ENCRE_1L', 'Encre (1 l)', 9, 2, NULL, '2009-01-01', NULL);
 INSERT INTO DEMANDE_FACTURATION (IdDemande, NumeroDemande, DateValidation, DateReglement) VALUES (1, 12, '2015-04-01', '2015-04-15');
 INSERT INTO FACTURE (IdFacture, IdCommande, IdDemande, IdAdhesion, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, NumeroOrdre, NumeroTitre, DateCreation,
                      Destinataire1, AdresseSeule, CodePostal, Commune, TauxRemiseFacture, SecteurCL, MoisCL) VALUES
     (1, NULL, NULL, NULL, 2015, '67000001', 1, 3, 'CRAEL', 'R', 15, 0, '2015-03-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
     (2, 1, 1, 1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 16, 0, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, 'S12', '03'),
     (3, NULL, 1, 1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 17, 41, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.03, 'S12', '03'),
-    (4, NULL, 1, 1, 2015, '67000001', 1, 4, 'CRAEL', 'P', 18, 42, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.02, NULL, NULL);
+    (4, NULL, 1, 1, 2015, '67000001', 1, 4, 'CRAEL', 'P', 18, 42, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.02, NULL, NULL),
+    (5, NULL, 1, NULL, 2015, '67000001', 1, 3, 'CRAEL', 'F', 19, 43, '2015-05-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
+    (6, NULL, NULL, NULL, 2011, '67000001', 1, 4, 'CRAEL', 'F', 20, 0, '2011-02-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
+    (7, NULL, NULL, NULL, 2011, '67000001', 1, 4, 'ALSVO', 'F', 21, 0, '2011-09-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL);
+UPDATE FACTURE SET AnneeTitre = 2015, DateLimitePaiement = '2015-04-30' WHERE NumeroTitre <> 0;
+UPDATE FACTURE SET DateLimitePaiement = '2011-10-01' WHERE IdFacture IN (6, 7);
 INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations) VALUES
-    (1, 1, 4, 10, 3.20, 'Lot de mars'), (2, 1, 2, 3, 12.50, 'Mars'), (2, 2, 3, 1, 80, NULL), (3, 1, 2, 2.5, 12.50, NULL), (4, 1, 3, 1, 80, NULL);
+    (1, 1, 4, 10, 3.20, 'Lot de mars'), (2, 1, 2, 3, 12.50, 'Mars'), (2, 2, 3, 1, 80, NULL), (3, 1, 2, 2.5, 12.50, NULL), (4, 1, 3, 1, 80, NULL),
+    (5, 1, 4, 20, 3.20, NULL), (6, 1, 3, 1, 80, NULL), (6, 2, 7, 1, 12, NULL), (7, 1, 8, 1, 12, NULL);
 INSERT INTO PAIEMENT (IdFacture, DatePaiement, TypePaiement, Montant) VALUES (1, '2015-03-05', 'Chèque', 38.40);
-INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne) VALUES (1, 'CRAEL', 2015);
-INSERT INTO COTISATION (IdFacture, IdTypeCotisation) VALUES (4, 1);
+INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne, CodeEspece, CodeSousTypeCotisation) VALUES
+    (1, 'CRAEL', 2015, 'BO', NULL), (2, 'CRAEL', 2011, 'BO', 'FOIP');
+INSERT INTO COTISATION (IdFacture, IdTypeCotisation, IdFactureTransfertAtm) VALUES (4, 1, NULL), (7, 2, NULL), (6, 2, 7);
+INSERT INTO COTISATION_ARTICLE (IdFacture, CodeArticle, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations, Selectionne, Facultatif) VALUES
+    (6, 'BASE', 3, 1, 80, NULL, 1, 0), (6, 'CVO', 7, 1, 12, NULL, 0, 0), (7, 'CVOATM', 8, 1, 12, 'Transfert 2011', 1, 0);
+-- The 2011 levy call of invoice 6: first sent, then two reminders.
+INSERT INTO EDIT_HISTO (IdEditHisto, TypeDocument, CodeModele, CodeOrganisme, Annee, TypeLien, IdLien, Numero, TypeTiers) VALUES (100, 3, 20101, 'CRAEL', 2011, 'Facture', '6', '67000001', 1);
+INSERT INTO EDIT_HISTO_SUIVI (IdEditHisto, Rang, DateHeureEdition) VALUES (100, 0, '2011-02-15 10:00:00'), (100, 1, '2011-04-15 10:00:00'), (100, 2, '2011-06-15 10:00:00');
 INSERT INTO BON_COMMANDE (IdBonCommande, UniqueId, NomClasse) VALUES
     (1, 'CL_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonControleLaitierQuarelia'),
     (2, 'CMAT_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonControleMachineATraireQuarelia');
 INSERT INTO COMMANDE (IdCommande, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, TypePaiement, DateValeur, DateCreation, MoisCL, SecteurCL, IdBonCommande) VALUES
     (1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 'PRE', '2015-04-01', '2015-04-01', '03', NULL, 1),
     (2, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '05', NULL, 1),
-    (3, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '00', NULL, 2);
+    (3, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '00', NULL, 2),
+    (4, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', NULL, NULL, NULL),
+    (5, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', NULL, NULL, NULL);
+UPDATE COMMANDE SET CodeFabricant = 'CHEV' WHERE IdCommande = 4;
 INSERT INTO CDE_ARTICLE (IdCommande, IdTarifArticle, NombreElement, RangGroupe, RangArticle) VALUES
-    (1, 2, 3, 1, 1), (1, 3, 1, 1, 2), (2, 2, 1, 1, 1), (3, 5, 0, 1, 1), (3, 6, 2, 1, 2);
+    (1, 2, 3, 1, 1), (1, 3, 1, 1, 2), (2, 2, 1, 1, 1), (3, 5, 0, 1, 1), (3, 6, 2, 1, 2), (4, 9, 5, 1, 1), (4, 10, 1, 1, 2), (5, 9, 2, 1, 1);

@@ -23,6 +23,9 @@ Public Module Program
         "  editions" & vbLf &
         "  editer EDITION ANNEE MODE ID ... [--facture]" & vbLf &
         "  reediter EDITION ID_HISTORIQUE MODE" & vbLf &
+        "  reponse EDITION ID_HISTORIQUE CODE" & vbLf &
+        "  non-reponses EDITION ANNEE [--departement N]" & vbLf &
+        "  relancer EDITION ANNEE JOURS [--max N]" & vbLf &
         "  bon-commande ID_COMMANDE"
 
     Public Function Main(args() As String) As Integer
@@ -42,6 +45,16 @@ Public Module Program
             i += 1
         End While
         Dim commande As String = If(args.Length = 0, String.Empty, args(0))
+        Try
+            Return Executer(commande, valeurs, options)
+        Catch ex As Exception
+            Dim cause As Exception = If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex)
+            Console.Error.WriteLine($"Erreur : {cause.Message}")
+            Return 2
+        End Try
+    End Function
+
+    Private Function Executer(commande As String, valeurs As List(Of String), options As Dictionary(Of String, String)) As Integer
         If commande = "creer-base" Then
             CreerBase(valeurs)
         ElseIf commande = "extraire-cl" AndAlso valeurs.Count >= 5 Then
@@ -54,6 +67,16 @@ Public Module Program
             Editer(valeurs, options.ContainsKey("facture"))
         ElseIf commande = "reediter" AndAlso valeurs.Count = 3 Then
             Reediter(valeurs)
+        ElseIf commande = "reponse" AndAlso valeurs.Count = 3 Then
+            Reponse(valeurs)
+        ElseIf commande = "non-reponses" AndAlso valeurs.Count = 2 Then
+            Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+            CType(pub, ISuiviReponse).RechercheNonReponse(Departement(options))
+            Imprimer(pub, Array.Empty(Of String)())
+        ElseIf commande = "relancer" AndAlso valeurs.Count = 3 Then
+            Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+            CType(pub, IEditionRelance).RechercheRelance(Maximum(options), Integer.Parse(valeurs(2), CultureInfo.InvariantCulture))
+            Imprimer(pub, pub.Editer(ModeEditionDocument.Rappel))
         ElseIf commande = "bon-commande" AndAlso valeurs.Count = 1 Then
             BonCommande(Integer.Parse(valeurs(0), CultureInfo.InvariantCulture))
         Else
@@ -163,11 +186,23 @@ Public Module Program
     End Sub
 
     ''' <summary>
-    ''' The entity of that id for an edition: an invoice or the levy of an invoice.
+    ''' The entity of that id for an edition: an invoice, the levy of an invoice, an order, a
+    ''' mandate, or a tiers (its number, then /type when it is not 1).
     ''' </summary>
     Private Function Entite(t As Type, id As String) As Object
-        Dim numero As Integer = Integer.Parse(id, CultureInfo.InvariantCulture)
-        Dim e As Object = If(t Is GetType(Cotisation), Cotisation.Load(numero), CObj(Facture.Load(numero)))
+        Dim e As Object
+        If t Is GetType(Lordaren.InterServices.Objets.Tiers) Then
+            Dim parties() As String = id.Split("/"c)
+            e = ChargerTiers(New Lordaren.InterServices.Objets.IdentifiantTiers(parties(0), CType(If(parties.Length > 1, CInt(parties(1)), 1), Lordaren.Core.Entities.TypeTiersEnum)))
+        Else
+            Dim numero As Integer = Integer.Parse(id, CultureInfo.InvariantCulture)
+            Select Case t
+                Case GetType(Cotisation) : e = Cotisation.Load(numero)
+                Case GetType(Commande) : e = Commande.Load(numero)
+                Case GetType(AdhesionPrelAuto) : e = AdhesionPrelAuto.Load(numero)
+                Case Else : e = Facture.Load(numero)
+            End Select
+        End If
         If e Is Nothing Then Throw New ArgumentException($"Aucun élément {id} de type {t.Name}.")
         Return e
     End Function
@@ -178,7 +213,7 @@ Public Module Program
         Next
         For Each e As Object In pub.Elements
             Dim histo As EditHistoFact = EditHistoFact.Charger(e, pub.TypeDocument)
-            If histo IsNot Nothing Then Console.WriteLine($"Historique {histo.IdEditHisto} ({e}) : " & String.Join(", ", histo.EditHistoViewCollection.Select(Function(v) $"rang {v.Rang} le {v.DateHeureEdition:g}")))
+            If histo IsNot Nothing Then Console.WriteLine($"Historique {histo.IdEditHisto} ({e}) : " & String.Join(", ", histo.EditHistoViewCollection.Select(Function(v) $"rang {v.Rang} le {v.DateHeureEdition:g}{If(v.CodeReponse Is Nothing, "", $" réponse {v.CodeReponse}")}")))
         Next
     End Sub
 
@@ -194,6 +229,18 @@ Public Module Program
             ajouter.Invoke(pub, {Entite(t, id)})
         Next
         Imprimer(pub, pub.Editer(Mode(valeurs(2))))
+    End Sub
+
+    ''' <summary>
+    ''' Records the reply to the last letter of a history entry.
+    ''' </summary>
+    Private Sub Reponse(valeurs As List(Of String))
+        Dim histo As EditHistoFact = EditHistoFact.Load(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture))
+        If histo Is Nothing Then Throw New ArgumentException($"Historique inconnu : {valeurs(1)}")
+        Dim pub As Object = Edition(valeurs(0), histo.Annee)
+        pub.AjouterElementHistorique(histo)
+        CType(pub, ISuiviReponse).EnregistreReponse(valeurs(2))
+        Imprimer(pub, Array.Empty(Of String)())
     End Sub
 
     Private Sub Reediter(valeurs As List(Of String))

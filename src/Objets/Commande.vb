@@ -32,7 +32,7 @@ Namespace Objets
         ''' The tariff of the article valid on dateValeur, or Nothing.
         ''' </summary>
         Public Shared Function Load(dateValeur As DateOnly, codeOrganisme As String, codeGroupe As String, codeReference As String) As TarifArticle
-            Dim row As DataRow = LireLigne("SELECT * FROM TARIF_ARTICLE WHERE CodeOrganisme = @CodeOrganisme AND CodeGroupe = @CodeGroupe AND CodeReference = @CodeReference" &
+            Dim row As DataRow = LireLigne("SELECT * FROM V_TARIF_ARTICLE WHERE CodeOrganisme = @CodeOrganisme AND CodeGroupe = @CodeGroupe AND CodeReference = @CodeReference" &
                 " AND DateDebut <= @Date AND (DateFin IS NULL OR DateFin >= @Date) ORDER BY DateDebut DESC LIMIT 1",
                 New SqlParameter("@CodeOrganisme", codeOrganisme), New SqlParameter("@CodeGroupe", codeGroupe),
                 New SqlParameter("@CodeReference", codeReference), New SqlParameter("@Date", dateValeur))
@@ -40,7 +40,7 @@ Namespace Objets
         End Function
 
         Friend Shared Function Load(idTarifArticle As Integer) As TarifArticle
-            Dim row As DataRow = LireLigne("SELECT * FROM TARIF_ARTICLE WHERE IdTarifArticle = @Id", New SqlParameter("@Id", idTarifArticle))
+            Dim row As DataRow = LireLigne("SELECT * FROM V_TARIF_ARTICLE WHERE IdTarifArticle = @Id", New SqlParameter("@Id", idTarifArticle))
             Return If(row Is Nothing, Nothing, New TarifArticle(row))
         End Function
 
@@ -114,6 +114,7 @@ Namespace Objets
             MoisCL = row.GetString("MoisCL")
             SecteurCL = row.GetString("SecteurCL")
             IdBonCommande = row.GetInteger("IdBonCommande")
+            CodeFabricant = row.GetString("CodeFabricant")
             For Each article As DataRow In Lire("SELECT * FROM CDE_ARTICLE WHERE IdCommande = @Id ORDER BY RangGroupe, RangArticle", New SqlParameter("@Id", IdCommande)).Rows
                 Articles.Add(New CdeArticle(article))
             Next
@@ -137,6 +138,7 @@ Namespace Objets
         Public Property MoisCL As String
         Public Property SecteurCL As String
         Public ReadOnly Property IdBonCommande As Integer
+        Public ReadOnly Property CodeFabricant As String
         Public ReadOnly Property Articles As New CdeArticleCollection
         Public ReadOnly Property MontantHT As Decimal
         Public ReadOnly Property MontantTva As Decimal
@@ -216,6 +218,19 @@ Namespace Objets
                 End If
             Next
         End Sub
+
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Dim autre As Commande = TryCast(obj, Commande)
+            Return autre IsNot Nothing AndAlso If(IdCommande = 0, autre Is Me, autre.IdCommande = IdCommande)
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return IdCommande
+        End Function
+
+        Public Overrides Function ToString() As String
+            Return $"commande {IdCommande}"
+        End Function
 
     End Class
 

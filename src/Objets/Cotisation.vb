@@ -5,6 +5,20 @@ Imports Microsoft.Data.SqlClient
 Namespace Objets
 
     ''' <summary>
+    ''' The species a levy is for: ValRef "BO" (bovine) or "OC" (sheep and goats).
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class Espece
+
+        Public Sub New(valRef As String)
+            Me.ValRef = valRef
+        End Sub
+
+        Public ReadOnly Property ValRef As String
+
+    End Class
+
+    ''' <summary>
     ''' A kind of annual levy for a campaign (table TYPE_COTISATION).
     ''' </summary>
     <Serializable>
@@ -13,10 +27,14 @@ Namespace Objets
         Private Sub New(row As DataRow)
             IdTypeCotisation = row.GetInteger("IdTypeCotisation")
             Campagne = New Annee(row.GetInteger("Campagne"))
+            Espece = New Espece(row.GetString("CodeEspece"))
+            CodeSousTypeCotisation = row.GetString("CodeSousTypeCotisation")
         End Sub
 
         Public ReadOnly Property IdTypeCotisation As Integer
         Public ReadOnly Property Campagne As Annee
+        Public ReadOnly Property Espece As Espece
+        Public ReadOnly Property CodeSousTypeCotisation As String
 
         Public Shared Function Load(idTypeCotisation As Integer) As TypeCotisation
             Dim row As DataRow = LireLigne("SELECT * FROM TYPE_COTISATION WHERE IdTypeCotisation = @Id", New SqlParameter("@Id", idTypeCotisation))
@@ -32,11 +50,51 @@ Namespace Objets
     Public NotInheritable Class Cotisation
 
         Private ReadOnly _IdTypeCotisation As Integer
+        Private ReadOnly _IdFactureTransfertAtm As Integer
 
         Private Sub New(row As DataRow)
             IdFacture = row.GetInteger("IdFacture")
             _IdTypeCotisation = row.GetInteger("IdTypeCotisation")
+            _IdFactureTransfertAtm = row.GetInteger("IdFactureTransfertAtm")
+            For Each article As DataRow In Lire("SELECT ca.*, t.Libelle, t.MontantUnitHT, t.CodeTva, t.TauxTva, t.IdSecteurTva, t.RefTypeSpecial FROM COTISATION_ARTICLE ca JOIN V_TARIF_ARTICLE t ON t.IdTarifArticle = ca.IdTarifArticle WHERE ca.IdFacture = @Id",
+                                                New SqlParameter("@Id", IdFacture)).Rows
+                ArticlesTous.Add(article.GetString("CodeArticle"), New CotisationArticle(article))
+            Next
         End Sub
+
+        ''' <summary>
+        ''' Every line of the levy, optional ones included, by article code.
+        ''' </summary>
+        Public ReadOnly Property ArticlesTous As New Dictionary(Of String, CotisationArticle)
+
+        ''' <summary>
+        ''' The levy the CVO debt of this one was transferred to, or Nothing.
+        ''' </summary>
+        Public ReadOnly Property CotisationTransfertAtm As Cotisation
+            Get
+                Return If(_IdFactureTransfertAtm = 0, Nothing, Load(_IdFactureTransfertAtm))
+            End Get
+        End Property
+
+        Private Function TotalSelectionne() As Montant
+            Dim total As New Montant
+            For Each article As CotisationArticle In ArticlesTous.Values.Where(Function(a) a.Selectionne)
+                total.Add(article.Net)
+            Next
+            Return total
+        End Function
+
+        Public ReadOnly Property TotalHT As Decimal
+            Get
+                Return TotalSelectionne().HT
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalTtc As Decimal
+            Get
+                Return TotalSelectionne().Ttc
+            End Get
+        End Property
 
         ''' <summary>
         ''' The levy of an invoice, or Nothing when the invoice is not a levy.

@@ -23,18 +23,27 @@ Namespace Objets
     End Class
 
     ''' <summary>
-    ''' An amount before tax, its tax and the total.
+    ''' An amount before tax, its tax and the total; amounts add up.
     ''' </summary>
     <Serializable>
     Public NotInheritable Class Montant
 
+        Public Sub New()
+        End Sub
+
         Public Sub New(ht As Decimal, tva As Decimal)
-            Me.HT = ht
-            Me.Tva = tva
+            _HT = ht
+            _Tva = tva
         End Sub
 
         Public ReadOnly Property HT As Decimal
         Public ReadOnly Property Tva As Decimal
+
+        Public Sub Add(montant As Montant)
+            ArgumentNullException.ThrowIfNull(montant)
+            _HT += montant.HT
+            _Tva += montant.Tva
+        End Sub
 
         Public ReadOnly Property Ttc As Decimal
             Get
@@ -49,7 +58,7 @@ Namespace Objets
     ''' price is the gross one less the invoice's discount.
     ''' </summary>
     <Serializable>
-    Public NotInheritable Class Article
+    Public Class Article
 
         Friend Sub New(row As DataRow, tauxRemise As Decimal)
             NombreElement = row.GetDecimal("NombreElement")
@@ -59,6 +68,8 @@ Namespace Objets
             TarifArticleLibelle = row.GetString("Libelle")
             TarifArticleMontantUnitHT = row.GetDecimal("MontantUnitHT")
             TarifArticleCodeTva = row.GetString("CodeTva")
+            TarifArticleCodeIdSecteurTva = row.GetInteger("IdSecteurTva")
+            TarifArticleRefTypeSpecial = row.GetString("RefTypeSpecial")
             TauxTva = row.GetDecimal("TauxTva")
         End Sub
 
@@ -69,6 +80,8 @@ Namespace Objets
         Public ReadOnly Property TarifArticleLibelle As String
         Public ReadOnly Property TarifArticleMontantUnitHT As Decimal
         Public ReadOnly Property TarifArticleCodeTva As String
+        Public ReadOnly Property TarifArticleCodeIdSecteurTva As Integer
+        Public ReadOnly Property TarifArticleRefTypeSpecial As String
         Public ReadOnly Property TauxTva As Decimal
 
         Public ReadOnly Property Net As Montant
@@ -77,6 +90,24 @@ Namespace Objets
                 Return New Montant(ht, Math.Round(ht * TauxTva, 2))
             End Get
         End Property
+
+    End Class
+
+    ''' <summary>
+    ''' A line of a levy (table COTISATION_ARTICLE): optional lines and the lines chosen are marked.
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class CotisationArticle
+        Inherits Article
+
+        Friend Sub New(row As DataRow)
+            MyBase.New(row, 0D)
+            Selectionne = row.GetBoolean("Selectionne")
+            Facultatif = row.GetBoolean("Facultatif")
+        End Sub
+
+        Public ReadOnly Property Selectionne As Boolean
+        Public ReadOnly Property Facultatif As Boolean
 
     End Class
 
@@ -114,7 +145,7 @@ Namespace Objets
     End Class
 
     ''' <summary>
-    ''' The VAT groups of an invoice, numbered in the order their code first appears.
+    ''' The VAT groups of articles, keyed by the VAT sector of their tariff.
     ''' </summary>
     <Serializable>
     Public NotInheritable Class GroupeTvaDictionary
@@ -122,10 +153,10 @@ Namespace Objets
 
         Public Sub AddArticle(article As Article)
             ArgumentNullException.ThrowIfNull(article)
-            Dim groupe As GroupeTva = Values.FirstOrDefault(Function(g) g.CodeTva = article.TarifArticleCodeTva)
-            If groupe Is Nothing Then
+            Dim groupe As GroupeTva = Nothing
+            If Not TryGetValue(article.TarifArticleCodeIdSecteurTva, groupe) Then
                 groupe = New GroupeTva(article.TarifArticleCodeTva, article.TauxTva)
-                Add(Count + 1, groupe)
+                Add(article.TarifArticleCodeIdSecteurTva, groupe)
             End If
             groupe.TotalHT += article.Net.HT
             groupe.TotalTva += article.Net.Tva
@@ -171,11 +202,13 @@ Namespace Objets
 
         Private Sub New(row As DataRow)
             NumeroDemande = row.GetInteger("NumeroDemande")
+            LibelleNumeroDemandeComplet = $"DF {NumeroDemande:000000}"
             DateValidation = row.GetDateOnly("DateValidation")
             DateReglement = row.GetDateOnly("DateReglement")
         End Sub
 
         Public ReadOnly Property NumeroDemande As Integer
+        Public ReadOnly Property LibelleNumeroDemandeComplet As String
         Public ReadOnly Property DateValidation As DateOnly
         Public ReadOnly Property DateReglement As DateOnly
 
@@ -211,6 +244,8 @@ Namespace Objets
             _IdPrestation = row.GetInteger("IdPrestation")
             _NumeroOrdre = row.GetInteger("NumeroOrdre")
             _NumeroTitre = row.GetInteger("NumeroTitre")
+            AnneeTitre = row.GetInteger("AnneeTitre")
+            DateLimitePaiement = row.GetDateOnly("DateLimitePaiement")
             _MoisCL = row.GetString("MoisCL")
             Annee = New Annee(row.GetInteger("Annee"))
             NumeroTiers = New IdentifiantTiers(row.GetString("Numero"), CType(row.GetInteger("TypeTiers"), TypeTiersEnum))
@@ -222,7 +257,7 @@ Namespace Objets
             CodePostalCommune = $"{row.GetString("CodePostal")} {row.GetString("Commune")}".Trim()
             TauxRemiseFacture = row.GetDecimal("TauxRemiseFacture")
             SecteurCL = row.GetString("SecteurCL")
-            For Each article As DataRow In Lire("SELECT fa.*, t.Libelle, t.MontantUnitHT, t.CodeTva, t.TauxTva FROM FACTURE_ARTICLE fa JOIN TARIF_ARTICLE t ON t.IdTarifArticle = fa.IdTarifArticle WHERE fa.IdFacture = @Id ORDER BY fa.Ligne",
+            For Each article As DataRow In Lire("SELECT fa.*, t.Libelle, t.MontantUnitHT, t.CodeTva, t.TauxTva, t.IdSecteurTva, t.RefTypeSpecial FROM FACTURE_ARTICLE fa JOIN V_TARIF_ARTICLE t ON t.IdTarifArticle = fa.IdTarifArticle WHERE fa.IdFacture = @Id ORDER BY fa.Ligne",
                                                 New SqlParameter("@Id", IdFacture)).Rows
                 Articles.Add(New Article(article, TauxRemiseFacture))
             Next
@@ -256,6 +291,8 @@ Namespace Objets
         Public ReadOnly Property CodePostalCommune As String Implements GallaTor.Domain.Entities.IAdresse.CodePostalCommune
         Public ReadOnly Property TauxRemiseFacture As Decimal
         Public ReadOnly Property SecteurCL As String
+        Public ReadOnly Property AnneeTitre As Integer
+        Public ReadOnly Property DateLimitePaiement As DateOnly
         Public ReadOnly Property Articles As New ArticleCollection
         Public ReadOnly Property Paiements As New PaiementCollection
 
@@ -277,15 +314,64 @@ Namespace Objets
             End Get
         End Property
 
+        Public ReadOnly Property LibelleNumeroOrdre As String
+            Get
+                Return _NumeroOrdre.ToString("000000", Globalization.CultureInfo.InvariantCulture)
+            End Get
+        End Property
+
         Public ReadOnly Property LibelleNumeroOrdreComplet As String
             Get
-                Return $"{CodeOrganisme}/{Annee}/{_NumeroOrdre:000000}"
+                Return $"{CodeOrganisme}/{Annee}/{LibelleNumeroOrdre}"
             End Get
         End Property
 
         Public ReadOnly Property LibelleNumeroTitreComplet As String
             Get
-                Return If(HasTitre, $"{Annee}/T{_NumeroTitre:000000}", String.Empty)
+                Return If(HasTitre, $"{AnneeTitre}/T{_NumeroTitre:000000}", String.Empty)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The campaign of the levy the invoice bills, else the invoice's year.
+        ''' </summary>
+        Public ReadOnly Property Campagne As Annee
+            Get
+                Return If(HasComplementCotisation, ComplementCotisation.TypeCotisation.Campagne, Annee)
+            End Get
+        End Property
+
+        Public ReadOnly Property HasComplementCotisation As Boolean
+            Get
+                Return ComplementCotisation IsNot Nothing
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Whether the invoice carries CVO articles (tariffs of special type CVOV).
+        ''' </summary>
+        Public ReadOnly Property HasCvo As Boolean
+            Get
+                Return Articles.Any(Function(a) a.TarifArticleRefTypeSpecial = "CVOV")
+            End Get
+        End Property
+
+        Public ReadOnly Property CvoTotal As Montant
+            Get
+                Dim total As New Montant
+                For Each article As Article In Articles.Where(Function(a) a.TarifArticleRefTypeSpecial = "CVOV")
+                    total.Add(article.Net)
+                Next
+                Return total
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Whether the CVO debt of the invoice's levy was transferred to the A.T.M.
+        ''' </summary>
+        Public ReadOnly Property HasCvoRetiree As Boolean
+            Get
+                Return ComplementCotisation?.CotisationTransfertAtm IsNot Nothing
             End Get
         End Property
 
@@ -366,6 +452,36 @@ Namespace Objets
         Public ReadOnly Property EditionRecu As EditHistoFact
             Get
                 Return EditHistoFact.Charger(Me, TypeDocEdit.Recu)
+            End Get
+        End Property
+
+        Public ReadOnly Property EditionAppelCotisation As EditHistoFact
+            Get
+                Return EditHistoFact.Charger(Me, TypeDocEdit.AppelCotisation)
+            End Get
+        End Property
+
+        Public ReadOnly Property EditionLettreAnomalie As EditHistoFact
+            Get
+                Return EditHistoFact.Charger(Me, TypeDocEdit.LettreRenvoiCheque)
+            End Get
+        End Property
+
+        Public ReadOnly Property EditionLettreAbandonCvo As EditHistoFact
+            Get
+                Return EditHistoFact.Charger(Me, TypeDocEdit.LettreInfo_AbandonCvo)
+            End Get
+        End Property
+
+        Public ReadOnly Property HasEditionLettreAbandonCvo As Boolean
+            Get
+                Return EditionLettreAbandonCvo IsNot Nothing
+            End Get
+        End Property
+
+        Public ReadOnly Property HasEditionCopieTitre As Boolean
+            Get
+                Return EditHistoFact.Charger(Me, TypeDocEdit.DetailTitre) IsNot Nothing
             End Get
         End Property
 

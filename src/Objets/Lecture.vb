@@ -25,11 +25,11 @@ Namespace Objets
         ''' The tiers of a billing object as recorded today: a herd for a breeder, a plain tiers
         ''' otherwise.
         ''' </summary>
-        Friend Function ChargerTiers(id As IdentifiantTiers) As Tiers
+        Friend Function ChargerTiers(id As IdentifiantTiers, Optional dateRef As DateOnly = Nothing) As Tiers
             If id Is Nothing Then Return Nothing
-            Dim aujourdhui As DateOnly = DateOnly.FromDateTime(Date.Today)
-            If id.TypeTiers = Lordaren.Core.Entities.TypeTiersEnum.Eleveur Then Return Cheptel.Load(New IdentifiantCheptel(id.Numero), aujourdhui)
-            Return Tiers.Load(id, aujourdhui)
+            If dateRef = Nothing Then dateRef = DateOnly.FromDateTime(Date.Today)
+            If id.TypeTiers = Lordaren.Core.Entities.TypeTiersEnum.Eleveur Then Return Cheptel.Load(New IdentifiantCheptel(id.Numero), dateRef)
+            Return Tiers.Load(id, dateRef)
         End Function
 
     End Module

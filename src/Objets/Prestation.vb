@@ -74,13 +74,56 @@ Namespace Objets
     <Serializable>
     Public NotInheritable Class AdhesionPrelAuto
 
+        Private ReadOnly _DateDebut As DateOnly
+        Private ReadOnly _DateFin As DateOnly
+
         Private Sub New(row As DataRow)
+            IdAdhesion = row.GetInteger("IdAdhesion")
+            NumeroTiers = New IdentifiantTiers(row.GetString("Numero"), CType(row.GetInteger("TypeTiers"), Lordaren.Core.Entities.TypeTiersEnum))
+            CodeOrganisme = row.GetString("CodeOrganisme")
             NomBanque = row.GetString("NomBanque")
             RibComplet = row.GetString("Rib")
+            _DateDebut = row.GetDateOnly("DateDebut")
+            _DateFin = row.GetDateOnly("DateFin")
         End Sub
 
+        Public ReadOnly Property IdAdhesion As Integer
+        Public ReadOnly Property NumeroTiers As IdentifiantTiers
+        Public ReadOnly Property CodeOrganisme As String
         Public ReadOnly Property NomBanque As String
         Public ReadOnly Property RibComplet As String
+
+        ''' <summary>
+        ''' The tiers who signed the mandate, as recorded when it started.
+        ''' </summary>
+        Public ReadOnly Property Tiers As Tiers
+            Get
+                Return ChargerTiers(NumeroTiers, _DateDebut)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Whether the mandate is in force today.
+        ''' </summary>
+        Public ReadOnly Property EstActif As Boolean
+            Get
+                Dim aujourdhui As DateOnly = DateOnly.FromDateTime(Date.Today)
+                Return _DateDebut <= aujourdhui AndAlso (_DateFin = Nothing OrElse _DateFin >= aujourdhui)
+            End Get
+        End Property
+
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Dim autre As AdhesionPrelAuto = TryCast(obj, AdhesionPrelAuto)
+            Return autre IsNot Nothing AndAlso autre.IdAdhesion = IdAdhesion
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return IdAdhesion
+        End Function
+
+        Public Overrides Function ToString() As String
+            Return $"adhésion {IdAdhesion}"
+        End Function
 
         Public Shared Function Load(idAdhesion As Integer) As AdhesionPrelAuto
             Dim row As DataRow = LireLigne("SELECT * FROM ADHESION_PREL_AUTO WHERE IdAdhesion = @Id", New SqlParameter("@Id", idAdhesion))

@@ -5,9 +5,17 @@ CREATE TABLE IF NOT EXISTS PRESTATION (
     IdPrestation INTEGER PRIMARY KEY, CodeOrganisme TEXT NOT NULL, CodePrestation TEXT NOT NULL, CodeCategorie TEXT,
     LibellePrestationForPrint TEXT, TypeSpecial TEXT);
 
+-- VAT sectors: the VAT code printed and its rate (a fraction, 0.055 for 5.5 %).
+CREATE TABLE IF NOT EXISTS TVA_SECTEUR (IdSecteurTva INTEGER PRIMARY KEY, CodeTva TEXT NOT NULL, TauxTva NUMERIC NOT NULL);
+
+-- Tariffs; RefTypeSpecial 'CVOV' marks the CVO articles.
 CREATE TABLE IF NOT EXISTS TARIF_ARTICLE (
     IdTarifArticle INTEGER PRIMARY KEY, CodeOrganisme TEXT NOT NULL, CodeGroupe TEXT NOT NULL, CodeReference TEXT NOT NULL,
-    Libelle TEXT, MontantUnitHT NUMERIC NOT NULL, CodeTva TEXT, TauxTva NUMERIC NOT NULL DEFAULT 0, DateDebut TEXT NOT NULL, DateFin TEXT);
+    Libelle TEXT, MontantUnitHT NUMERIC NOT NULL, IdSecteurTva INTEGER REFERENCES TVA_SECTEUR (IdSecteurTva), RefTypeSpecial TEXT,
+    DateDebut TEXT NOT NULL, DateFin TEXT);
+
+CREATE VIEW IF NOT EXISTS V_TARIF_ARTICLE AS
+SELECT t.*, v.CodeTva, COALESCE(v.TauxTva, 0) AS TauxTva FROM TARIF_ARTICLE t LEFT JOIN TVA_SECTEUR v ON v.IdSecteurTva = t.IdSecteurTva;
 
 -- Direct-debit mandates: Numero/TypeTiers is the herd or tiers, NumeroDetenteur the holder who signed.
 CREATE TABLE IF NOT EXISTS ADHESION_PREL_AUTO (
@@ -21,7 +29,7 @@ CREATE TABLE IF NOT EXISTS BON_COMMANDE (IdBonCommande INTEGER PRIMARY KEY, Uniq
 CREATE TABLE IF NOT EXISTS COMMANDE (
     IdCommande INTEGER PRIMARY KEY AUTOINCREMENT, Annee INTEGER, Numero TEXT, TypeTiers INTEGER, IdPrestation INTEGER,
     CodeOrganisme TEXT, TypeFacture TEXT, TypePaiement TEXT, DateValeur TEXT, DateCreation TEXT, MoisCL TEXT, SecteurCL TEXT,
-    IdBonCommande INTEGER REFERENCES BON_COMMANDE (IdBonCommande), MontantHT NUMERIC, MontantTva NUMERIC, MontantTtc NUMERIC);
+    IdBonCommande INTEGER REFERENCES BON_COMMANDE (IdBonCommande), CodeFabricant TEXT, MontantHT NUMERIC, MontantTva NUMERIC, MontantTtc NUMERIC);
 
 CREATE TABLE IF NOT EXISTS CDE_ARTICLE (
     IdCdeArticle INTEGER PRIMARY KEY AUTOINCREMENT, IdCommande INTEGER NOT NULL REFERENCES COMMANDE (IdCommande),
@@ -33,7 +41,7 @@ CREATE TABLE IF NOT EXISTS DEMANDE_FACTURATION (IdDemande INTEGER PRIMARY KEY, N
 CREATE TABLE IF NOT EXISTS FACTURE (
     IdFacture INTEGER PRIMARY KEY, IdCommande INTEGER, IdDemande INTEGER, IdAdhesion INTEGER, Annee INTEGER NOT NULL,
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, IdPrestation INTEGER, CodeOrganisme TEXT, TypeFacture TEXT NOT NULL,
-    NumeroOrdre INTEGER, NumeroTitre INTEGER, DateCreation TEXT, Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT,
+    NumeroOrdre INTEGER, NumeroTitre INTEGER, AnneeTitre INTEGER, DateCreation TEXT, DateLimitePaiement TEXT, Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT,
     TauxRemiseFacture NUMERIC NOT NULL DEFAULT 0, SecteurCL TEXT, MoisCL TEXT);
 
 CREATE TABLE IF NOT EXISTS FACTURE_ARTICLE (
@@ -42,14 +50,22 @@ CREATE TABLE IF NOT EXISTS FACTURE_ARTICLE (
 
 CREATE TABLE IF NOT EXISTS PAIEMENT (IdFacture INTEGER NOT NULL REFERENCES FACTURE (IdFacture), DatePaiement TEXT NOT NULL, TypePaiement TEXT, Montant NUMERIC);
 
--- Annual levies: one COTISATION row per levy invoice.
-CREATE TABLE IF NOT EXISTS TYPE_COTISATION (IdTypeCotisation INTEGER PRIMARY KEY, CodeOrganisme TEXT, Campagne INTEGER NOT NULL);
-CREATE TABLE IF NOT EXISTS COTISATION (IdFacture INTEGER PRIMARY KEY REFERENCES FACTURE (IdFacture), IdTypeCotisation INTEGER REFERENCES TYPE_COTISATION (IdTypeCotisation));
+-- Annual levies: one COTISATION row per levy invoice, with its lines; CodeEspece 'BO' or 'OC'. A levy whose CVO
+-- debt was transferred to the A.T.M names the levy invoice of the transfer.
+CREATE TABLE IF NOT EXISTS TYPE_COTISATION (IdTypeCotisation INTEGER PRIMARY KEY, CodeOrganisme TEXT, Campagne INTEGER NOT NULL, CodeEspece TEXT, CodeSousTypeCotisation TEXT);
+CREATE TABLE IF NOT EXISTS COTISATION (
+    IdFacture INTEGER PRIMARY KEY REFERENCES FACTURE (IdFacture), IdTypeCotisation INTEGER REFERENCES TYPE_COTISATION (IdTypeCotisation),
+    IdFactureTransfertAtm INTEGER REFERENCES COTISATION (IdFacture));
+CREATE TABLE IF NOT EXISTS COTISATION_ARTICLE (
+    IdFacture INTEGER NOT NULL REFERENCES COTISATION (IdFacture), CodeArticle TEXT NOT NULL, IdTarifArticle INTEGER NOT NULL,
+    NombreElement NUMERIC NOT NULL, MontantUnitBrutHT NUMERIC NOT NULL, Observations TEXT, Selectionne INTEGER NOT NULL DEFAULT 1, Facultatif INTEGER NOT NULL DEFAULT 0);
 
 -- Edition history: one entry per billing object and kind of document, one row per edition (rank 0) and reminder.
+-- The edited object is TypeLien ('Facture', 'Commande', 'Adhesion' or 'Tiers') and IdLien (its id, or the tiers number);
+-- Numero and TypeTiers are the tiers of the object.
 CREATE TABLE IF NOT EXISTS EDIT_HISTO (
     IdEditHisto INTEGER PRIMARY KEY AUTOINCREMENT, TypeDocument INTEGER NOT NULL, CodeModele INTEGER, CodeOrganisme TEXT, Annee INTEGER,
-    IdFacture INTEGER);
+    TypeLien TEXT NOT NULL, IdLien TEXT NOT NULL, Numero TEXT, TypeTiers INTEGER);
 CREATE TABLE IF NOT EXISTS EDIT_HISTO_SUIVI (
     IdEditHisto INTEGER NOT NULL REFERENCES EDIT_HISTO (IdEditHisto), Rang INTEGER NOT NULL, DateHeureEdition TEXT NOT NULL, CodeReponse TEXT);
 

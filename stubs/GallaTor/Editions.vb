@@ -82,6 +82,25 @@ Namespace GallaTor.Objets.Editions
         Sub SupprimerElement(entity As T)
     End Interface
 
+    ''' <summary>
+    ''' An edition whose letters get a reply: the reply to the letters of its elements is recorded,
+    ''' and the letters of a department with no reply are searched.
+    ''' </summary>
+    Public Interface ISuiviReponse
+        Sub EnregistreReponse(codeReponse As String)
+        Sub RechercheNonReponse(dept As GallaTor.Objets.References.Departement)
+    End Interface
+
+    ''' <summary>
+    ''' An edition that sends reminders: the letters with no reply sent long enough ago are
+    ''' searched, and history entries are added to or removed from the reminder run.
+    ''' </summary>
+    Public Interface IEditionRelance
+        Sub RechercheRelance(maxRecords As Integer, nbJoursDernierEnvoi As Integer)
+        Sub AjouterElementRelance(edit As BaseEditHisto)
+        Sub SupprimerElementRelance(edit As BaseEditHisto)
+    End Interface
+
     Public Class LoadingDocumentsInteropEventArgs
         Inherits EventArgs
 

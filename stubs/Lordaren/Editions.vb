@@ -80,4 +80,17 @@ Namespace Lordaren.Core.Editions
 
     End Class
 
+    ''' <summary>
+    ''' A Word document of the editions that serve herds of several departments; it fills its
+    ''' template as any other.
+    ''' </summary>
+    Public MustInherit Class BaseMultiDepartementWordDocument(Of T)
+        Inherits LordarenWordDocument(Of T)
+
+        Protected Sub New(services As IServiceProvider, nombreExemplaires As Integer)
+            MyBase.New(services, nombreExemplaires)
+        End Sub
+
+    End Class
+
 End Namespace

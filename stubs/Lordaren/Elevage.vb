@@ -93,10 +93,37 @@ Namespace Lordaren.Elevage.Objets.Arsoe
             Return If(t.Rows.Count = 0, Nothing, New ProductionCheptel(codeEspece, t.Rows(0).GetDateOnly("DateDebut")))
         End Function
 
+        Public Overrides ReadOnly Property TiersActuel As Tiers
+            Get
+                Return Load(NumeroCheptel, DateOnly.FromDateTime(Date.Today))
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The herd's sites of that species active today (table CHEPTEL_ENTITE).
+        ''' </summary>
+        Public Function GetEntitesActives(codeEspece As String) As List(Of EntiteCheptel)
+            Return Lire("SELECT * FROM CHEPTEL_ENTITE WHERE NumeroCheptel = @Numero AND CodeEspece = @Espece AND DateDebut <= @Date AND (DateFin IS NULL OR DateFin >= @Date) ORDER BY DateDebut",
+                        New SqlParameter("@Numero", NumeroCheptel.Numero), New SqlParameter("@Espece", codeEspece), New SqlParameter("@Date", DateOnly.FromDateTime(Date.Today))).
+                Rows.Cast(Of DataRow).Select(Function(r) New EntiteCheptel(r.GetString("PaysEntite"), r.GetString("NumEntite"))).ToList()
+        End Function
+
         Public Overloads Shared Function Load(id As IdentifiantCheptel, dateRef As DateOnly) As Cheptel
             Dim row As DataRow = LireTiers(id, dateRef)
             Return If(row Is Nothing, Nothing, New Cheptel(row))
         End Function
+
+    End Class
+
+    Public NotInheritable Class EntiteCheptel
+
+        Friend Sub New(paysEntite As String, numEntite As String)
+            Me.PaysEntite = paysEntite
+            Me.NumEntite = numEntite
+        End Sub
+
+        Public ReadOnly Property PaysEntite As String
+        Public ReadOnly Property NumEntite As String
 
     End Class
 

@@ -117,15 +117,37 @@ Namespace Lordaren.InterServices.Objets
             End Get
         End Property
 
+        Private Function LireAdresse(typeAdresse As String) As GallaTor.Domain.Entities.IAdresse
+            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
+                "SELECT * FROM ADRESSE WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND TypeAdresse = @TypeAdresse",
+                New SqlParameter("@Numero", NumeroTiers.Numero), New SqlParameter("@TypeTiers", CInt(NumeroTiers.TypeTiers)), New SqlParameter("@TypeAdresse", typeAdresse))
+            Return If(t.Rows.Count = 0, Nothing, New Adresse(t.Rows(0)))
+        End Function
+
         ''' <summary>
         ''' The mailing address recorded for the tiers, or Nothing.
         ''' </summary>
         Public ReadOnly Property AdresseCourrier As GallaTor.Domain.Entities.IAdresse
             Get
-                Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
-                    "SELECT * FROM ADRESSE WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND TypeAdresse = 'COURRIER'",
-                    New SqlParameter("@Numero", NumeroTiers.Numero), New SqlParameter("@TypeTiers", CInt(NumeroTiers.TypeTiers)))
-                Return If(t.Rows.Count = 0, Nothing, New Adresse(t.Rows(0)))
+                Return LireAdresse("COURRIER")
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The billing address recorded for the tiers, or Nothing.
+        ''' </summary>
+        Public ReadOnly Property AdresseFacturation As GallaTor.Domain.Entities.IAdresse
+            Get
+                Return LireAdresse("FACTURATION")
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The same tiers as recorded today (its current holder for a herd).
+        ''' </summary>
+        Public Overridable ReadOnly Property TiersActuel As Tiers
+            Get
+                Return Load(NumeroTiers, DateOnly.FromDateTime(Date.Today))
             End Get
         End Property
 
@@ -134,6 +156,10 @@ Namespace Lordaren.InterServices.Objets
                 "SELECT * FROM TIERS WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND DateDebutActivite <= @Date AND (DateFinActivite IS NULL OR DateFinActivite >= @Date) ORDER BY DateDebutActivite DESC LIMIT 1",
                 New SqlParameter("@Numero", id.Numero), New SqlParameter("@TypeTiers", CInt(id.TypeTiers)), New SqlParameter("@Date", dateRef))
             Return If(t.Rows.Count = 0, Nothing, t.Rows(0))
+        End Function
+
+        Public Overrides Function ToString() As String
+            Return $"tiers {FormattedNumeroTiers}"
         End Function
 
         ''' <summary>

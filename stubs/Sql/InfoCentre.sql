@@ -1,19 +1,23 @@
 -- InfoCentre tables read by the stand-ins of the maker's libraries (stubs/). Dates are 'yyyy-MM-dd'.
 CREATE TABLE IF NOT EXISTS ORGANISME (CodeOrganisme TEXT PRIMARY KEY, Libelle TEXT);
 
--- One row per holder period of a tiers (TypeTiers: 1 Eleveur, 2 Client, 3 PersonnePhysique, 4 TiersPrincipal).
+-- One row per holder period of a tiers (TypeTiers 1: the breeders billed; other values: other kinds of tiers).
 CREATE TABLE IF NOT EXISTS TIERS (
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, NumeroDetenteur TEXT,
     DateDebutActivite TEXT NOT NULL, DateFinActivite TEXT,
     Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT, CodeOctagri TEXT, NombreBovins INTEGER,
     PRIMARY KEY (Numero, TypeTiers, DateDebutActivite));
 
+-- TypeAdresse 'COURRIER' (mail) or 'FACTURATION' (billing).
 CREATE TABLE IF NOT EXISTS ADRESSE (
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, TypeAdresse TEXT NOT NULL,
     Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT);
 
 -- Productions of a herd by species ('B' bovine, 'P' pig, ...).
 CREATE TABLE IF NOT EXISTS CHEPTEL_PRODUCTION (NumeroCheptel TEXT NOT NULL, CodeEspece TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);
+
+-- Sites of a herd by species ('P' pig sites, with their marking indicative PaysEntite NumEntite).
+CREATE TABLE IF NOT EXISTS CHEPTEL_ENTITE (NumeroCheptel TEXT NOT NULL, CodeEspece TEXT NOT NULL, PaysEntite TEXT, NumEntite TEXT, DateDebut TEXT NOT NULL, DateFin TEXT);
 
 -- Services a herd adheres to ('ECB', 'CL', 'CPV').
 CREATE TABLE IF NOT EXISTS ADHESION_SERVICE (NumeroCheptel TEXT NOT NULL, CodeService TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);

@@ -44,6 +44,13 @@ Public MustInherit Class Base
         End Using
     End Function
 
+    ''' <summary>
+    ''' The documents written by a run of the start, in order.
+    ''' </summary>
+    Protected Shared Function Documents(sortie As String) As String()
+        Return sortie.Split(Environment.NewLine).Where(Function(l) l.StartsWith("Document écrit : ")).Select(Function(l) File.ReadAllText(l.Substring(17))).ToArray()
+    End Function
+
     Protected Shared Sub Executer(sql As String)
         Lordaren.Data.NewInterServicesDataWorker.NewInstance().ExecuteNonQuery(CommandType.Text, sql)
     End Sub

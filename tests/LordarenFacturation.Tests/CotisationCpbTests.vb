@@ -16,8 +16,9 @@ Public Class CotisationCpbTests
                       ('67000002', 'ECB', '2000-01-01', NULL), ('67000002', 'CPV', '2015-06-01', NULL),
                       ('67000003', 'ECB', '2000-01-01', NULL), ('67000003', 'CL', '2000-01-01', NULL), ('67000003', 'CPV', '2000-01-01', '2015-02-01'),
                       ('68000004', 'ECB', '2000-01-01', NULL), ('67000005', 'ECB', '2000-01-01', '2014-12-31');
-                  INSERT INTO TARIF_ARTICLE (CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, TauxTva, DateDebut, DateFin) VALUES
-                      ('CRAEL', 'CPB', 'COTIS', 'Cotisation', 20, 0.2, '2009-01-01', '2014-12-31'), ('CRAEL', 'CPB', 'COTIS', 'Cotisation', 25.5, 0.2, '2015-01-01', NULL);")
+                  INSERT INTO TVA_SECTEUR VALUES (2, '2', 0.2);
+                  INSERT INTO TARIF_ARTICLE (CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, IdSecteurTva, DateDebut, DateFin) VALUES
+                      ('CRAEL', 'CPB', 'COTIS', 'Cotisation', 20, 2, '2009-01-01', '2014-12-31'), ('CRAEL', 'CPB', 'COTIS', 'Cotisation', 25.5, 2, '2015-01-01', NULL);")
     End Sub
 
     Private Shared Sub Prestation()

@@ -12,12 +12,6 @@ Public Class EditionTests
         Exemple()
     End Sub
 
-    ''' <summary>
-    ''' The documents written by a run of the start, in order.
-    ''' </summary>
-    Private Function Documents(sortie As String) As String()
-        Return sortie.Split(Environment.NewLine).Where(Function(l) l.StartsWith("Document écrit : ")).Select(Function(l) File.ReadAllText(l.Substring(17))).ToArray()
-    End Function
 
     <Fact>
     Public Sub Editions_ListeLesEditionsAvecLeurModeleEtLeursAnnees()
@@ -28,7 +22,9 @@ Public Class EditionTests
 
     <Fact>
     Public Sub Recu_ImprimeUneFoisPuisSeReimprimeDepuisLHistoriqueALaPremiereDate()
-        Dim doc As String = Documents(Lancer("editer", "RecuBovin", "2015", "Normal", "1").Sortie).Single()
+        Dim premiere = Lancer("editer", "RecuBovin", "2015", "Normal", "1")
+        Dim doc As String = Documents(premiere.Sortie).Single()
+        Dim histo As String = premiere.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
         Assert.Contains("NumRecu : CRAEL/2015/000015", doc)
         Assert.Contains("NomEleveur : EARL DU TILLEUL - M. HOFFMANN" & vbLf & "Adresse : Ferme du Tilleul, Lieu-dit Bruch", doc.Replace(vbCr, ""))
         Assert.Contains($"DtPaiement : {New DateOnly(2015, 3, 5).ToShortDateString()}" & vbLf & "ModePaiement : Chèque", doc.Replace(vbCr, ""))
@@ -36,10 +32,10 @@ Public Class EditionTests
         Assert.Contains("Total TTC | 38.40 €", doc)
 
         Assert.Empty(Documents(Lancer("editer", "RecuBovin", "2015", "Normal", "1").Sortie))
-        Executer("UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2015-03-10 09:00:00'")
-        Dim r = Lancer("reediter", "RecuBovin", "1", "Reedition")
+        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2015-03-10 09:00:00' WHERE IdEditHisto = {histo}")
+        Dim r = Lancer("reediter", "RecuBovin", histo, "Reedition")
         Assert.Contains($"DtEdition : {New Date(2015, 3, 10).ToShortDateString()}", Documents(r.Sortie).Single())
-        Assert.Equal(1, Lire("SELECT * FROM EDIT_HISTO_SUIVI").Rows.Count)
+        Assert.Equal(1, Lire($"SELECT * FROM EDIT_HISTO_SUIVI WHERE IdEditHisto = {histo}").Rows.Count)
     End Sub
 
     <Fact>
@@ -55,7 +51,7 @@ Public Class EditionTests
         Assert.Contains("1 | 37.50 € | 5.50 % | 2.06 €", docs(0))
         Assert.Contains("Remise : Remise 3.00 %", docs(1))
         Assert.Contains("2.50 | Passage du contrôleur | 12.50 € | 12.125 € | 30.31 € | 1", docs(1))
-        Assert.Single(Lire("SELECT * FROM EDIT_HISTO WHERE TypeDocument = 2 AND IdFacture = 3").Rows)
+        Assert.Single(Lire("SELECT * FROM EDIT_HISTO WHERE TypeDocument = 2 AND TypeLien = 'Facture' AND IdLien = '3'").Rows)
     End Sub
 
     <Fact>

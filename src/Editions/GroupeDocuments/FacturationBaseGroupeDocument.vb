@@ -63,4 +63,31 @@ Namespace Editions.GroupeDocuments
 
     End Class
 
+    Public MustInherit Class GrpBaseTiers
+        Inherits FacturationBaseGroupeDocument(Of Lordaren.InterServices.Objets.Tiers)
+
+        Protected Sub New(annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+    End Class
+
+    Public MustInherit Class GrpBaseCommande
+        Inherits FacturationBaseGroupeDocument(Of Commande)
+
+        Protected Sub New(annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+    End Class
+
+    Public MustInherit Class GrpBaseAdhesionPrelAuto
+        Inherits FacturationBaseGroupeDocument(Of AdhesionPrelAuto)
+
+        Protected Sub New(annee As Annee)
+            MyBase.New(annee)
+        End Sub
+
+    End Class
+
 End Namespace

@@ -96,6 +96,47 @@ Namespace Editions.Publipostages
         End Sub
 
         ''' <summary>
+        ''' Records the reply to the last letter sent for each element.
+        ''' </summary>
+        Protected Sub InternalEnregistreReponse(codeReponse As String)
+            For Each entity As T In _Elements
+                EditHistoFact.Charger(entity, TypeDocument)?.EnregistrerReponse(codeReponse)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The elements become the entities of the department whose last letter of this edition got
+        ''' no reply.
+        ''' </summary>
+        Protected Sub InternalFacturationRechercheNonReponse(dept As Departement)
+            Rechercher(EditHistoFact.Rechercher(TypeDocument, CodeModele, dept, Date.MaxValue, 0))
+        End Sub
+
+        ''' <summary>
+        ''' The elements become the entities (at most maxRecords, all for 0) whose last letter of
+        ''' this edition got no reply and was sent at least nbJoursDernierEnvoi days ago.
+        ''' </summary>
+        Protected Sub InternalFacturationRechercheRelance(maxRecords As Integer, nbJoursDernierEnvoi As Integer)
+            Rechercher(EditHistoFact.Rechercher(TypeDocument, CodeModele, Nothing, Date.Now.AddDays(-nbJoursDernierEnvoi), maxRecords))
+        End Sub
+
+        Private Sub Rechercher(historiques As IEnumerable(Of EditHistoFact))
+            _Elements.Clear()
+            _Vues.Clear()
+            For Each histo As EditHistoFact In historiques
+                AjouterElementHistorique(histo)
+            Next
+        End Sub
+
+        Protected Sub InternalAjouterElementRelance(edit As BaseEditHisto)
+            AjouterElementHistorique(edit)
+        End Sub
+
+        Protected Sub InternalSupprimerElementRelance(edit As BaseEditHisto)
+            InternalSupprimerElement(LoadEntity(edit))
+        End Sub
+
+        ''' <summary>
         ''' Runs the edition: a first edition records rank 0, a reminder the next rank, a re-edition
         ''' nothing and shows the rank and date last recorded. Returns the files written.
         ''' </summary>
