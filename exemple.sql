@@ -8,7 +8,8 @@ INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFi
 INSERT INTO ADRESSE (Numero, TypeTiers, TypeAdresse, Destinataire1, AdresseSeule, CodePostal, Commune) VALUES
     ('67000001', 1, 'COURRIER', 'EARL DU TILLEUL - M. HOFFMANN', 'Ferme du Tilleul
 Lieu-dit Bruch', '67210', 'OBERNAI'),
-    ('67000001', 1, 'FACTURATION', 'EARL DU TILLEUL (comptabilité)', 'BP 12', '67211', 'OBERNAI CEDEX');
+    ('67000001', 1, 'FACTURATION', 'EARL DU TILLEUL (comptabilité)', 'BP 12', '67211', 'OBERNAI CEDEX'),
+    ('68000002', 1, 'COURRIER', 'GAEC DES PRES', '1 place de la Mairie', '68780', 'SOPPE');
 INSERT INTO SECTEUR_CL (NumeroSecteur, NomControleur) VALUES ('S12', 'M. DUPONT');
 INSERT INTO CHEPTEL_PRODUCTION (NumeroCheptel, CodeEspece, DateDebut, DateFin) VALUES ('67000001', 'B', '2000-01-01', NULL);
 INSERT INTO ADHESION_SERVICE (NumeroCheptel, CodeService, DateDebut, DateFin) VALUES
@@ -84,3 +85,29 @@ INSERT INTO COMMANDE (IdCommande, Annee, Numero, TypeTiers, IdPrestation, CodeOr
 UPDATE COMMANDE SET CodeFabricant = 'CHEV' WHERE IdCommande = 4;
 INSERT INTO CDE_ARTICLE (IdCommande, IdTarifArticle, NombreElement, RangGroupe, RangArticle) VALUES
     (1, 2, 3, 1, 1), (1, 3, 1, 1, 2), (2, 2, 1, 1, 1), (3, 5, 0, 1, 1), (3, 6, 2, 1, 2), (4, 9, 5, 1, 1), (4, 10, 1, 1, 2), (5, 9, 2, 1, 1);
+-- Annual levies of the breeding service: bovine 2013, sheep and goats 2011, flat-rate bovine 2010.
+INSERT INTO PRESTATION (IdPrestation, CodeOrganisme, CodePrestation, CodeCategorie, LibellePrestationForPrint, TypeSpecial) VALUES
+    (5, 'CRAEL', 'COT_OC', 'IPGOC', 'Cotisation ovine et caprine', 'COOC');
+INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne, CodeEspece, CodeSousTypeCotisation, NombreBovinsArrondi, FranchiseRemboursementN98, TauxMinRemiseNotifElectronique) VALUES
+    (3, 'CRAEL', 2013, 'BO', NULL, 0, 5, 80), (4, 'CRAEL', 2011, 'OC', NULL, 0, 0, 0), (5, 'CRAEL', 2010, 'BO', 'FOIP', 1, 0, 0);
+INSERT INTO FACTURE (IdFacture, IdDemande, IdAdhesion, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, NumeroOrdre, NumeroTitre, DateCreation, DateLimitePaiement,
+                     Destinataire1, AdresseSeule, CodePostal, Commune, TauxRemiseFacture) VALUES
+    (8, NULL, NULL, 2013, '67000001', 1, 4, 'CRAEL', 'F', 30, 0, '2013-02-01', '2013-03-15', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0),
+    (9, NULL, NULL, 2011, '67000001', 1, 5, 'CRAEL', 'F', 31, 0, '2011-02-01', '2011-03-15', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0),
+    (10, NULL, NULL, 2010, '68000002', 1, 4, 'CRAEL', 'F', 32, 0, '2010-02-01', '2010-03-15', 'GAEC DES PRES', '1 place de la Mairie', '68780', 'SOPPE', 0);
+INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations) VALUES
+    (8, 1, 3, 1, 80, NULL), (8, 2, 7, 45.5, 12, NULL), (9, 1, 3, 1, 80, NULL), (10, 1, 3, 1, 80, NULL);
+INSERT INTO COTISATION (IdFacture, IdTypeCotisation, CodeModeSelection, SequenceCodeBarre, NombreBovins, AvecNombreBovins, AvecRemboursementN98, NombreRemboursementN98, NombreTotalN98,
+                        AdherantNotificationElectronique, NombreMouvementElectronique, NombreMouvementPapier, NombreMouvementIgnore, AvecFactBouclesN10, NombreBouclesN10, DateEditionLivreBovin,
+                        AvecForfaitCvoOC, AnneeRecensementOC, NombreDocumentCirculationOC, OvinsLaitReproducteurs, OvinsViandeReproducteurs, OvinsEngraissesAnneePassee,
+                        CaprinsLaitReproducteurs, CaprinsViandeReproducteurs, CaprinsEngraissesAnneePassee, UbeOvinsReproducteurs, UbeOvinsEngraissement, UbeCaprinsReproducteurs,
+                        UbeCaprinsEngraissement, AvecForfaitBovins) VALUES
+    (8, 3, 'LB', '2013000008', 45.5, 1, 1, 2, 10, 1, 30, 10, 1, 1, 3, '2013-01-10', 0, NULL, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0),
+    (9, 4, 'DTOC', '2011000009', 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, NULL, 1, 2010, 3, 40, 20, 35, 12, 0, 5, 9, 1.75, 1.8, 0.25, 0),
+    (10, 5, 'LB', '2010000010', 80, 1, 0, 0, 0, 0, 0, 0, 0, 0, 0, NULL, 0, NULL, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 1);
+INSERT INTO CALCUL_UBE (NumeroCheptel, Annee, NombreJoursVache, NombreJoursGenisse, NombreJoursMale, UbeVache, UbeAutresBovins) VALUES ('67000001', 2012, 14610, 5479, 1826, 40, 9.5);
+INSERT INTO HISTO_ARSOE_EDIT (NumeroCheptel, TypeEdition, Annee, DateEdition, NombrePages, Complet) VALUES ('67000001', 'LIVRE_BOVIN', 2012, '2013-01-10', 12, 1);
+INSERT INTO CHEPTEL_INDICATIF (NumeroCheptel, CodeEspece, NumIndicatif, DateDebut) VALUES ('67000001', 'OC', '067123', '2005-01-01');
+INSERT INTO BOUCLE_ELEC (NumeroCheptel, NumeroBoucle, TypeBoucle, DateCommande) VALUES
+    ('67000001', 'FR6700001234', 'N10', '2012-03-01'), ('67000001', 'FR6700001235', 'N10', '2012-03-01'), ('67000001', 'FR6700001236', 'R2ELEC', '2012-09-12');
+INSERT INTO DELAI_PAIEMENT_RAPPEL (Rang, NombreJours) VALUES (1, 15), (2, 8);

@@ -26,6 +26,7 @@ Public Module Program
         "  reponse EDITION ID_HISTORIQUE CODE" & vbLf &
         "  non-reponses EDITION ANNEE [--departement N]" & vbLf &
         "  relancer EDITION ANNEE JOURS [--max N]" & vbLf &
+        "  masse EDITION ANNEE TYPE_COTISATION MODE [--departement N] [--max N] [--editees] [--hcp] [--cpl] [--cpv] [--cplv]" & vbLf &
         "  bon-commande ID_COMMANDE"
 
     Public Function Main(args() As String) As Integer
@@ -77,6 +78,14 @@ Public Module Program
             Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
             CType(pub, IEditionRelance).RechercheRelance(Maximum(options), Integer.Parse(valeurs(2), CultureInfo.InvariantCulture))
             Imprimer(pub, pub.Editer(ModeEditionDocument.Rappel))
+        ElseIf commande = "masse" AndAlso valeurs.Count = 4 Then
+            Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+            Dim typeCotis As TypeCotisation = TypeCotisation.Load(Integer.Parse(valeurs(2), CultureInfo.InvariantCulture))
+            If typeCotis Is Nothing Then Throw New ArgumentException($"Type de cotisation inconnu : {valeurs(2)}")
+            CType(pub, IEditionMasseCotisationElevage).RechercheEditMasse(Maximum(options), typeCotis, Departement(options),
+                If(options.ContainsKey("editees"), UIWorkers.ModeRechercheMasse.Editees, UIWorkers.ModeRechercheMasse.NonEditees),
+                options.ContainsKey("hcp"), options.ContainsKey("cpl"), options.ContainsKey("cpv"), options.ContainsKey("cplv"))
+            Imprimer(pub, pub.Editer(Mode(valeurs(3))))
         ElseIf commande = "bon-commande" AndAlso valeurs.Count = 1 Then
             BonCommande(Integer.Parse(valeurs(0), CultureInfo.InvariantCulture))
         Else

@@ -16,6 +16,9 @@ Namespace Editions
         AvisPrelevement = 2
         Rappels = 2
         AppelCotisation = 3
+        CotisationElevage = 3
+        AppelCotisationAnnuelle = 3
+        CotisationVegetaux = 3
         LettreRenvoiCheque = 4
         DetailTitre = 5
         LettreInfo_AbandonCvo = 6
@@ -149,16 +152,16 @@ Namespace Editions
         End Function
 
         ''' <summary>
-        ''' The histories of an edition whose last sending got no reply, was sent before the limit,
-        ''' and belongs to a tiers of the department (67 or 68, any other value for all); the
-        ''' first ones only when a maximum is given.
+        ''' The histories of an edition of the year whose last sending got no reply, was sent before
+        ''' the limit, and belongs to a tiers of the department (67 or 68, any other value for all);
+        ''' the first ones only when a maximum is given.
         ''' </summary>
-        Public Shared Function Rechercher(typeDocument As TypeDocEdit, codeModele As Integer, dep As Departement, limite As Date, maxRecords As Integer) As List(Of EditHistoFact)
+        Public Shared Function Rechercher(typeDocument As TypeDocEdit, codeModele As Integer, annee As Annee, dep As Departement, limite As Date, maxRecords As Integer) As List(Of EditHistoFact)
             Return Construire(Lire("SELECT h.* FROM EDIT_HISTO h JOIN EDIT_HISTO_SUIVI s ON s.IdEditHisto = h.IdEditHisto" &
                 " AND s.Rang = (SELECT MAX(Rang) FROM EDIT_HISTO_SUIVI WHERE IdEditHisto = h.IdEditHisto)" &
-                " WHERE h.TypeDocument = @TypeDocument AND h.CodeModele = @CodeModele AND s.CodeReponse IS NULL AND h.Numero LIKE @Departement AND s.DateHeureEdition <= @Limite" &
+                " WHERE h.TypeDocument = @TypeDocument AND h.CodeModele = @CodeModele AND h.Annee = @Annee AND s.CodeReponse IS NULL AND h.Numero LIKE @Departement AND s.DateHeureEdition <= @Limite" &
                 " ORDER BY h.IdEditHisto LIMIT CASE WHEN @Max > 0 THEN @Max ELSE -1 END",
-                New SqlParameter("@TypeDocument", CInt(typeDocument)), New SqlParameter("@CodeModele", codeModele),
+                New SqlParameter("@TypeDocument", CInt(typeDocument)), New SqlParameter("@CodeModele", codeModele), New SqlParameter("@Annee", annee.Valeur),
                 New SqlParameter("@Departement", If(dep = Departement.Departement67 OrElse dep = Departement.Departement68, CInt(dep) & "%", "%")),
                 New SqlParameter("@Limite", limite), New SqlParameter("@Max", maxRecords)))
         End Function

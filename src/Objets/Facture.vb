@@ -432,6 +432,15 @@ Namespace Objets
             End Get
         End Property
 
+        ''' <summary>
+        ''' What is left to pay once the payments are deducted.
+        ''' </summary>
+        Public ReadOnly Property RestePayer As Decimal
+            Get
+                Return Net.Ttc - Paiements.Sum(Function(p) p.Montant)
+            End Get
+        End Property
+
         Public ReadOnly Property GroupesTva As GroupeTvaDictionary
             Get
                 Return _GroupesTva

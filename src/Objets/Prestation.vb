@@ -150,4 +150,23 @@ Namespace Objets
 
     End Class
 
+    <Serializable>
+    Public NotInheritable Class AdhesionPrelAutoCollection
+        Inherits List(Of AdhesionPrelAuto)
+
+        ''' <summary>
+        ''' Every mandate of the tiers, of any organisation, active or not.
+        ''' </summary>
+        Public Shared Function Load(t As Tiers) As AdhesionPrelAutoCollection
+            ArgumentNullException.ThrowIfNull(t)
+            Dim c As New AdhesionPrelAutoCollection
+            For Each row As DataRow In Lire("SELECT IdAdhesion FROM ADHESION_PREL_AUTO WHERE Numero = @Numero AND TypeTiers = @TypeTiers ORDER BY IdAdhesion",
+                                            New SqlParameter("@Numero", t.NumeroTiers.Numero), New SqlParameter("@TypeTiers", CInt(t.NumeroTiers.TypeTiers))).Rows
+                c.Add(AdhesionPrelAuto.Load(row.GetInteger("IdAdhesion")))
+            Next
+            Return c
+        End Function
+
+    End Class
+
 End Namespace

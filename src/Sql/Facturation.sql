@@ -52,10 +52,26 @@ CREATE TABLE IF NOT EXISTS PAIEMENT (IdFacture INTEGER NOT NULL REFERENCES FACTU
 
 -- Annual levies: one COTISATION row per levy invoice, with its lines; CodeEspece 'BO' or 'OC'. A levy whose CVO
 -- debt was transferred to the A.T.M names the levy invoice of the transfer.
-CREATE TABLE IF NOT EXISTS TYPE_COTISATION (IdTypeCotisation INTEGER PRIMARY KEY, CodeOrganisme TEXT, Campagne INTEGER NOT NULL, CodeEspece TEXT, CodeSousTypeCotisation TEXT);
+CREATE TABLE IF NOT EXISTS TYPE_COTISATION (
+    IdTypeCotisation INTEGER PRIMARY KEY, CodeOrganisme TEXT, Campagne INTEGER NOT NULL, CodeEspece TEXT, CodeSousTypeCotisation TEXT,
+    AvecArticleFacultatif INTEGER NOT NULL DEFAULT 0, NombreBovinsArrondi INTEGER NOT NULL DEFAULT 0, FranchiseRemboursementN98 INTEGER NOT NULL DEFAULT 0,
+    TauxMinRemiseNotifElectronique NUMERIC NOT NULL DEFAULT 0);
+-- CodeModeSelection: 'LB' herd register, 'SQ' movements, 'DTOC' sheep and goat census; SequenceCodeBarre: the barcode data.
 CREATE TABLE IF NOT EXISTS COTISATION (
     IdFacture INTEGER PRIMARY KEY REFERENCES FACTURE (IdFacture), IdTypeCotisation INTEGER REFERENCES TYPE_COTISATION (IdTypeCotisation),
-    IdFactureTransfertAtm INTEGER REFERENCES COTISATION (IdFacture));
+    IdFactureTransfertAtm INTEGER REFERENCES COTISATION (IdFacture), CodeModeSelection TEXT, SequenceCodeBarre TEXT NOT NULL DEFAULT '',
+    NombreBovins NUMERIC NOT NULL DEFAULT 0, AvecNombreBovins INTEGER NOT NULL DEFAULT 0, AvecForfaitBovins INTEGER NOT NULL DEFAULT 0,
+    AvecRemboursementN98 INTEGER NOT NULL DEFAULT 0, NombreRemboursementN98 INTEGER NOT NULL DEFAULT 0, NombreTotalN98 INTEGER NOT NULL DEFAULT 0,
+    AdherantNotificationElectronique INTEGER NOT NULL DEFAULT 0, AvecRemiseNotifElectronique INTEGER NOT NULL DEFAULT 0,
+    NombreMouvementElectronique INTEGER NOT NULL DEFAULT 0, NombreMouvementPapier INTEGER NOT NULL DEFAULT 0, NombreMouvementIgnore INTEGER NOT NULL DEFAULT 0,
+    AvecFactBouclesN10 INTEGER NOT NULL DEFAULT 0, AvecFactBouclesR2Elec INTEGER NOT NULL DEFAULT 0, NombreBouclesN10 INTEGER NOT NULL DEFAULT 0,
+    NombreBouclesR2Elec INTEGER NOT NULL DEFAULT 0, DateEditionLivreBovin TEXT, AvecForfaitCvoOC INTEGER NOT NULL DEFAULT 0, AnneeRecensementOC INTEGER,
+    NombreDocumentCirculationOC INTEGER NOT NULL DEFAULT 0, OvinsLaitReproducteurs INTEGER NOT NULL DEFAULT 0, OvinsViandeReproducteurs INTEGER NOT NULL DEFAULT 0,
+    OvinsEngraissesAnneePassee INTEGER NOT NULL DEFAULT 0, CaprinsLaitReproducteurs INTEGER NOT NULL DEFAULT 0, CaprinsViandeReproducteurs INTEGER NOT NULL DEFAULT 0,
+    CaprinsEngraissesAnneePassee INTEGER NOT NULL DEFAULT 0, UbeOvinsReproducteurs NUMERIC NOT NULL DEFAULT 0, UbeOvinsEngraissement NUMERIC NOT NULL DEFAULT 0,
+    UbeCaprinsReproducteurs NUMERIC NOT NULL DEFAULT 0, UbeCaprinsEngraissement NUMERIC NOT NULL DEFAULT 0);
+-- Days left to pay after a reminder of each rank.
+CREATE TABLE IF NOT EXISTS DELAI_PAIEMENT_RAPPEL (Rang INTEGER PRIMARY KEY, NombreJours INTEGER NOT NULL);
 CREATE TABLE IF NOT EXISTS COTISATION_ARTICLE (
     IdFacture INTEGER NOT NULL REFERENCES COTISATION (IdFacture), CodeArticle TEXT NOT NULL, IdTarifArticle INTEGER NOT NULL,
     NombreElement NUMERIC NOT NULL, MontantUnitBrutHT NUMERIC NOT NULL, Observations TEXT, Selectionne INTEGER NOT NULL DEFAULT 1, Facultatif INTEGER NOT NULL DEFAULT 0);

@@ -49,6 +49,24 @@ Namespace GallaTor.Extensions
 
     End Module
 
+    Public Module DoubleExtensions
+
+        <Extension>
+        Public Function ToNumberString(value As Double, decimals As Integer) As String
+            Return value.ToString("N" & decimals, CultureInfo.CurrentCulture)
+        End Function
+
+    End Module
+
+    Public Module ByteExtensions
+
+        <Extension>
+        Public Function ToNumberString(value As Byte) As String
+            Return value.ToString("N0", CultureInfo.CurrentCulture)
+        End Function
+
+    End Module
+
     Public Module Int32Extensions
 
         <Extension>
@@ -87,7 +105,43 @@ Namespace GallaTor.Extensions
 
 End Namespace
 
+Namespace GallaTor.Common
+
+    ''' <summary>
+    ''' Stand-in for the Windows font list: a font counts as installed when fontconfig lists its
+    ''' family, or when a font file of that name lies in the fonts folder (the setting
+    ''' DossierPolices).
+    ''' </summary>
+    Public NotInheritable Class WindowsFont
+
+        Private Sub New()
+        End Sub
+
+        Public Shared Property DossierPolices As String
+
+        Public Shared Function CheckFont(fontName As String) As Boolean
+            If Not String.IsNullOrEmpty(DossierPolices) AndAlso IO.Directory.Exists(DossierPolices) AndAlso
+               IO.Directory.EnumerateFiles(DossierPolices).Any(Function(f) String.Equals(IO.Path.GetFileNameWithoutExtension(f), fontName, StringComparison.OrdinalIgnoreCase)) Then Return True
+            Try
+                Using p As Process = Process.Start(New ProcessStartInfo("fc-list", ": family") With {.RedirectStandardOutput = True, .UseShellExecute = False})
+                    Dim familles As String = p.StandardOutput.ReadToEnd()
+                    p.WaitForExit()
+                    Return familles.Split({vbLf, ","}, StringSplitOptions.TrimEntries).Any(Function(f) String.Equals(f, fontName, StringComparison.OrdinalIgnoreCase))
+                End Using
+            Catch ex As ComponentModel.Win32Exception
+                Return False
+            End Try
+        End Function
+
+    End Class
+
+End Namespace
+
 Namespace GallaTor.UI.Core
+
+    Public Enum FormIcons
+        Loupe
+    End Enum
 
     Public Enum MessageQuestionType
         Information

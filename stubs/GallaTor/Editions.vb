@@ -6,7 +6,8 @@ Namespace GallaTor.Objets.Editions
     ''' <summary>
     ''' How an edition runs. The files name each mode under several spellings; spellings of the same
     ''' role share one value: first edition, re-edition (reprint or preview, nothing recorded),
-    ''' reminder (next rank recorded), re-edition of a reminder.
+    ''' reminder (next rank recorded), re-edition of a reminder, and the runs in which some
+    ''' documents produce nothing.
     ''' </summary>
     Public Enum ModeEditionDocument
         Normal = 1
@@ -31,7 +32,67 @@ Namespace GallaTor.Objets.Editions
         ConsultationSuivi = 4
         ModificationEditions = 4
         EditionFichier = 4
+        Re_Impression = 4
+        ReImpressionListeNominative = 4
+        DateHeureEditionEnregistree = 5
+        Redition = 5
+        GenerationFactureEmpty = 5
+        Statistique = 5
+        InsertionLigneEnteteTableau = 5
+        Document = 5
+        Editique = 5
+        EditionInitialSauvegardeImpossible = 5
     End Enum
+
+    ''' <summary>
+    ''' Which model of a document to print. The files name each model under several spellings;
+    ''' spellings of the same position share one value (0 for none or the standard model).
+    ''' </summary>
+    Public Enum NumeroModeleDocument
+        Aucun = 0
+        Standard = 0
+        ModeleDeReference = 1
+        Modele_1 = 1
+        _001 = 1
+        DocumentNumero1 = 1
+        NumeroMod1 = 1
+        Une = 1
+        Document1 = 1
+        Modele2 = 1
+        Modele1 = 2
+        Modele_2 = 2
+        _002 = 2
+        DocumentNumero2 = 2
+        NumeroMod2 = 2
+        Deux = 2
+        Document2 = 2
+        Modele3 = 2
+        Document3 = 3
+        Modele4 = 3
+        Document4 = 4
+        Document5 = 5
+    End Enum
+
+    ''' <summary>
+    ''' A group of documents printed together for each entity of an edition.
+    ''' </summary>
+    Public MustInherit Class BaseGroupeDocument(Of T)
+    End Class
+
+    ''' <summary>
+    ''' The groups of documents an edition prints in a mode; handlers add or clear them.
+    ''' </summary>
+    Public Class LoadingGroupeDocumentsEventArgs(Of T)
+        Inherits EventArgs
+
+        Public Sub New(mode As ModeEditionDocument)
+            Me.Mode = mode
+        End Sub
+
+        Public ReadOnly Property Mode As ModeEditionDocument
+        Public ReadOnly Property Groupes As New List(Of BaseGroupeDocument(Of T))
+
+    End Class
 
     ''' <summary>
     ''' One edition (rank 0) or reminder (rank 1 and up) recorded in an edition history.

@@ -151,6 +151,22 @@ Namespace GallaTor.Objets.References
     End Class
 
     ''' <summary>
+    ''' A range of days, both included.
+    ''' </summary>
+    <Serializable>
+    Public NotInheritable Class Periode
+
+        Public Sub New(debut As Date, fin As Date)
+            Me.Debut = debut
+            Me.Fin = fin
+        End Sub
+
+        Public ReadOnly Property Debut As Date
+        Public ReadOnly Property Fin As Date
+
+    End Class
+
+    ''' <summary>
     ''' French department number; the files name each one under several spellings.
     ''' </summary>
     Public Enum Departement

@@ -41,6 +41,13 @@ Namespace Lordaren.Elevage.Objets.Arsoe
             _NumeroDetenteur = numeroDetenteur
         End Sub
 
+        ''' <summary>
+        ''' The herd of a breeder's tiers number.
+        ''' </summary>
+        Public Sub New(id As IdentifiantTiers)
+            Me.New(id.Numero)
+        End Sub
+
         Public Overrides ReadOnly Property NumeroDetenteur As String
             Get
                 Return If(_NumeroDetenteur, Numero)
@@ -78,6 +85,55 @@ Namespace Lordaren.Elevage.Objets.Arsoe
 
         Public ReadOnly Property DateDebutActivite As DateOnly
 
+        Public ReadOnly Property Telephone1Formatted As String
+            Get
+                Return Champ("Telephone1")
+            End Get
+        End Property
+
+        Public ReadOnly Property Telephone2Formatted As String
+            Get
+                Return Champ("Telephone2")
+            End Get
+        End Property
+
+        Public ReadOnly Property FaxFormatted As String
+            Get
+                Return Champ("Fax")
+            End Get
+        End Property
+
+        Public ReadOnly Property Mail As String
+            Get
+                Return Champ("Mail")
+            End Get
+        End Property
+
+        Private Function Champ(colonne As String) As String
+            Return Lire($"SELECT {colonne} FROM TIERS WHERE Numero = @Numero AND TypeTiers = @TypeTiers AND DateDebutActivite = @Debut",
+                        New SqlParameter("@Numero", NumeroCheptel.Numero), New SqlParameter("@TypeTiers", CInt(NumeroCheptel.TypeTiers)), New SqlParameter("@Debut", DateDebutActivite)).Rows(0).GetString(colonne)
+        End Function
+
+        ''' <summary>
+        ''' The herd's active sheep and goat indicative, or Nothing.
+        ''' </summary>
+        Public ReadOnly Property IndicatifOvinCaprinActif As IndicatifCheptel
+            Get
+                Dim t As DataTable = Lire("SELECT NumIndicatif FROM CHEPTEL_INDICATIF WHERE NumeroCheptel = @Numero AND CodeEspece = 'OC' AND DateDebut <= @Date AND (DateFin IS NULL OR DateFin >= @Date)",
+                                          New SqlParameter("@Numero", NumeroCheptel.Numero), New SqlParameter("@Date", DateOnly.FromDateTime(Date.Today)))
+                Return If(t.Rows.Count = 0, Nothing, New IndicatifCheptel(t.Rows(0).GetString("NumIndicatif")))
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The documents the herd register service printed for the herd.
+        ''' </summary>
+        Public ReadOnly Property EditionsArsoe As HistoArsoeEditCollection
+            Get
+                Return New HistoArsoeEditCollection(NumeroCheptel)
+            End Get
+        End Property
+
         Public ReadOnly Property UniteLaitiereActive As UniteLaitiere
             Get
                 Return UniteLaitiere.Load(NumeroCheptel)
@@ -111,6 +167,51 @@ Namespace Lordaren.Elevage.Objets.Arsoe
         Public Overloads Shared Function Load(id As IdentifiantCheptel, dateRef As DateOnly) As Cheptel
             Dim row As DataRow = LireTiers(id, dateRef)
             Return If(row Is Nothing, Nothing, New Cheptel(row))
+        End Function
+
+    End Class
+
+    Public NotInheritable Class IndicatifCheptel
+
+        Friend Sub New(numIndicatif As String)
+            Me.NumIndicatif = numIndicatif
+        End Sub
+
+        Public ReadOnly Property NumIndicatif As String
+
+    End Class
+
+    ''' <summary>
+    ''' A document printed for a herd (table HISTO_ARSOE_EDIT).
+    ''' </summary>
+    Public NotInheritable Class HistoArsoeEdit
+
+        Friend Sub New(row As DataRow)
+            NombrePages = row.GetInteger("NombrePages")
+            DateEdition = row.GetDateOnly("DateEdition")
+        End Sub
+
+        Public ReadOnly Property NombrePages As Integer
+        Public ReadOnly Property DateEdition As DateOnly
+
+    End Class
+
+    Public NotInheritable Class HistoArsoeEditCollection
+
+        Private ReadOnly _NumeroCheptel As IdentifiantCheptel
+
+        Friend Sub New(numeroCheptel As IdentifiantCheptel)
+            _NumeroCheptel = numeroCheptel
+        End Sub
+
+        ''' <summary>
+        ''' The last herd register ("LIVRE_BOVIN") printed for the year, or Nothing; with
+        ''' complet, only a complete register counts.
+        ''' </summary>
+        Public Function GetLastEditionLivreBovin(an As Annee, complet As Boolean) As HistoArsoeEdit
+            Dim t As DataTable = Lire("SELECT * FROM HISTO_ARSOE_EDIT WHERE NumeroCheptel = @Numero AND TypeEdition = 'LIVRE_BOVIN' AND Annee = @Annee AND (@Complet = 0 OR Complet = 1) ORDER BY DateEdition DESC LIMIT 1",
+                                      New SqlParameter("@Numero", _NumeroCheptel.Numero), New SqlParameter("@Annee", an.Valeur), New SqlParameter("@Complet", complet))
+            Return If(t.Rows.Count = 0, Nothing, New HistoArsoeEdit(t.Rows(0)))
         End Function
 
     End Class
@@ -403,6 +504,37 @@ Namespace Lordaren.Elevage.Objets.Arsoe.DictionarySpecialized
         Public Sub New(an As Annee)
             TypeProtocolePeseeCLDictionary.Remplir(Me, "TYPE_CONSEIL_CL", "CONSEIL", an)
         End Sub
+
+    End Class
+
+End Namespace
+
+Namespace Lordaren.Elevage.Objets.Statistiques
+
+    ''' <summary>
+    ''' The livestock units of a herd's bovines over a year (table CALCUL_UBE): days of presence of
+    ''' cows, heifers and males, and their livestock units.
+    ''' </summary>
+    Public NotInheritable Class CalculUbe
+
+        Private Sub New(row As DataRow)
+            NombreJoursVache = row.GetInteger("NombreJoursVache")
+            NombreJoursGenisse = row.GetInteger("NombreJoursGenisse")
+            NombreJoursMale = row.GetInteger("NombreJoursMale")
+            UbeVache = row.GetDecimal("UbeVache")
+            UbeAutresBovins = row.GetDecimal("UbeAutresBovins")
+        End Sub
+
+        Public ReadOnly Property NombreJoursVache As Integer
+        Public ReadOnly Property NombreJoursGenisse As Integer
+        Public ReadOnly Property NombreJoursMale As Integer
+        Public ReadOnly Property UbeVache As Decimal
+        Public ReadOnly Property UbeAutresBovins As Decimal
+
+        Public Shared Function Load(id As Arsoe.IdentifiantCheptel, an As Annee) As CalculUbe
+            Dim t As DataTable = Arsoe.Lire("SELECT * FROM CALCUL_UBE WHERE NumeroCheptel = @Numero AND Annee = @Annee", New SqlParameter("@Numero", id.Numero), New SqlParameter("@Annee", an.Valeur))
+            Return If(t.Rows.Count = 0, Nothing, New CalculUbe(t.Rows(0)))
+        End Function
 
     End Class
 

@@ -51,6 +51,13 @@ Namespace Lordaren.InterServices.Objets
             End Get
         End Property
 
+        ''' <summary>
+        ''' The department of the tiers: the first two digits of its number.
+        ''' </summary>
+        Public Function ToDepartement() As GallaTor.Objets.References.Departement
+            Return CType(Integer.Parse(Numero.Substring(0, 2), Globalization.CultureInfo.InvariantCulture), GallaTor.Objets.References.Departement)
+        End Function
+
         Public Overloads Function Equals(other As IdentifiantTiers) As Boolean Implements IEquatable(Of IdentifiantTiers).Equals
             Return other IsNot Nothing AndAlso other.Numero = Numero AndAlso other.TypeTiers = TypeTiers
         End Function

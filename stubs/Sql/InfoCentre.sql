@@ -6,6 +6,7 @@ CREATE TABLE IF NOT EXISTS TIERS (
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, NumeroDetenteur TEXT,
     DateDebutActivite TEXT NOT NULL, DateFinActivite TEXT,
     Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT, CodeOctagri TEXT, NombreBovins INTEGER,
+    Telephone1 TEXT, Telephone2 TEXT, Fax TEXT, Mail TEXT,
     PRIMARY KEY (Numero, TypeTiers, DateDebutActivite));
 
 -- TypeAdresse 'COURRIER' (mail) or 'FACTURATION' (billing).
@@ -18,6 +19,17 @@ CREATE TABLE IF NOT EXISTS CHEPTEL_PRODUCTION (NumeroCheptel TEXT NOT NULL, Code
 
 -- Sites of a herd by species ('P' pig sites, with their marking indicative PaysEntite NumEntite).
 CREATE TABLE IF NOT EXISTS CHEPTEL_ENTITE (NumeroCheptel TEXT NOT NULL, CodeEspece TEXT NOT NULL, PaysEntite TEXT, NumEntite TEXT, DateDebut TEXT NOT NULL, DateFin TEXT);
+
+-- Indicatives of a herd by species ('OC' sheep and goats).
+CREATE TABLE IF NOT EXISTS CHEPTEL_INDICATIF (NumeroCheptel TEXT NOT NULL, CodeEspece TEXT NOT NULL, NumIndicatif TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);
+
+-- Documents of the herd register service ('LIVRE_BOVIN': the bovine register of a year).
+CREATE TABLE IF NOT EXISTS HISTO_ARSOE_EDIT (NumeroCheptel TEXT NOT NULL, TypeEdition TEXT NOT NULL, Annee INTEGER, DateEdition TEXT, NombrePages INTEGER, Complet INTEGER NOT NULL DEFAULT 1);
+
+-- Livestock units of a herd's bovines over a year.
+CREATE TABLE IF NOT EXISTS CALCUL_UBE (
+    NumeroCheptel TEXT NOT NULL, Annee INTEGER NOT NULL, NombreJoursVache INTEGER, NombreJoursGenisse INTEGER, NombreJoursMale INTEGER,
+    UbeVache NUMERIC, UbeAutresBovins NUMERIC);
 
 -- Services a herd adheres to ('ECB', 'CL', 'CPV').
 CREATE TABLE IF NOT EXISTS ADHESION_SERVICE (NumeroCheptel TEXT NOT NULL, CodeService TEXT NOT NULL, DateDebut TEXT NOT NULL, DateFin TEXT);
@@ -45,6 +57,9 @@ SELECT c.*, COALESCE(p.Code, 0) AS TypeProtocole, p.Libelle AS LibelleTypeProtoc
 FROM CONTRAT_PESEE_CL c
 LEFT JOIN TYPE_PROTOCOLE_PESEE_CL p ON p.ResponsableMesure = c.ResponsableMesure AND p.CodeNombreTraiteObserve = c.CodeNombreTraiteObserve
     AND p.FrequencePassage = c.FrequencePassage AND p.PresenceRobot = c.PresenceRobot;
+
+-- Electronic tags ordered for a herd (TypeBoucle 'N10' or 'R2ELEC').
+CREATE TABLE IF NOT EXISTS BOUCLE_ELEC (NumeroCheptel TEXT NOT NULL, NumeroBoucle TEXT NOT NULL, TypeBoucle TEXT, DateCommande TEXT NOT NULL);
 
 CREATE TABLE IF NOT EXISTS SECTEUR_CL (NumeroSecteur TEXT PRIMARY KEY, NomControleur TEXT);
 

@@ -9,6 +9,7 @@ Namespace Editions.GroupeDocuments
     ''' added, with the metadata of the edition it stands for.
     ''' </summary>
     Public MustInherit Class FacturationBaseGroupeDocument(Of T As Class)
+        Inherits GallaTor.Objets.Editions.BaseGroupeDocument(Of T)
 
         Private ReadOnly _Documents As New List(Of LordarenWordDocument(Of T))
 

@@ -50,6 +50,12 @@ Namespace Editions.Publipostages
         ''' </summary>
         Protected MustOverride Function GroupesDocuments(mode As ModeEditionDocument) As IEnumerable(Of FacturationBaseGroupeDocument(Of T))
 
+        ''' <summary>
+        ''' Called before the documents are printed; editions warn about the printer they need.
+        ''' </summary>
+        Protected Overridable Sub PromptUserBeforePrinterChoice(mode As ModeEditionDocument)
+        End Sub
+
         Public ReadOnly Property Elements As IReadOnlyList(Of T)
             Get
                 Return _Elements
@@ -105,27 +111,35 @@ Namespace Editions.Publipostages
         End Sub
 
         ''' <summary>
-        ''' The elements become the entities of the department whose last letter of this edition got
-        ''' no reply.
+        ''' The elements become the entities of the department whose last letter of this edition and
+        ''' year got no reply.
         ''' </summary>
         Protected Sub InternalFacturationRechercheNonReponse(dept As Departement)
-            Rechercher(EditHistoFact.Rechercher(TypeDocument, CodeModele, dept, Date.MaxValue, 0))
+            Rechercher(EditHistoFact.Rechercher(TypeDocument, CodeModele, Annee, dept, Date.MaxValue, 0))
         End Sub
 
         ''' <summary>
         ''' The elements become the entities (at most maxRecords, all for 0) whose last letter of
-        ''' this edition got no reply and was sent at least nbJoursDernierEnvoi days ago.
+        ''' this edition and year got no reply and was sent at least nbJoursDernierEnvoi days ago.
         ''' </summary>
         Protected Sub InternalFacturationRechercheRelance(maxRecords As Integer, nbJoursDernierEnvoi As Integer)
-            Rechercher(EditHistoFact.Rechercher(TypeDocument, CodeModele, Nothing, Date.Now.AddDays(-nbJoursDernierEnvoi), maxRecords))
+            Rechercher(EditHistoFact.Rechercher(TypeDocument, CodeModele, Annee, Nothing, Date.Now.AddDays(-nbJoursDernierEnvoi), maxRecords))
         End Sub
 
         Private Sub Rechercher(historiques As IEnumerable(Of EditHistoFact))
-            _Elements.Clear()
-            _Vues.Clear()
+            InternalRemplacerElements(Enumerable.Empty(Of T)())
             For Each histo As EditHistoFact In historiques
                 AjouterElementHistorique(histo)
             Next
+        End Sub
+
+        ''' <summary>
+        ''' The elements become these entities, without the validity check.
+        ''' </summary>
+        Protected Sub InternalRemplacerElements(entities As IEnumerable(Of T))
+            _Elements.Clear()
+            _Vues.Clear()
+            _Elements.AddRange(entities.Distinct())
         End Sub
 
         Protected Sub InternalAjouterElementRelance(edit As BaseEditHisto)
@@ -137,11 +151,11 @@ Namespace Editions.Publipostages
         End Sub
 
         ''' <summary>
-        ''' Runs the edition: a first edition records rank 0, a reminder the next rank, a re-edition
-        ''' nothing and shows the rank and date last recorded. Returns the files written.
+        ''' Runs the edition: a first edition records rank 0, a reminder the next rank; any other mode
+        ''' records nothing and shows the rank and date last recorded. Returns the files written.
         ''' </summary>
         Public Function Editer(mode As ModeEditionDocument) As IReadOnlyList(Of String)
-            Dim reedition As Boolean = (mode = ModeEditionDocument.Reedition OrElse mode = ModeEditionDocument.RéeditionRappel)
+            Dim reedition As Boolean = (mode <> ModeEditionDocument.Normal AndAlso mode <> ModeEditionDocument.Rappel)
             Dim vues As New Dictionary(Of T, EditHistoView)
             Dim aEnregistrer As New List(Of T)
             For Each entity As T In _Elements
@@ -159,8 +173,10 @@ Namespace Editions.Publipostages
                 End If
             Next
 
+            Dim groupes As List(Of FacturationBaseGroupeDocument(Of T)) = GroupesDocuments(mode).ToList()
+            If _Elements.Count > 0 AndAlso groupes.Count > 0 Then PromptUserBeforePrinterChoice(mode)
             Dim textes As New Dictionary(Of T, Text.StringBuilder)
-            For Each groupe As FacturationBaseGroupeDocument(Of T) In GroupesDocuments(mode)
+            For Each groupe As FacturationBaseGroupeDocument(Of T) In groupes
                 For Each document In groupe.Documents
                     Using document
                         For Each entity As T In _Elements
@@ -196,6 +212,57 @@ Namespace Editions.Publipostages
             Next
             Return fichiers
         End Function
+
+    End Class
+
+    ''' <summary>
+    ''' An edition whose groups of documents depend on the mode it runs in; its elements also come
+    ''' from a mass search.
+    ''' </summary>
+    Public MustInherit Class ElevageFacturationBasePublipostage(Of T As Class)
+        Inherits FacturationBasePublipostage(Of T)
+
+        Protected Sub New(services As IServiceProvider, annee As Annee)
+            MyBase.New(services, annee)
+        End Sub
+
+        ''' <summary>
+        ''' Handlers add the groups to print in the mode, after those added before them.
+        ''' </summary>
+        Protected Overridable Sub OnLoadingGroupeDocuments(e As LoadingGroupeDocumentsEventArgs(Of T))
+        End Sub
+
+        Protected NotOverridable Overrides Function GroupesDocuments(mode As ModeEditionDocument) As IEnumerable(Of FacturationBaseGroupeDocument(Of T))
+            Dim e As New LoadingGroupeDocumentsEventArgs(Of T)(mode)
+            OnLoadingGroupeDocuments(e)
+            Return e.Groupes.Cast(Of FacturationBaseGroupeDocument(Of T))()
+        End Function
+
+        ''' <summary>
+        ''' The elements become the result of a mass search.
+        ''' </summary>
+        Protected Sub InternalRechercheMasseResult(result As IEnumerable(Of T))
+            InternalRemplacerElements(If(result, Enumerable.Empty(Of T)()))
+        End Sub
+
+        ''' <summary>
+        ''' The console has no cursor to change.
+        ''' </summary>
+        Protected Sub ParentCursorSetHourglass()
+        End Sub
+
+        Protected Sub ParentCursorSetDefaut()
+        End Sub
+
+        ''' <summary>
+        ''' Shows the status of a long task on the console (standard error).
+        ''' </summary>
+        Protected Sub ParentStatusSetInfo(icon As GallaTor.UI.Core.FormIcons, message As String)
+            Console.Error.WriteLine(message)
+        End Sub
+
+        Protected Sub ParentResetAllStatusInfo()
+        End Sub
 
     End Class
 
