@@ -15,6 +15,7 @@ Public MustInherit Class Base
     Protected Sub New()
         Environment.SetEnvironmentVariable("LORDAREN_BASE", _Fichier)
         Environment.SetEnvironmentVariable("LORDAREN_SORTIE", Sortie)
+        Environment.SetEnvironmentVariable("LORDAREN_POLICES", Nothing)
         Assert.Equal(0, Lancer("creer-base").Code)
     End Sub
 
@@ -30,16 +31,21 @@ Public MustInherit Class Base
     End Sub
 
     ''' <summary>
-    ''' Runs the start with these arguments; returns its exit code and what it printed.
+    ''' Runs the start with these arguments; returns its exit code and what it printed on the
+    ''' standard output and error.
     ''' </summary>
-    Protected Shared Function Lancer(ParamArray args() As String) As (Code As Integer, Sortie As String)
+    Protected Shared Function Lancer(ParamArray args() As String) As (Code As Integer, Sortie As String, Erreurs As String)
         Dim ancienne As TextWriter = Console.Out
-        Using sortie As New StringWriter
+        Dim ancienneErreur As TextWriter = Console.Error
+        Using sortie As New StringWriter, erreurs As New StringWriter
             Console.SetOut(sortie)
+            Console.SetError(erreurs)
             Try
-                Return (Program.Main(args), sortie.ToString())
+                Dim code As Integer = Program.Main(args)
+                Return (code, sortie.ToString(), erreurs.ToString())
             Finally
                 Console.SetOut(ancienne)
+                Console.SetError(ancienneErreur)
             End Try
         End Using
     End Function
