@@ -111,3 +111,30 @@ INSERT INTO CHEPTEL_INDICATIF (NumeroCheptel, CodeEspece, NumIndicatif, DateDebu
 INSERT INTO BOUCLE_ELEC (NumeroCheptel, NumeroBoucle, TypeBoucle, DateCommande) VALUES
     ('67000001', 'FR6700001234', 'N10', '2012-03-01'), ('67000001', 'FR6700001235', 'N10', '2012-03-01'), ('67000001', 'FR6700001236', 'R2ELEC', '2012-09-12');
 INSERT INTO DELAI_PAIEMENT_RAPPEL (Rang, NombreJours) VALUES (1, 15), (2, 8);
+-- Levies of the health-defence (GDSAL) and poultry (ALSVO) organisations.
+INSERT INTO OPTIONS_COMPTABILITE (CodeOrganisme, DateDebut, Iban, Bic) VALUES
+    ('GDSAL', '2014-01-01', 'FR76 1000 0000 0000 0000 0000 001', 'EXGDFRPP'), ('ALSVO', '2014-01-01', 'FR76 2000 0000 0000 0000 0000 002', 'EXAVFRPP');
+INSERT INTO PRESTATION (IdPrestation, CodeOrganisme, CodePrestation, CodeCategorie, LibellePrestationForPrint) VALUES
+    (6, 'GDSAL', 'GDS_BOV', 'GDSBO', 'Cotisation GDS bovine'), (7, 'GDSAL', 'GDS_OC', 'GDSOC', 'Cotisation GDS ovine et caprine'),
+    (8, 'ALSVO', 'ATM_VOL', 'ATMVO', 'Cotisation ATM volailles');
+INSERT INTO TARIF_ARTICLE (IdTarifArticle, CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, IdSecteurTva, RefTypeSpecial, DateDebut, DateFin) VALUES
+    (11, 'GDSAL', 'COT', 'GDSBASE', 'Cotisation GDS par bovin', 1.10, 2, NULL, '2014-01-01', NULL),
+    (12, 'GDSAL', 'COT', 'GDSFAC', 'Caisse coup dur (facultative)', 0.30, 2, NULL, '2014-01-01', NULL),
+    (13, 'ALSVO', 'COT', 'ATMVOL', 'Cotisation ATM pour 1000 volailles', 2.50, 1, NULL, '2009-01-01', NULL);
+INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne, CodeEspece, CodeSousTypeCotisation, AvecArticleFacultatif, NombreBovinsArrondi, UtiliserDateMiseFacturation) VALUES
+    (6, 'GDSAL', 2015, 'BO', NULL, 0, 1, 0), (7, 'GDSAL', 2015, 'BO', NULL, 1, 1, 0), (8, 'GDSAL', 2015, 'OC', NULL, 0, 0, 0),
+    (9, 'ALSVO', 2015, 'VO', NULL, 0, 0, 1), (10, 'ALSVO', 2010, 'VO', NULL, 0, 0, 0);
+INSERT INTO FACTURE (IdFacture, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, NumeroOrdre, NumeroTitre, DateCreation, DateLimitePaiement, DateMiseFacturation,
+                     Destinataire1, AdresseSeule, CodePostal, Commune, TauxRemiseFacture) VALUES
+    (11, 2015, '67000001', 1, 6, 'GDSAL', 'F', 40, 0, '2015-02-01', '2015-03-31', NULL, 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0),
+    (12, 2015, '68000002', 1, 6, 'GDSAL', 'F', 41, 0, '2015-02-01', '2015-03-31', NULL, 'GAEC DES PRES', '1 place de la Mairie', '68780', 'SOPPE', 0),
+    (13, 2015, '67000001', 1, 7, 'GDSAL', 'F', 42, 0, '2015-02-01', '2015-03-31', NULL, 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0),
+    (14, 2015, '67000001', 1, 8, 'ALSVO', 'F', 43, 0, '2015-06-01', '2015-07-15', '2015-05-20', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0),
+    (15, 2010, '67000001', 1, 8, 'ALSVO', 'F', 44, 0, '2010-06-01', '2010-07-15', NULL, 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0);
+INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations) VALUES
+    (11, 1, 11, 45, 1.10, NULL), (12, 1, 11, 80, 1.10, NULL), (12, 2, 12, 80, 0.30, NULL), (13, 1, 11, 120, 1.10, NULL),
+    (14, 1, 13, 12.5, 2.50, NULL), (15, 1, 13, 8, 2.50, NULL);
+INSERT INTO COTISATION (IdFacture, IdTypeCotisation, CodeModeSelection, SequenceCodeBarre, NombreBovins, AvecNombreBovins) VALUES
+    (11, 6, 'LB', '5010100011', 45, 1), (12, 7, 'SQ', '5010100012', 80, 1), (13, 8, 'DTOC', '5110100013', 0, 0), (14, 9, 'LB', '3010300014', 0, 0), (15, 10, 'LB', '3010100015', 0, 0);
+INSERT INTO COTISATION_ARTICLE (IdFacture, CodeArticle, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations, Selectionne, Facultatif) VALUES
+    (12, 'BASE', 11, 80, 1.10, NULL, 1, 0), (12, 'COUPDUR', 12, 80, 0.30, NULL, 1, 1);

@@ -19,7 +19,15 @@ Namespace Editions
         CotisationElevage = 3
         AppelCotisationAnnuelle = 3
         CotisationVegetaux = 3
+        Cotisation = 3
+        CotisationOvinCaprin = 3
+        RequeteCotisation = 3
+        CotisationAtmVolailleLabel = 3
+        Facture = 3
+        AppelCotisationAnnuelle_AtmVolaille = 3
+        Rappel = 3
         LettreRenvoiCheque = 4
+        Courrier = 4
         DetailTitre = 5
         LettreInfo_AbandonCvo = 6
         BonCommande = 7

@@ -37,6 +37,7 @@ Namespace Objets
             NombreBovinsArrondi = row.GetBoolean("NombreBovinsArrondi")
             FranchiseRemboursementN98 = row.GetInteger("FranchiseRemboursementN98")
             TauxMinRemiseNotifElectronique = row.GetDecimal("TauxMinRemiseNotifElectronique")
+            UtiliserDateMiseFacturation = row.GetBoolean("UtiliserDateMiseFacturation")
         End Sub
 
         Public ReadOnly Property IdTypeCotisation As Integer
@@ -47,6 +48,11 @@ Namespace Objets
         Public ReadOnly Property AvecArticleFacultatif As Boolean
         Public ReadOnly Property NombreBovinsArrondi As Boolean
         Public ReadOnly Property FranchiseRemboursementN98 As Integer
+
+        ''' <summary>
+        ''' Whether the calls of the levy are dated on the invoices' billing date.
+        ''' </summary>
+        Public ReadOnly Property UtiliserDateMiseFacturation As Boolean
 
         ''' <summary>
         ''' The share of electronic notifications, in percent, from which a discount is granted.
@@ -269,23 +275,53 @@ Namespace Objets
             End Get
         End Property
 
-        Private Function TotalSelectionne() As Montant
-            Dim total As New Montant
-            For Each article As CotisationArticle In ArticlesTous.Values.Where(Function(a) a.Selectionne)
-                total.Add(article.Net)
+        Private Function Total(articles As IEnumerable(Of CotisationArticle)) As Montant
+            Dim somme As New Montant
+            For Each article As CotisationArticle In articles
+                somme.Add(article.Net)
             Next
-            Return total
+            Return somme
         End Function
 
+        ''' <summary>
+        ''' The total of the lines chosen.
+        ''' </summary>
         Public ReadOnly Property TotalHT As Decimal
             Get
-                Return TotalSelectionne().HT
+                Return Total(ArticlesTous.Values.Where(Function(a) a.Selectionne)).HT
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalTva As Decimal
+            Get
+                Return Total(ArticlesTous.Values.Where(Function(a) a.Selectionne)).Tva
             End Get
         End Property
 
         Public ReadOnly Property TotalTtc As Decimal
             Get
-                Return TotalSelectionne().Ttc
+                Return Total(ArticlesTous.Values.Where(Function(a) a.Selectionne)).Ttc
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalTtcSansFacultatif As Decimal
+            Get
+                Return Total(ArticlesTous.Values.Where(Function(a) Not a.Facultatif)).Ttc
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalTtcFacultatifSeul As Decimal
+            Get
+                Return Total(ArticlesTous.Values.Where(Function(a) a.Facultatif)).Ttc
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The accounting entity the levy is paid to: its organisation's.
+        ''' </summary>
+        Public ReadOnly Property Comptabilite As Comptabilite
+            Get
+                Return Comptabilite.GetComptabilite(CodeOrganisme)
             End Get
         End Property
 

@@ -65,6 +65,7 @@ Namespace Objets
             Observations = row.GetString("Observations")
             MontantUnitBrutHT = row.GetDecimal("MontantUnitBrutHT")
             MontantUnitTotalHT = Math.Round(MontantUnitBrutHT * (1D - tauxRemise), 3)
+            CodeTarifArticle = row.GetInteger("IdTarifArticle")
             TarifArticleLibelle = row.GetString("Libelle")
             TarifArticleMontantUnitHT = row.GetDecimal("MontantUnitHT")
             TarifArticleCodeTva = row.GetString("CodeTva")
@@ -74,6 +75,7 @@ Namespace Objets
         End Sub
 
         Public ReadOnly Property NombreElement As Decimal
+        Public ReadOnly Property CodeTarifArticle As Integer
         Public ReadOnly Property Observations As String
         Public ReadOnly Property MontantUnitBrutHT As Decimal
         Public ReadOnly Property MontantUnitTotalHT As Decimal
@@ -83,6 +85,12 @@ Namespace Objets
         Public ReadOnly Property TarifArticleCodeIdSecteurTva As Integer
         Public ReadOnly Property TarifArticleRefTypeSpecial As String
         Public ReadOnly Property TauxTva As Decimal
+
+        Public ReadOnly Property NombreElementAvecDecimales As Boolean
+            Get
+                Return NombreElement <> Math.Truncate(NombreElement)
+            End Get
+        End Property
 
         Public ReadOnly Property Net As Montant
             Get
@@ -116,7 +124,7 @@ Namespace Objets
         Inherits Collection(Of Article)
 
         Public Function NombreElementsContainsDecimales() As Boolean
-            Return Me.Any(Function(a) a.NombreElement <> Math.Truncate(a.NombreElement))
+            Return Me.Any(Function(a) a.NombreElementAvecDecimales)
         End Function
 
     End Class
@@ -246,6 +254,9 @@ Namespace Objets
             _NumeroTitre = row.GetInteger("NumeroTitre")
             AnneeTitre = row.GetInteger("AnneeTitre")
             DateLimitePaiement = row.GetDateOnly("DateLimitePaiement")
+            DateMiseFacturation = row.GetDateOnly("DateMiseFacturation")
+            CodePostal = row.GetString("CodePostal")
+            Commune = row.GetString("Commune")
             _MoisCL = row.GetString("MoisCL")
             Annee = New Annee(row.GetInteger("Annee"))
             NumeroTiers = New IdentifiantTiers(row.GetString("Numero"), CType(row.GetInteger("TypeTiers"), TypeTiersEnum))
@@ -293,6 +304,9 @@ Namespace Objets
         Public ReadOnly Property SecteurCL As String
         Public ReadOnly Property AnneeTitre As Integer
         Public ReadOnly Property DateLimitePaiement As DateOnly
+        Public ReadOnly Property DateMiseFacturation As DateOnly
+        Public ReadOnly Property CodePostal As String
+        Public ReadOnly Property Commune As String
         Public ReadOnly Property Articles As New ArticleCollection
         Public ReadOnly Property Paiements As New PaiementCollection
 

@@ -41,7 +41,7 @@ CREATE TABLE IF NOT EXISTS DEMANDE_FACTURATION (IdDemande INTEGER PRIMARY KEY, N
 CREATE TABLE IF NOT EXISTS FACTURE (
     IdFacture INTEGER PRIMARY KEY, IdCommande INTEGER, IdDemande INTEGER, IdAdhesion INTEGER, Annee INTEGER NOT NULL,
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, IdPrestation INTEGER, CodeOrganisme TEXT, TypeFacture TEXT NOT NULL,
-    NumeroOrdre INTEGER, NumeroTitre INTEGER, AnneeTitre INTEGER, DateCreation TEXT, DateLimitePaiement TEXT, Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT,
+    NumeroOrdre INTEGER, NumeroTitre INTEGER, AnneeTitre INTEGER, DateCreation TEXT, DateLimitePaiement TEXT, DateMiseFacturation TEXT, Destinataire1 TEXT, AdresseSeule TEXT, CodePostal TEXT, Commune TEXT,
     TauxRemiseFacture NUMERIC NOT NULL DEFAULT 0, SecteurCL TEXT, MoisCL TEXT);
 
 CREATE TABLE IF NOT EXISTS FACTURE_ARTICLE (
@@ -55,7 +55,7 @@ CREATE TABLE IF NOT EXISTS PAIEMENT (IdFacture INTEGER NOT NULL REFERENCES FACTU
 CREATE TABLE IF NOT EXISTS TYPE_COTISATION (
     IdTypeCotisation INTEGER PRIMARY KEY, CodeOrganisme TEXT, Campagne INTEGER NOT NULL, CodeEspece TEXT, CodeSousTypeCotisation TEXT,
     AvecArticleFacultatif INTEGER NOT NULL DEFAULT 0, NombreBovinsArrondi INTEGER NOT NULL DEFAULT 0, FranchiseRemboursementN98 INTEGER NOT NULL DEFAULT 0,
-    TauxMinRemiseNotifElectronique NUMERIC NOT NULL DEFAULT 0);
+    TauxMinRemiseNotifElectronique NUMERIC NOT NULL DEFAULT 0, UtiliserDateMiseFacturation INTEGER NOT NULL DEFAULT 0);
 -- CodeModeSelection: 'LB' herd register, 'SQ' movements, 'DTOC' sheep and goat census; SequenceCodeBarre: the barcode data.
 CREATE TABLE IF NOT EXISTS COTISATION (
     IdFacture INTEGER PRIMARY KEY REFERENCES FACTURE (IdFacture), IdTypeCotisation INTEGER REFERENCES TYPE_COTISATION (IdTypeCotisation),

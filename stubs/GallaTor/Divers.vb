@@ -43,8 +43,22 @@ Namespace GallaTor.Extensions
         End Function
 
         <Extension>
+        Public Function ToNumberInvariantString(value As Decimal, decimals As Integer) As String
+            Return value.ToString("F" & decimals, CultureInfo.InvariantCulture)
+        End Function
+
+        <Extension>
         Public Function ToCustomString(value As Decimal, format As String) As String
             Return value.ToString(format, CultureInfo.CurrentCulture)
+        End Function
+
+    End Module
+
+    Public Module DateOnlyExtensions
+
+        <Extension>
+        Public Function ToDateTime(value As DateOnly) As Date
+            Return value.ToDateTime(TimeOnly.MinValue)
         End Function
 
     End Module

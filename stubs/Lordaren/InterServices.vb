@@ -179,4 +179,44 @@ Namespace Lordaren.InterServices.Objets
 
     End Class
 
+    ''' <summary>
+    ''' The accounting entity of an organisation and its bank details over time (table
+    ''' OPTIONS_COMPTABILITE).
+    ''' </summary>
+    Public NotInheritable Class Comptabilite
+
+        Private ReadOnly _CodeOrganisme As String
+
+        Private Sub New(codeOrganisme As String)
+            _CodeOrganisme = codeOrganisme
+        End Sub
+
+        Public Shared Function GetComptabilite(codeOrganisme As String) As Comptabilite
+            Return New Comptabilite(codeOrganisme)
+        End Function
+
+        ''' <summary>
+        ''' The options in force on that day, or Nothing.
+        ''' </summary>
+        Public Function GetOptions(d As Date) As OptionsComptabilite
+            Dim t As DataTable = Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataTable(Nothing, CommandType.Text,
+                "SELECT * FROM OPTIONS_COMPTABILITE WHERE CodeOrganisme = @CodeOrganisme AND DateDebut <= @Date ORDER BY DateDebut DESC LIMIT 1",
+                New SqlParameter("@CodeOrganisme", _CodeOrganisme), New SqlParameter("@Date", DateOnly.FromDateTime(d)))
+            Return If(t.Rows.Count = 0, Nothing, New OptionsComptabilite(t.Rows(0).GetString("Iban"), t.Rows(0).GetString("Bic")))
+        End Function
+
+    End Class
+
+    Public NotInheritable Class OptionsComptabilite
+
+        Friend Sub New(iban As String, bic As String)
+            Me.Iban = iban
+            Me.Bic = bic
+        End Sub
+
+        Public ReadOnly Property Iban As String
+        Public ReadOnly Property Bic As String
+
+    End Class
+
 End Namespace

@@ -1,6 +1,9 @@
 -- InfoCentre tables read by the stand-ins of the maker's libraries (stubs/). Dates are 'yyyy-MM-dd'.
 CREATE TABLE IF NOT EXISTS ORGANISME (CodeOrganisme TEXT PRIMARY KEY, Libelle TEXT);
 
+-- Bank details of an organisation's accounting, from a date.
+CREATE TABLE IF NOT EXISTS OPTIONS_COMPTABILITE (CodeOrganisme TEXT NOT NULL, DateDebut TEXT NOT NULL, Iban TEXT, Bic TEXT);
+
 -- One row per holder period of a tiers (TypeTiers 1: the breeders billed; other values: other kinds of tiers).
 CREATE TABLE IF NOT EXISTS TIERS (
     Numero TEXT NOT NULL, TypeTiers INTEGER NOT NULL, NumeroDetenteur TEXT,

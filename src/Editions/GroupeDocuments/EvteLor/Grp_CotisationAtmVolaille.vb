@@ -20,7 +20,7 @@ Namespace Editions.GroupeDocuments.EvteLor
                 Case Is < 2010
                 ' 2010 to 2014 print only the call itself, with no letter, attestation or copy.
                 Case 2010 , 2011 , 2012 , 2013 , 2014
-                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee)
+                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Standard)
                         Me.AddDocument(c)
                     End Using
                 ' Case Else takes every year after 2014. Later years therefore get the
@@ -30,13 +30,13 @@ Namespace Editions.GroupeDocuments.EvteLor
                     Using c As New Doc_Lettre_AppelCotisationAtmVolaille(services , 1 , annee)
                         Me.AddDocument(c)
                     End Using
-                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee)
+                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Standard)
                         Me.AddDocument(c)
                     End Using
                     Using c As New Doc_Attestation_AtmVolaille(services , 1 , annee)
                         Me.AddDocument(c)
                     End Using
-                    Using c As New Doc_AppelCotisationCotisationAtmVolailleCopie(services , 1 , annee)
+                    Using c As New Doc_AppelCotisationCotisationAtmVolailleCopie(services , 1 , annee , NumeroModeleDocument.Standard)
                         Me.AddDocument(c)
                     End Using
             End Select
