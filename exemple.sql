@@ -120,7 +120,7 @@ INSERT INTO PRESTATION (IdPrestation, CodeOrganisme, CodePrestation, CodeCategor
 INSERT INTO TARIF_ARTICLE (IdTarifArticle, CodeOrganisme, CodeGroupe, CodeReference, Libelle, MontantUnitHT, IdSecteurTva, RefTypeSpecial, DateDebut, DateFin) VALUES
     (11, 'GDSAL', 'COT', 'GDSBASE', 'Cotisation GDS par bovin', 1.10, 2, NULL, '2014-01-01', NULL),
     (12, 'GDSAL', 'COT', 'GDSFAC', 'Caisse coup dur (facultative)', 0.30, 2, NULL, '2014-01-01', NULL),
-    (13, 'ALSVO', 'COT', 'ATMVOL', 'Cotisation ATM pour 1000 volailles', 2.50, 1, NULL, '2009-01-01', NULL);
+    (13, 'ALSVO', 'COT', 'ATMVOL', 'Cotisation ATM pour 1000 volailles', 2.50, 1, 'CDVO', '2009-01-01', NULL);
 INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne, CodeEspece, CodeSousTypeCotisation, AvecArticleFacultatif, NombreBovinsArrondi, UtiliserDateMiseFacturation) VALUES
     (6, 'GDSAL', 2015, 'BO', NULL, 0, 1, 0), (7, 'GDSAL', 2015, 'BO', NULL, 1, 1, 0), (8, 'GDSAL', 2015, 'OC', NULL, 0, 0, 0),
     (9, 'ALSVO', 2015, 'VO', NULL, 0, 0, 1), (10, 'ALSVO', 2010, 'VO', NULL, 0, 0, 0);
