@@ -162,15 +162,20 @@ Public Module Program
     End Sub
 
     ''' <summary>
-    ''' The type of entity of an edition class, or Nothing when the class is not an edition.
+    ''' The type of entity of an edition class (a billing edition or an archived letter), or
+    ''' Nothing when the class is not an edition.
     ''' </summary>
     Private Function TypeEntite(t As Type) As Type
         Dim b As Type = t
         While b IsNot Nothing
-            If b.IsGenericType AndAlso b.GetGenericTypeDefinition() Is GetType(FacturationBasePublipostage(Of )) Then Return b.GetGenericArguments()(0)
+            If b.IsGenericType AndAlso (b.GetGenericTypeDefinition() Is GetType(FacturationBasePublipostage(Of )) OrElse b.GetGenericTypeDefinition() Is GetType(Lordaren.Elevage.Editions.ElevageBaseArchivePublipostage(Of ))) Then Return b.GetGenericArguments()(0)
             b = b.BaseType
         End While
         Return Nothing
+    End Function
+
+    Private Function EstArchive(t As Type) As Boolean
+        Return GetType(Lordaren.Elevage.Editions.ElevageBaseArchivePublipostage(Of )).MakeGenericType(TypeEntite(t)).IsAssignableFrom(t)
     End Function
 
     Private Function Editions() As IEnumerable(Of Type)
@@ -180,7 +185,7 @@ Public Module Program
     Private Function Edition(nom As String, annee As Annee) As Object
         Dim t As Type = Editions().FirstOrDefault(Function(e) e.Name = nom)
         If t Is Nothing Then Throw New ArgumentException($"Édition inconnue : {nom}")
-        Return Activator.CreateInstance(t, New Object() {Nothing, annee})
+        Return Activator.CreateInstance(t, If(EstArchive(t), New Object() {annee}, New Object() {Nothing, annee}))
     End Function
 
     Private Function Mode(nom As String) As ModeEditionDocument
@@ -221,6 +226,7 @@ Public Module Program
             Console.WriteLine($"Document écrit : {f}")
         Next
         For Each e As Object In pub.Elements
+            If EstArchive(pub.GetType()) Then Exit For
             Dim histo As EditHistoFact = EditHistoFact.Charger(e, pub.TypeDocument)
             If histo IsNot Nothing Then Console.WriteLine($"Historique {histo.IdEditHisto} ({e}) : " & String.Join(", ", histo.EditHistoViewCollection.Select(Function(v) $"rang {v.Rang} le {v.DateHeureEdition:g}{If(v.CodeReponse Is Nothing, "", $" réponse {v.CodeReponse}")}")))
         Next
@@ -252,8 +258,13 @@ Public Module Program
         Imprimer(pub, Array.Empty(Of String)())
     End Sub
 
+    ''' <summary>
+    ''' Runs an edition on the entity of a history entry: an archived letter of a herd, or an
+    ''' edition of a billing object.
+    ''' </summary>
     Private Sub Reediter(valeurs As List(Of String))
-        Dim histo As EditHistoFact = EditHistoFact.Load(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture))
+        Dim id As Integer = Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)
+        Dim histo As Object = If(CObj(Lordaren.Elevage.Editions.EditHistoElevage.Load(id)), EditHistoFact.Load(id))
         If histo Is Nothing Then Throw New ArgumentException($"Historique inconnu : {valeurs(1)}")
         Dim pub As Object = Edition(valeurs(0), histo.Annee)
         pub.AjouterElementHistorique(histo)

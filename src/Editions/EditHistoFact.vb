@@ -32,6 +32,13 @@ Namespace Editions
         LettreInfo_AbandonCvo = 6
         BonCommande = 7
         AdhesionPrelAutoChrQuarelia = 8
+        BonCommandeOC = 9
+        CourrierInterne = 10
+        Secretariat = 11
+        Bovins = 12
+        OvinCaprinBonCommandePT = 13
+        PorcinAttributionMarquageAL = 14
+        PorcinBonCommandeEleveur = 15
     End Enum
 
     ''' <summary>
