@@ -71,15 +71,15 @@ Public Module Program
         ElseIf commande = "reponse" AndAlso valeurs.Count = 3 Then
             Reponse(valeurs)
         ElseIf commande = "non-reponses" AndAlso valeurs.Count = 2 Then
-            Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+            Dim pub As Object = Edition(valeurs(0), AnneeDe(valeurs(1)))
             CType(pub, ISuiviReponse).RechercheNonReponse(Departement(options))
             Imprimer(pub, Array.Empty(Of String)())
         ElseIf commande = "relancer" AndAlso valeurs.Count = 3 Then
-            Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+            Dim pub As Object = Edition(valeurs(0), AnneeDe(valeurs(1)))
             CType(pub, IEditionRelance).RechercheRelance(Maximum(options), Integer.Parse(valeurs(2), CultureInfo.InvariantCulture))
             Imprimer(pub, pub.Editer(ModeEditionDocument.Rappel))
         ElseIf commande = "masse" AndAlso valeurs.Count = 4 Then
-            Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+            Dim pub As Object = Edition(valeurs(0), AnneeDe(valeurs(1)))
             Dim typeCotis As TypeCotisation = TypeCotisation.Load(Integer.Parse(valeurs(2), CultureInfo.InvariantCulture))
             If typeCotis Is Nothing Then Throw New ArgumentException($"Type de cotisation inconnu : {valeurs(2)}")
             CType(pub, IEditionMasseCotisationElevage).RechercheEditMasse(Maximum(options), typeCotis, Departement(options),
@@ -103,6 +103,10 @@ Public Module Program
         Return If(options.ContainsKey("max"), Integer.Parse(options("max"), CultureInfo.InvariantCulture), 0)
     End Function
 
+    Private Function AnneeDe(texte As String) As Annee
+        Return New Annee(Integer.Parse(texte, CultureInfo.InvariantCulture))
+    End Function
+
     Private Function Jour(texte As String) As DateOnly
         Return DateOnly.ParseExact(texte, "yyyy-MM-dd", CultureInfo.InvariantCulture)
     End Function
@@ -124,7 +128,7 @@ Public Module Program
             Console.Error.WriteLine($"Prestation inconnue : {valeurs(0)}")
             Return
         End If
-        Dim lignes As ControleLaitierQuareliaCollection = ControleLaitierQuareliaCollection.Load(New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)), prest,
+        Dim lignes As ControleLaitierQuareliaCollection = ControleLaitierQuareliaCollection.Load(AnneeDe(valeurs(1)), prest,
             Departement(options), Maximum(options), valeurs(2), Jour(valeurs(3)), Jour(valeurs(4)))
         If lignes Is Nothing Then Return
         ' Corrections CHEPTEL:Propriete=valeur, set as the list would set them.
@@ -149,7 +153,7 @@ Public Module Program
     End Sub
 
     Private Sub CommandesCpb(valeurs As List(Of String), options As Dictionary(Of String, String))
-        Dim an As New Annee(Integer.Parse(valeurs(0), CultureInfo.InvariantCulture))
+        Dim an As Annee = AnneeDe(valeurs(0))
         Dim extracteur As New CotisationEcbQuareliaExtractor()
         extracteur.Rechercher(an, String.Empty, Departement(options), Maximum(options),
                               options.ContainsKey("hcp"), options.ContainsKey("cpl"), options.ContainsKey("cpv"), options.ContainsKey("cplv"))
@@ -237,7 +241,7 @@ Public Module Program
     ''' AjouterElement (by invoice with --facture when the edition takes them).
     ''' </summary>
     Private Sub Editer(valeurs As List(Of String), parFacture As Boolean)
-        Dim pub As Object = Edition(valeurs(0), New Annee(Integer.Parse(valeurs(1), CultureInfo.InvariantCulture)))
+        Dim pub As Object = Edition(valeurs(0), AnneeDe(valeurs(1)))
         Dim t As Type = If(parFacture, GetType(Facture), TypeEntite(pub.GetType()))
         Dim ajouter As MethodInfo = GetType(IEditionPonctuelle(Of )).MakeGenericType(t).GetMethod("AjouterElement")
         For Each id As String In valeurs.Skip(3)

@@ -177,7 +177,7 @@ Namespace Editions
                 " WHERE h.TypeDocument = @TypeDocument AND h.CodeModele = @CodeModele AND h.Annee = @Annee AND s.CodeReponse IS NULL AND h.Numero LIKE @Departement AND s.DateHeureEdition <= @Limite" &
                 " ORDER BY h.IdEditHisto LIMIT CASE WHEN @Max > 0 THEN @Max ELSE -1 END",
                 New SqlParameter("@TypeDocument", CInt(typeDocument)), New SqlParameter("@CodeModele", codeModele), New SqlParameter("@Annee", annee.Valeur),
-                New SqlParameter("@Departement", If(dep = Departement.Departement67 OrElse dep = Departement.Departement68, CInt(dep) & "%", "%")),
+                New SqlParameter("@Departement", MotifDepartement(dep)),
                 New SqlParameter("@Limite", limite), New SqlParameter("@Max", maxRecords)))
         End Function
 

@@ -407,7 +407,7 @@ Namespace Objets
                 "   OR (cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cpv) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cplv))" &
                 " GROUP BY c.IdFacture ORDER BY f.Numero, c.IdFacture LIMIT CASE WHEN @Max > 0 THEN @Max ELSE -1 END",
                 New SqlParameter("@IdTypeCotisation", typeCotis.IdTypeCotisation), New SqlParameter("@CodeModele", codeModele),
-                New SqlParameter("@Departement", If(dept = Departement.Departement67 OrElse dept = Departement.Departement68, CInt(dept) & "%", "%")),
+                New SqlParameter("@Departement", MotifDepartement(dept)),
                 New SqlParameter("@Editees", mode = UIWorkers.ModeRechercheMasse.Editees),
                 New SqlParameter("@Debut", DateOnly.FromDateTime(typeCotis.Campagne.PremierJour)), New SqlParameter("@Fin", DateOnly.FromDateTime(typeCotis.Campagne.DernierJour)),
                 New SqlParameter("@Hcp", estAdherantHcp), New SqlParameter("@Cpl", estAdherantCpl), New SqlParameter("@Cpv", estAdherantCpv), New SqlParameter("@Cplv", estAdherantCplv),

@@ -93,7 +93,6 @@ Namespace Objets
                                     handler As EventHandler(Of DataProcessingEventArgs)) As CotisationCpbCollection
             ArgumentNullException.ThrowIfNull(an)
             ArgumentNullException.ThrowIfNull(prest)
-            Dim dpt As String = If(dep = Departement.Departement67 OrElse dep = Departement.Departement68, CInt(dep) & "%", "%")
             Dim worker As Lordaren.Core.Data.NewLordarenDataWorker = Lordaren.Data.NewInterServicesDataWorker.NewInstance()
             Dim c As CotisationCpbCollection = NewInstance()
             ConnectDataProcessingEvents(c, worker, handler)
@@ -111,7 +110,7 @@ Namespace Objets
                 "   OR (cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cpv) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cplv))" &
                 " GROUP BY t.Numero ORDER BY t.Numero LIMIT CASE WHEN @MaxElev > 0 THEN @MaxElev ELSE -1 END",
                 New SqlParameter("@Debut", DateOnly.FromDateTime(an.PremierJour)), New SqlParameter("@Fin", DateOnly.FromDateTime(an.DernierJour)),
-                New SqlParameter("@TypeTiers", CInt(Lordaren.Core.Entities.TypeTiersEnum.Eleveur)), New SqlParameter("@Departement", dpt),
+                New SqlParameter("@TypeTiers", CInt(Lordaren.Core.Entities.TypeTiersEnum.Eleveur)), New SqlParameter("@Departement", MotifDepartement(dep)),
                 New SqlParameter("@IdPrestation", prest.IdPrestation), New SqlParameter("@Annee", an.Valeur),
                 New SqlParameter("@Hcp", adhHcp), New SqlParameter("@Cpl", adhCpl), New SqlParameter("@Cpv", adhCpv), New SqlParameter("@Cplv", adhCplv),
                 New SqlParameter("@MaxElev", nbMax))

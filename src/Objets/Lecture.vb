@@ -22,6 +22,13 @@ Namespace Objets
         End Function
 
         ''' <summary>
+        ''' The pattern of the tiers numbers of a department: "67%" or "68%", "%" for any other value.
+        ''' </summary>
+        Friend Function MotifDepartement(dep As GallaTor.Objets.References.Departement) As String
+            Return If(dep = GallaTor.Objets.References.Departement.Departement67 OrElse dep = GallaTor.Objets.References.Departement.Departement68, CInt(dep) & "%", "%")
+        End Function
+
+        ''' <summary>
         ''' The tiers of a billing object as recorded today: a herd for a breeder, a plain tiers
         ''' otherwise.
         ''' </summary>

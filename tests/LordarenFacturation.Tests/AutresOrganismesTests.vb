@@ -1,15 +1,9 @@
-Imports System.IO
-
 Public Class AutresOrganismesTests
     Inherits Base
 
-    Private ReadOnly _Polices As String = Path.Combine(Path.GetTempPath(), $"polices-{Guid.NewGuid():N}")
-
     Public Sub New()
         Exemple()
-        Directory.CreateDirectory(_Polices)
-        File.WriteAllText(Path.Combine(_Polices, "Code 128.ttf"), "")
-        Environment.SetEnvironmentVariable("LORDAREN_POLICES", _Polices)
+        InstallerPoliceCodeBarre()
     End Sub
 
     Private Shared Function Ligne(document As String, nom As String) As String

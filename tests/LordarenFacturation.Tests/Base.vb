@@ -13,10 +13,21 @@ Public MustInherit Class Base
     Protected ReadOnly Sortie As String = Path.Combine(Path.GetTempPath(), $"lordaren-{Guid.NewGuid():N}")
 
     Protected Sub New()
+        Globalization.CultureInfo.CurrentCulture = Globalization.CultureInfo.InvariantCulture
         Environment.SetEnvironmentVariable("LORDAREN_BASE", _Fichier)
         Environment.SetEnvironmentVariable("LORDAREN_SORTIE", Sortie)
         Environment.SetEnvironmentVariable("LORDAREN_POLICES", Nothing)
         Assert.Equal(0, Lancer("creer-base").Code)
+    End Sub
+
+    ''' <summary>
+    ''' Makes the "Code 128" barcode font count as installed (a font file in LORDAREN_POLICES).
+    ''' </summary>
+    Protected Sub InstallerPoliceCodeBarre()
+        Dim polices As String = Path.Combine(Sortie, "Polices")
+        Directory.CreateDirectory(polices)
+        File.WriteAllText(Path.Combine(polices, "Code 128.ttf"), "")
+        Environment.SetEnvironmentVariable("LORDAREN_POLICES", polices)
     End Sub
 
     ''' <summary>

@@ -1,15 +1,9 @@
-Imports System.IO
-
 Public Class CotisationsTests
     Inherits Base
 
-    Private ReadOnly _Polices As String = Path.Combine(Path.GetTempPath(), $"polices-{Guid.NewGuid():N}")
-
     Public Sub New()
         Exemple()
-        Directory.CreateDirectory(_Polices)
-        File.WriteAllText(Path.Combine(_Polices, "Code 128.ttf"), "")
-        Environment.SetEnvironmentVariable("LORDAREN_POLICES", _Polices)
+        InstallerPoliceCodeBarre()
     End Sub
 
     ''' <summary>
