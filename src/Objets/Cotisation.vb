@@ -398,13 +398,12 @@ Namespace Objets
                                               estAdherantCpl As Boolean, estAdherantCpv As Boolean, estAdherantHcp As Boolean, estAdherantCplv As Boolean) As CotisationCollection
             ArgumentNullException.ThrowIfNull(typeCotis)
             Dim c As New CotisationCollection
+            Dim categories = FiltreCategories("f.Numero")
             For Each row As DataRow In Lire("SELECT c.IdFacture FROM COTISATION c JOIN FACTURE f ON f.IdFacture = c.IdFacture" &
-                " LEFT JOIN ADHESION_SERVICE cl ON cl.NumeroCheptel = f.Numero AND cl.CodeService = 'CL' AND cl.DateDebut <= @Fin AND (cl.DateFin IS NULL OR cl.DateFin >= @Debut)" &
-                " LEFT JOIN ADHESION_SERVICE cpv ON cpv.NumeroCheptel = f.Numero AND cpv.CodeService = 'CPV' AND cpv.DateDebut <= @Fin AND (cpv.DateFin IS NULL OR cpv.DateFin >= @Debut)" &
+                categories.Jointures &
                 " WHERE c.IdTypeCotisation = @IdTypeCotisation AND f.Numero LIKE @Departement" &
                 " AND (EXISTS (SELECT 1 FROM EDIT_HISTO h WHERE h.TypeLien = 'Facture' AND h.IdLien = CAST(c.IdFacture AS TEXT) AND h.CodeModele = @CodeModele) = @Editees)" &
-                " AND ((cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NULL AND @Hcp) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NULL AND @Cpl)" &
-                "   OR (cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cpv) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cplv))" &
+                categories.Condition &
                 " GROUP BY c.IdFacture ORDER BY f.Numero, c.IdFacture LIMIT CASE WHEN @Max > 0 THEN @Max ELSE -1 END",
                 New SqlParameter("@IdTypeCotisation", typeCotis.IdTypeCotisation), New SqlParameter("@CodeModele", codeModele),
                 New SqlParameter("@Departement", MotifDepartement(dept)),

@@ -96,18 +96,17 @@ Namespace Objets
             Dim worker As Lordaren.Core.Data.NewLordarenDataWorker = Lordaren.Data.NewInterServicesDataWorker.NewInstance()
             Dim c As CotisationCpbCollection = NewInstance()
             ConnectDataProcessingEvents(c, worker, handler)
+            Dim categories = FiltreCategories("ecb.NumeroCheptel")
             Dim t As DataTable = worker.GetDataTable(handler, CommandType.Text,
                 "SELECT t.Numero AS NumCheptel, t.Destinataire1 AS NomEleveur, t.Commune, t.NombreBovins," &
                 " ecb.DateDebut AS DateDebutEcb, ecb.DateFin AS DateFinEcb, cl.DateDebut AS DateDebutCl, cl.DateFin AS DateFinCl," &
                 " cpv.NumeroCheptel IS NOT NULL AS AdherentControlePerfViande, @Fin AS DateReference" &
                 " FROM ADHESION_SERVICE ecb" &
                 " JOIN TIERS t ON t.Numero = ecb.NumeroCheptel AND t.TypeTiers = @TypeTiers AND t.DateDebutActivite <= @Fin AND (t.DateFinActivite IS NULL OR t.DateFinActivite >= @Fin)" &
-                " LEFT JOIN ADHESION_SERVICE cl ON cl.NumeroCheptel = ecb.NumeroCheptel AND cl.CodeService = 'CL' AND cl.DateDebut <= @Fin AND (cl.DateFin IS NULL OR cl.DateFin >= @Debut)" &
-                " LEFT JOIN ADHESION_SERVICE cpv ON cpv.NumeroCheptel = ecb.NumeroCheptel AND cpv.CodeService = 'CPV' AND cpv.DateDebut <= @Fin AND (cpv.DateFin IS NULL OR cpv.DateFin >= @Debut)" &
+                categories.Jointures &
                 " WHERE ecb.CodeService = 'ECB' AND ecb.DateDebut <= @Fin AND (ecb.DateFin IS NULL OR ecb.DateFin >= @Debut) AND t.Numero LIKE @Departement" &
                 " AND NOT EXISTS (SELECT 1 FROM COMMANDE WHERE Numero = t.Numero AND IdPrestation = @IdPrestation AND Annee = @Annee)" &
-                " AND ((cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NULL AND @Hcp) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NULL AND @Cpl)" &
-                "   OR (cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cpv) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cplv))" &
+                categories.Condition &
                 " GROUP BY t.Numero ORDER BY t.Numero LIMIT CASE WHEN @MaxElev > 0 THEN @MaxElev ELSE -1 END",
                 New SqlParameter("@Debut", DateOnly.FromDateTime(an.PremierJour)), New SqlParameter("@Fin", DateOnly.FromDateTime(an.DernierJour)),
                 New SqlParameter("@TypeTiers", CInt(Lordaren.Core.Entities.TypeTiersEnum.Eleveur)), New SqlParameter("@Departement", MotifDepartement(dep)),

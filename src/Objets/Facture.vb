@@ -351,7 +351,8 @@ Namespace Objets
         ''' </summary>
         Public ReadOnly Property Campagne As Annee
             Get
-                Return If(HasComplementCotisation, ComplementCotisation.TypeCotisation.Campagne, Annee)
+                Dim cotisation As Cotisation = ComplementCotisation
+                Return If(cotisation Is Nothing, Annee, cotisation.TypeCotisation.Campagne)
             End Get
         End Property
 

@@ -29,6 +29,18 @@ Namespace Objets
         End Function
 
         ''' <summary>
+        ''' The joins and the condition that keep the herds (their number in the column given) in the
+        ''' membership categories asked for over @Debut–@Fin: neither C.L nor meat performance (@Hcp),
+        ''' C.L only (@Cpl), meat performance only (@Cpv), both (@Cplv).
+        ''' </summary>
+        Friend Function FiltreCategories(numeroCheptel As String) As (Jointures As String, Condition As String)
+            Return ($" LEFT JOIN ADHESION_SERVICE cl ON cl.NumeroCheptel = {numeroCheptel} AND cl.CodeService = 'CL' AND cl.DateDebut <= @Fin AND (cl.DateFin IS NULL OR cl.DateFin >= @Debut)" &
+                    $" LEFT JOIN ADHESION_SERVICE cpv ON cpv.NumeroCheptel = {numeroCheptel} AND cpv.CodeService = 'CPV' AND cpv.DateDebut <= @Fin AND (cpv.DateFin IS NULL OR cpv.DateFin >= @Debut)",
+                    " AND ((cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NULL AND @Hcp) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NULL AND @Cpl)" &
+                    "   OR (cl.NumeroCheptel IS NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cpv) OR (cl.NumeroCheptel IS NOT NULL AND cpv.NumeroCheptel IS NOT NULL AND @Cplv))")
+        End Function
+
+        ''' <summary>
         ''' The tiers of a billing object as recorded today: a herd for a breeder, a plain tiers
         ''' otherwise.
         ''' </summary>
