@@ -193,7 +193,7 @@ Namespace Editions
         ''' Records an edition of the object: a new history entry for its first edition, a new rank
         ''' otherwise.
         ''' </summary>
-        Public Shared Function Enregistrer(entite As Object, typeDocument As TypeDocEdit, codeModele As Integer, codeOrganisme As String, annee As Annee, vue As EditHistoView) As EditHistoFact
+        Public Shared Sub Enregistrer(entite As Object, typeDocument As TypeDocEdit, codeModele As Integer, codeOrganisme As String, annee As Annee, vue As EditHistoView)
             Dim worker As Lordaren.Core.Data.NewLordarenDataWorker = Lordaren.Data.NewInterServicesDataWorker.NewInstance()
             Dim histo As EditHistoFact = Charger(entite, typeDocument)
             Dim id As Integer
@@ -210,8 +210,7 @@ Namespace Editions
             End If
             worker.ExecuteNonQuery(CommandType.Text, "INSERT INTO EDIT_HISTO_SUIVI (IdEditHisto, Rang, DateHeureEdition) VALUES (@Id, @Rang, @Date)",
                                    New SqlParameter("@Id", id), New SqlParameter("@Rang", CInt(vue.Rang)), New SqlParameter("@Date", vue.DateHeureEdition))
-            Return Load(id)
-        End Function
+        End Sub
 
     End Class
 
