@@ -49,24 +49,24 @@ INSERT INTO TARIF_ARTICLE (IdTarifArticle, CodeOrganisme, CodeGroupe, CodeRefere
     (8, 'ALSVO', 'COT', 'CVOATM', 'C.V.O transférée à l''A.T.M', 12, 2, NULL, '2009-01-01', NULL),
     (9, 'CRAEL', 'POR', 'BOUCLE_100', 'Boucles porcines (100)', 18, 2, NULL, '2009-01-01', NULL),
     (10, 'CRAEL', 'POR', 'ENCRE_1L', 'Encre (1 l)', 9, 2, NULL, '2009-01-01', NULL);
-INSERT INTO DEMANDE_FACTURATION (IdDemande, NumeroDemande, DateValidation, DateReglement) VALUES (1, 12, '2015-04-01', '2015-04-15');
+INSERT INTO DEMANDE_FACTURATION (IdDemande, NumeroDemande, DateValidation, DateReglement) VALUES (1, 12, '2013-04-01', '2013-04-15');
 INSERT INTO FACTURE (IdFacture, IdCommande, IdDemande, IdAdhesion, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, NumeroOrdre, NumeroTitre, DateCreation,
                      Destinataire1, AdresseSeule, CodePostal, Commune, TauxRemiseFacture, SecteurCL, MoisCL) VALUES
-    (1, NULL, NULL, NULL, 2015, '67000001', 1, 3, 'CRAEL', 'R', 15, 0, '2015-03-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
-    (2, 1, 1, 1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 16, 0, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, 'S12', '03'),
-    (3, NULL, 1, 1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 17, 41, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.03, 'S12', '03'),
-    (4, NULL, 1, 1, 2015, '67000001', 1, 4, 'CRAEL', 'P', 18, 42, '2015-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.02, NULL, NULL),
-    (5, NULL, 1, NULL, 2015, '67000001', 1, 3, 'CRAEL', 'F', 19, 43, '2015-05-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
+    (1, NULL, NULL, NULL, 2013, '67000001', 1, 3, 'CRAEL', 'R', 15, 0, '2013-03-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
+    (2, 1, 1, 1, 2013, '67000001', 1, 1, 'CRAEL', 'P', 16, 0, '2013-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, 'S12', '03'),
+    (3, NULL, 1, 1, 2013, '67000001', 1, 1, 'CRAEL', 'P', 17, 41, '2013-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.03, 'S12', '03'),
+    (4, NULL, 1, 1, 2013, '67000001', 1, 4, 'CRAEL', 'P', 18, 42, '2013-04-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0.02, NULL, NULL),
+    (5, NULL, 1, NULL, 2013, '67000001', 1, 3, 'CRAEL', 'F', 19, 43, '2013-05-02', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
     (6, NULL, NULL, NULL, 2011, '67000001', 1, 4, 'CRAEL', 'F', 20, 0, '2011-02-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL),
     (7, NULL, NULL, NULL, 2011, '67000001', 1, 4, 'ALSVO', 'F', 21, 0, '2011-09-01', 'EARL DU TILLEUL', '3 rue des Tilleuls', '67210', 'OBERNAI', 0, NULL, NULL);
-UPDATE FACTURE SET AnneeTitre = 2015, DateLimitePaiement = '2015-04-30' WHERE NumeroTitre <> 0;
+UPDATE FACTURE SET AnneeTitre = 2013, DateLimitePaiement = '2013-04-30' WHERE NumeroTitre <> 0;
 UPDATE FACTURE SET DateLimitePaiement = '2011-10-01' WHERE IdFacture IN (6, 7);
 INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations) VALUES
     (1, 1, 4, 10, 3.20, 'Lot de mars'), (2, 1, 2, 3, 12.50, 'Mars'), (2, 2, 3, 1, 80, NULL), (3, 1, 2, 2.5, 12.50, NULL), (4, 1, 3, 1, 80, NULL),
     (5, 1, 4, 20, 3.20, NULL), (6, 1, 3, 1, 80, NULL), (6, 2, 7, 1, 12, NULL), (7, 1, 8, 1, 12, NULL);
-INSERT INTO PAIEMENT (IdFacture, DatePaiement, TypePaiement, Montant) VALUES (1, '2015-03-05', 'Chèque', 38.40);
+INSERT INTO PAIEMENT (IdFacture, DatePaiement, TypePaiement, Montant) VALUES (1, '2013-03-05', 'Chèque', 38.40);
 INSERT INTO TYPE_COTISATION (IdTypeCotisation, CodeOrganisme, Campagne, CodeEspece, CodeSousTypeCotisation) VALUES
-    (1, 'CRAEL', 2015, 'BO', NULL), (2, 'CRAEL', 2011, 'BO', 'FOIP');
+    (1, 'CRAEL', 2013, 'BO', NULL), (2, 'CRAEL', 2011, 'BO', 'FOIP');
 INSERT INTO COTISATION (IdFacture, IdTypeCotisation, IdFactureTransfertAtm) VALUES (4, 1, NULL), (7, 2, NULL), (6, 2, 7);
 INSERT INTO COTISATION_ARTICLE (IdFacture, CodeArticle, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations, Selectionne, Facultatif) VALUES
     (6, 'BASE', 3, 1, 80, NULL, 1, 0), (6, 'CVO', 7, 1, 12, NULL, 0, 0), (7, 'CVOATM', 8, 1, 12, 'Transfert 2011', 1, 0);
@@ -77,11 +77,11 @@ INSERT INTO BON_COMMANDE (IdBonCommande, UniqueId, NomClasse) VALUES
     (1, 'CL_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonControleLaitierQuarelia'),
     (2, 'CMAT_2015', 'Lordaren.Facturation.Objets.ModeleCommande.Quarelia.BonControleMachineATraireQuarelia');
 INSERT INTO COMMANDE (IdCommande, Annee, Numero, TypeTiers, IdPrestation, CodeOrganisme, TypeFacture, TypePaiement, DateValeur, DateCreation, MoisCL, SecteurCL, IdBonCommande) VALUES
-    (1, 2015, '67000001', 1, 1, 'CRAEL', 'P', 'PRE', '2015-04-01', '2015-04-01', '03', NULL, 1),
-    (2, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '05', NULL, 1),
-    (3, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', '00', NULL, 2),
-    (4, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', NULL, NULL, NULL),
-    (5, 2015, '67000001', 1, 1, 'CRAEL', 'F', '', '2015-04-01', '2015-04-01', NULL, NULL, NULL);
+    (1, 2013, '67000001', 1, 1, 'CRAEL', 'P', 'PRE', '2013-04-01', '2013-04-01', '03', NULL, 1),
+    (2, 2013, '67000001', 1, 1, 'CRAEL', 'F', '', '2013-04-01', '2013-04-01', '05', NULL, 1),
+    (3, 2013, '67000001', 1, 1, 'CRAEL', 'F', '', '2013-04-01', '2013-04-01', '00', NULL, 2),
+    (4, 2013, '67000001', 1, 1, 'CRAEL', 'F', '', '2013-04-01', '2013-04-01', NULL, NULL, NULL),
+    (5, 2013, '67000001', 1, 1, 'CRAEL', 'F', '', '2013-04-01', '2013-04-01', NULL, NULL, NULL);
 UPDATE COMMANDE SET CodeFabricant = 'CHEV' WHERE IdCommande = 4;
 INSERT INTO CDE_ARTICLE (IdCommande, IdTarifArticle, NombreElement, RangGroupe, RangArticle) VALUES
     (1, 2, 3, 1, 1), (1, 3, 1, 1, 2), (2, 2, 1, 1, 1), (3, 5, 0, 1, 1), (3, 6, 2, 1, 2), (4, 9, 5, 1, 1), (4, 10, 1, 1, 2), (5, 9, 2, 1, 1);

@@ -189,6 +189,8 @@ Public Module Program
     Private Function Edition(nom As String, annee As Annee) As Object
         Dim t As Type = Editions().FirstOrDefault(Function(e) e.Name = nom)
         If t Is Nothing Then Throw New ArgumentException($"Édition inconnue : {nom}")
+        Dim annees As AnneeCollection = Activator.CreateInstance(t).Annees
+        If Not annees.Contains(annee) Then Throw New ArgumentException($"L'édition {nom} ne sert que les années {annees(0)} à {annees.Last()} : {annee} est refusée.")
         Return Activator.CreateInstance(t, If(EstArchive(t), New Object() {annee}, New Object() {Nothing, annee}))
     End Function
 

@@ -23,6 +23,7 @@ Namespace Lordaren.Core.Editions
         Inherits BaseDocument
 
         Private _Document As WordDocument
+        Private _ModeleFileName As String
 
         Protected Sub New(services As IServiceProvider, nombreExemplaires As Integer)
             Me.NombreExemplaires = nombreExemplaires
@@ -46,21 +47,24 @@ Namespace Lordaren.Core.Editions
         End Sub
 
         ''' <summary>
-        ''' Opens the template that the document names.
+        ''' Opens a blank copy of the template that the document names.
         ''' </summary>
         Private Sub Ouvrir()
-            Dim e As New LoadingDocumentsInteropEventArgs()
-            OnLoadingDocuments(e)
-            If String.IsNullOrEmpty(e.ModeleFileName) Then Throw New InvalidOperationException($"Le document '{Description}' n'a pas de modèle pour cette édition.")
-            _Document = New WordDocument(e.ModeleFileName)
+            If _ModeleFileName Is Nothing Then
+                Dim e As New LoadingDocumentsInteropEventArgs()
+                OnLoadingDocuments(e)
+                If String.IsNullOrEmpty(e.ModeleFileName) Then Throw New InvalidOperationException($"Le document '{Description}' n'a pas de modèle pour cette édition.")
+                _ModeleFileName = e.ModeleFileName
+            End If
+            _Document = New WordDocument(_ModeleFileName)
         End Sub
 
         ''' <summary>
         ''' The document filled for the entity, or Nothing when it is cancelled or not written for it.
-        ''' The template is opened on the first entity; the written data is reset after each one.
+        ''' The template is named on the first entity; each entity's document starts from it blank.
         ''' </summary>
         Public Function Fusionner(entite As T, mode As ModeEditionDocument, vue As EditHistoView) As String
-            If _Document Is Nothing Then Ouvrir()
+            Ouvrir()
             Dim e As New DocumentWriteDataEventArgs(Of T, WordDocument)(entite, _Document, mode, vue)
             OnDocumentBeginWriteData(e)
             Dim texte As String = Nothing
@@ -75,6 +79,7 @@ Namespace Lordaren.Core.Editions
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             _Document = Nothing
+            _ModeleFileName = Nothing
             MyBase.Dispose(disposing)
         End Sub
 

@@ -21,6 +21,7 @@ Public Class ArchivesTests
         Executer("UPDATE EDIT_HISTO SET CodeModele = 21002 WHERE IdEditHisto = 202")
         Assert.Contains("nouvelle adhésion C.P.B", Documents(Lancer("reediter", "OvinCaprinBonCommandePT", "202", "Reedition").Sortie).Single())
 
+        Executer("UPDATE EDIT_HISTO SET Annee = 2009 WHERE IdEditHisto = 100")
         Dim r = Lancer("reediter", "CourrierNouvelleAdhesionCpb", "100", "Reedition")
         Assert.Equal(2, r.Code)
         Assert.Contains("EditHistoElevage", r.Erreurs)

@@ -60,6 +60,9 @@ Public Class AutresOrganismesTests
         Dim r = Lancer("editer", "CotisationBovineDorbeTec", "2015", "Normal", "11")
         Assert.Empty(Documents(r.Sortie))
         Assert.Contains("mode de sélection 'XX'", r.Erreurs)
+        r = Lancer("editer", "CotisationAtmVolaille", "2015", "Preview", "14")
+        Assert.Equal((0, 0), (r.Code, Documents(r.Sortie).Length))
+        Assert.Contains("rien à rééditer", r.Erreurs)
         Assert.DoesNotContain("Appel Cotisation ATM Volaille - Année 2015", Documents(Lancer("editer", "CotisationAtmVolaille", "2015", "Edit", "14").Sortie).Single())
 
         Environment.SetEnvironmentVariable("LORDAREN_POLICES", Nothing)

@@ -82,8 +82,17 @@ Public Class CotisationsTests
         Assert.Equal(2, r.Code)
         Assert.Contains("2014", r.Erreurs)
 
+        ' A first edition of a levy already called is recorded as the next reminder; a reprint
+        ' shows the first call, a reprint of a reminder the last reminder.
+        Lancer("editer", "CotisationBovineQuarelia", "2013", "PremierePrise", "8")
+        r = Lancer("editer", "CotisationBovineQuarelia", "2013", "PremierePrise", "8")
+        Assert.Equal({"1"}, Champ(r.Sortie, "Rg1"))
+        Assert.Contains(", rang 1 le", r.Sortie)
+        Dim histo As String = r.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Assert.Equal({""}, Champ(Lancer("reediter", "CotisationBovineQuarelia", histo, "RePrise").Sortie, "Rg1"))
+        Assert.Equal({"1"}, Champ(Lancer("reediter", "CotisationBovineQuarelia", histo, "DeuxiemeRappel").Sortie, "Rg1"))
+
         Environment.SetEnvironmentVariable("LORDAREN_POLICES", Nothing)
-        Executer("UPDATE EDIT_HISTO SET CodeModele = 0")
         r = Lancer("editer", "CotisationBovineQuarelia", "2013", "RePrise", "8")
         Assert.Equal(2, Titres(r.Sortie).Length)
         Assert.Contains("Code 128", r.Erreurs)

@@ -22,31 +22,31 @@ Public Class EditionTests
 
     <Fact>
     Public Sub Recu_ImprimeUneFoisPuisSeReimprimeDepuisLHistoriqueALaPremiereDate()
-        Dim premiere = Lancer("editer", "RecuBovin", "2015", "Normal", "1")
+        Dim premiere = Lancer("editer", "RecuBovin", "2013", "Normal", "1")
         Dim doc As String = Documents(premiere.Sortie).Single()
         Dim histo As String = premiere.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
-        Assert.Contains("NumRecu : CRAEL/2015/000015", doc)
+        Assert.Contains("NumRecu : CRAEL/2013/000015", doc)
         Assert.Contains("NomEleveur : EARL DU TILLEUL - M. HOFFMANN" & vbLf & "Adresse : Ferme du Tilleul, Lieu-dit Bruch", doc.Replace(vbCr, ""))
-        Assert.Contains($"DtPaiement : {New DateOnly(2015, 3, 5).ToShortDateString()}" & vbLf & "ModePaiement : Chèque", doc.Replace(vbCr, ""))
+        Assert.Contains($"DtPaiement : {New DateOnly(2013, 3, 5).ToShortDateString()}" & vbLf & "ModePaiement : Chèque", doc.Replace(vbCr, ""))
         Assert.Contains("10 | Boucle électronique\n(Lot de mars) | 3.20 € | 32.00 € | 2", doc)
         Assert.Contains("Total TTC | 38.40 €", doc)
 
-        Assert.Empty(Documents(Lancer("editer", "RecuBovin", "2015", "Normal", "1").Sortie))
-        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2015-03-10 09:00:00' WHERE IdEditHisto = {histo}")
+        Assert.Empty(Documents(Lancer("editer", "RecuBovin", "2013", "Normal", "1").Sortie))
+        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2013-03-10 09:00:00' WHERE IdEditHisto = {histo}")
         Dim r = Lancer("reediter", "RecuBovin", histo, "Reedition")
-        Assert.Contains($"DtEdition : {New Date(2015, 3, 10).ToShortDateString()}", Documents(r.Sortie).Single())
+        Assert.Contains($"DtEdition : {New Date(2013, 3, 10).ToShortDateString()}", Documents(r.Sortie).Single())
         Assert.Equal(1, Lire($"SELECT * FROM EDIT_HISTO_SUIVI WHERE IdEditHisto = {histo}").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub AvisPrelevement_ModeleSimpleOuRemiseAvecLeControleurLaitier()
-        Dim docs() As String = Documents(Lancer("editer", "AvisPrelevementAutoControleLaitier", "2015", "Normal", "2", "3").Sortie)
+        Dim docs() As String = Documents(Lancer("editer", "AvisPrelevementAutoControleLaitier", "2013", "Normal", "2", "3").Sortie)
         Assert.Equal(2, docs.Length)
         Assert.StartsWith("===== Avis de pr", docs(0))
         Assert.DoesNotContain("Remise", docs(0))
         Assert.Contains("ControleurLaitier : Votre contr", docs(0))
         Assert.Contains("S12 - M. DUPONT", docs(0))
-        Assert.Contains("TypeAvis : Contrôle laitier - 2015-03", docs(0))
+        Assert.Contains("TypeAvis : Contrôle laitier - 2013-03", docs(0))
         Assert.Contains("InfoBanque : Crédit Exemple Obernai", docs(0))
         Assert.Contains("1 | 37.50 € | 5.50 % | 2.06 €", docs(0))
         Assert.Contains("Remise : Remise 3.00 %", docs(1))
@@ -56,26 +56,26 @@ Public Class EditionTests
 
     <Fact>
     Public Sub AvisPrelevementCotisation_ParCotisationOuParFacture()
-        Assert.Contains("TypeAvis : Cotisation bovine - Campagne 2015", Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2015", "Normal", "4", "--facture").Sortie).Single())
-        Assert.Empty(Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2015", "Normal", "4").Sortie))
+        Assert.Contains("TypeAvis : Cotisation bovine - Campagne 2013", Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2013", "Normal", "4", "--facture").Sortie).Single())
+        Assert.Empty(Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2013", "Normal", "4").Sortie))
 
-        Dim avis As New AvisPrelevementAutoCotisationOC(Nothing, New Annee(2015))
+        Dim avis As New AvisPrelevementAutoCotisationOC(Nothing, New Annee(2013))
         avis.AjouterElement(Facture.Load(4))
         Assert.Empty(avis.Elements)
     End Sub
 
     <Fact>
     Public Sub Regles_ValiditeDesElementsParEdition()
-        Dim recus As New RecuControleLaitier(Nothing, New Annee(2015))
+        Dim recus As New RecuControleLaitier(Nothing, New Annee(2013))
         recus.AjouterElement(Facture.Load(2))
         Assert.Empty(recus.Elements)
-        Dim recusBovins As New RecuBovin(Nothing, New Annee(2014))
+        Dim recusBovins As New RecuBovin(Nothing, New Annee(2012))
         recusBovins.AjouterElement(Facture.Load(1))
         Assert.Empty(recusBovins.Elements)
-        Dim ovins As New AvisPrelevementAutoOvinCaprin(Nothing, New Annee(2015))
+        Dim ovins As New AvisPrelevementAutoOvinCaprin(Nothing, New Annee(2013))
         ovins.AjouterElement(Facture.Load(2))
         Assert.Empty(ovins.Elements)
-        Dim avis As New AvisPrelevementAutoBovin(Nothing, New Annee(2015))
+        Dim avis As New AvisPrelevementAutoBovin(Nothing, New Annee(2013))
         avis.AjouterElement(Facture.Load(2))
         avis.AjouterElement(Facture.Load(4))
         avis.AjouterElement(Facture.Load(2))
@@ -83,21 +83,36 @@ Public Class EditionTests
     End Sub
 
     <Fact>
-    Public Sub Regles_RangsDeLHistoriqueSelonLeMode()
-        Dim avis As New AvisPrelevementAutoControleLaitier(Nothing, New Annee(2015))
+    Public Sub Regles_RangsReeditionsEtAnneesDesEditions()
+        Dim avis As New AvisPrelevementAutoControleLaitier(Nothing, New Annee(2013))
         avis.AjouterElement(Facture.Load(2))
-        Assert.Single(avis.Editer(ModeEditionDocument.Preview))
+        Assert.Empty(avis.Editer(ModeEditionDocument.Preview))
         Assert.Null(EditHistoFact.Charger(Facture.Load(2), TypeDocEdit.AvisPrelevement))
         Assert.Single(avis.Editer(ModeEditionDocument.Normal))
-        Assert.Single(avis.Editer(ModeEditionDocument.Rappel))
+        Assert.Single(avis.Editer(ModeEditionDocument.Normal))
         Assert.Single(avis.Editer(ModeEditionDocument.RéeditionRappel))
         Assert.Equal({0, 1}, EditHistoFact.Charger(Facture.Load(2), TypeDocEdit.AvisPrelevement).EditHistoViewCollection.Select(Function(v) CInt(v.Rang)))
+
+        ' Each receipt starts from the blank template: the second invoice has no payment.
+        Executer("CREATE TEMP TABLE t AS SELECT * FROM FACTURE WHERE IdFacture = 1; UPDATE t SET IdFacture = 16, NumeroOrdre = 50; INSERT INTO FACTURE SELECT * FROM t;
+                  INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT) VALUES (16, 1, 4, 2, 3.20);")
+        Dim recus() As String = Documents(Lancer("editer", "RecuBovin", "2013", "Normal", "1", "16").Sortie)
+        Assert.Contains("ModePaiement : Chèque", recus(0))
+        Assert.Contains("ModePaiement : " & Environment.NewLine, recus(1))
+
+        Lancer("editer", "AvenantPrelevementAutoQuarelia", "2013", "Normal", "1")
+        Dim r = Lancer("editer", "AvenantPrelevementAutoQuarelia", "2013", "Reedition", "1")
+        Assert.Empty(Documents(r.Sortie))
+        Assert.Contains("ne se réédite pas", r.Erreurs)
+        r = Lancer("editer", "LettreRenvoiChequeQuarelia", "2015", "Normal", "1")
+        Assert.Equal(2, r.Code)
+        Assert.Contains("2009 à 2013", r.Erreurs)
     End Sub
 
     <Fact>
     Public Sub BonCommande_MetAJourValideEnregistreEtNommeLesEditions()
         Dim r = Lancer("bon-commande", "1")
-        Assert.Contains("Commande CRAEL/2015/000001 enregistrée : secteur CL S12, PASSAGE x3, COTBASE x1, total TTC 135.56", r.Sortie)
+        Assert.Contains("Commande CRAEL/2013/000001 enregistrée : secteur CL S12, PASSAGE x3, COTBASE x1, total TTC 135.56", r.Sortie)
         Assert.Contains("Édition : AvisPrelevementAutoControleLaitier | Avis de prélèvement - Contrôle Laitier", r.Sortie)
         Assert.Contains("Édition : RecuControleLaitier | Reçu - Contrôle Laitier", r.Sortie)
         Assert.Equal("S12", CStr(Lire("SELECT SecteurCL FROM COMMANDE WHERE IdCommande = 1").Rows(0)(0)))

@@ -11,14 +11,14 @@ Public Class LettresTests
 
     <Fact>
     Public Sub LettreRenvoiCheque_ReponseNonReponsesEtRelance()
-        Dim r = Lancer("editer", "LettreRenvoiChequeQuarelia", "2015", "Normal", "1")
+        Dim r = Lancer("editer", "LettreRenvoiChequeQuarelia", "2013", "Normal", "1")
         Assert.Contains("Montant : 38.40 €", Documents(r.Sortie).Single())
         Dim histo As String = Historique(r.Sortie)
-        Assert.Contains($"Historique {histo} (facture 1)", Lancer("non-reponses", "LettreRenvoiChequeQuarelia", "2015", "--departement", "67").Sortie)
-        Assert.Empty(Documents(Lancer("relancer", "LettreRenvoiChequeQuarelia", "2015", "30").Sortie))
+        Assert.Contains($"Historique {histo} (facture 1)", Lancer("non-reponses", "LettreRenvoiChequeQuarelia", "2013", "--departement", "67").Sortie)
+        Assert.Empty(Documents(Lancer("relancer", "LettreRenvoiChequeQuarelia", "2013", "30").Sortie))
 
-        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2015-03-10 09:00:00' WHERE IdEditHisto = {histo}")
-        r = Lancer("relancer", "LettreRenvoiChequeQuarelia", "2015", "30")
+        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2013-03-10 09:00:00' WHERE IdEditHisto = {histo}")
+        r = Lancer("relancer", "LettreRenvoiChequeQuarelia", "2013", "30")
         Assert.Single(Documents(r.Sortie))
         Assert.Contains($"Historique {histo} (facture 1) : rang 0 le", r.Sortie)
         Assert.Contains(", rang 1 le", r.Sortie)
@@ -26,22 +26,22 @@ Public Class LettresTests
 
     <Fact>
     Public Sub Regles_ReponsesEtRelances()
-        Dim histo As String = Historique(Lancer("editer", "LettreRenvoiChequeQuarelia", "2015", "Normal", "1").Sortie)
-        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2015-03-10 09:00:00' WHERE IdEditHisto = {histo}")
-        Assert.DoesNotContain("Historique", Lancer("non-reponses", "LettreRenvoiChequeQuarelia", "2015", "--departement", "68").Sortie)
+        Dim histo As String = Historique(Lancer("editer", "LettreRenvoiChequeQuarelia", "2013", "Normal", "1").Sortie)
+        Executer($"UPDATE EDIT_HISTO_SUIVI SET DateHeureEdition = '2013-03-10 09:00:00' WHERE IdEditHisto = {histo}")
+        Assert.DoesNotContain("Historique", Lancer("non-reponses", "LettreRenvoiChequeQuarelia", "2013", "--departement", "68").Sortie)
         Assert.Contains("réponse ACCORD", Lancer("reponse", "LettreRenvoiChequeQuarelia", histo, "ACCORD").Sortie)
-        Assert.DoesNotContain("Historique", Lancer("non-reponses", "LettreRenvoiChequeQuarelia", "2015").Sortie)
-        Assert.Empty(Documents(Lancer("relancer", "LettreRenvoiChequeQuarelia", "2015", "30").Sortie))
+        Assert.DoesNotContain("Historique", Lancer("non-reponses", "LettreRenvoiChequeQuarelia", "2013").Sortie)
+        Assert.Empty(Documents(Lancer("relancer", "LettreRenvoiChequeQuarelia", "2013", "30").Sortie))
         Assert.Equal(2, Lancer("reponse", "LettreRenvoiChequeQuarelia", "999", "ACCORD").Code)
     End Sub
 
     <Fact>
     Public Sub DetailTitre_CopieDuTitreDesFacturesFacturees()
-        Dim doc As String = Documents(Lancer("editer", "DetailTitre", "2015", "Normal", "5", "1").Sortie).Single()
-        Assert.Contains("NumTitreComplet : 2015/T000043", doc)
+        Dim doc As String = Documents(Lancer("editer", "DetailTitre", "2013", "Normal", "5", "1").Sortie).Single()
+        Assert.Contains("NumTitreComplet : 2013/T000043", doc)
         Assert.Contains("NumDemFact : DF 000012", doc)
         Assert.Contains("Total TTC | 76.80 €", doc)
-        Assert.Empty(Documents(Lancer("editer", "DetailTitre", "2015", "Normal", "5").Sortie))
+        Assert.Empty(Documents(Lancer("editer", "DetailTitre", "2013", "Normal", "5").Sortie))
     End Sub
 
     <Fact>

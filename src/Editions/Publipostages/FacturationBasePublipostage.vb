@@ -14,7 +14,7 @@ Namespace Editions.Publipostages
         Implements IEditionPonctuelle(Of T)
 
         Private ReadOnly _Elements As New List(Of T)
-        Private ReadOnly _Vues As New Dictionary(Of T, EditHistoView)
+        Private ReadOnly _Historiques As New Dictionary(Of T, IEditHisto)
 
         Protected Sub New(services As IServiceProvider, annee As Annee)
             ArgumentNullException.ThrowIfNull(annee)
@@ -79,7 +79,7 @@ Namespace Editions.Publipostages
 
         Protected Sub InternalSupprimerElement(entity As T)
             _Elements.Remove(entity)
-            _Vues.Remove(entity)
+            _Historiques.Remove(entity)
         End Sub
 
         Private Sub AjouterElement(entity As T) Implements IEditionPonctuelle(Of T).AjouterElement
@@ -91,14 +91,14 @@ Namespace Editions.Publipostages
         End Sub
 
         ''' <summary>
-        ''' Adds the entity of a history entry as it was last edited, for a re-edition or a reminder.
+        ''' Adds the entity of a history entry, whose editions a re-edition shows.
         ''' </summary>
         Public Sub AjouterElementHistorique(edit As IEditHisto)
             ArgumentNullException.ThrowIfNull(edit)
             Dim entity As T = LoadEntity(edit)
             If entity Is Nothing Then Throw New ArgumentException("L'entité de cet historique n'existe plus.", NameOf(edit))
             If Not _Elements.Contains(entity) Then _Elements.Add(entity)
-            _Vues(entity) = edit.EditHistoViewCollection.Last()
+            _Historiques(entity) = edit
         End Sub
 
         ''' <summary>
@@ -138,7 +138,7 @@ Namespace Editions.Publipostages
         ''' </summary>
         Protected Sub InternalRemplacerElements(entities As IEnumerable(Of T))
             _Elements.Clear()
-            _Vues.Clear()
+            _Historiques.Clear()
             _Elements.AddRange(entities.Distinct())
         End Sub
 
@@ -151,35 +151,41 @@ Namespace Editions.Publipostages
         End Sub
 
         ''' <summary>
-        ''' Runs the edition: a first edition records rank 0, a reminder the next rank; any other mode
-        ''' records nothing and shows the rank and date last recorded. Returns the files written.
+        ''' Runs the edition: a first edition records rank 0, or the next rank when the entity was
+        ''' already edited, as a reminder does; any other mode records nothing and shows the first
+        ''' edition as recorded (Reedition and its other names) or the last one. An entity never
+        ''' edited is not re-edited, nor is any entity of an edition without re-edition. Returns the
+        ''' files written.
         ''' </summary>
         Public Function Editer(mode As ModeEditionDocument) As IReadOnlyList(Of String)
             Dim reedition As Boolean = (mode <> ModeEditionDocument.Normal AndAlso mode <> ModeEditionDocument.Rappel)
+            If reedition AndAlso Not HasReedition Then
+                GallaTor.UI.Core.UserMessage.MessageWarning(Titre, $"Cette édition ne se réédite pas (mode {mode}).")
+                Return New List(Of String)
+            End If
             Dim vues As New Dictionary(Of T, EditHistoView)
             Dim aEnregistrer As New List(Of T)
             For Each entity As T In _Elements
-                Dim histo As EditHistoFact = EditHistoFact.Charger(entity, TypeDocument)
-                If reedition Then
-                    vues(entity) = If(_Vues.GetValueOrDefault(entity), histo?.DernierSuivi)
-                ElseIf mode = ModeEditionDocument.Rappel Then
-                    vues(entity) = New EditHistoView(If(histo Is Nothing, CByte(0), CByte(histo.DernierSuivi.Rang + 1)), Date.Now)
+                Dim histo As IEditHisto = EditHistoFact.Charger(entity, TypeDocument)
+                If reedition Then histo = If(_Historiques.GetValueOrDefault(entity), histo)
+                If Not reedition Then
+                    vues(entity) = New EditHistoView(If(histo Is Nothing, CByte(0), CByte(histo.EditHistoViewCollection.Last().Rang + 1)), Date.Now)
                     aEnregistrer.Add(entity)
                 ElseIf histo Is Nothing Then
-                    vues(entity) = New EditHistoView(0, Date.Now)
-                    aEnregistrer.Add(entity)
+                    GallaTor.UI.Core.UserMessage.MessageWarning(Titre, $"{entity} n'a jamais été édité : il n'y a rien à rééditer.")
                 Else
-                    vues(entity) = histo.SuiviInitial
+                    vues(entity) = If(mode = ModeEditionDocument.Reedition, histo.EditHistoViewCollection.First(), histo.EditHistoViewCollection.Last())
                 End If
             Next
+            Dim entites As List(Of T) = _Elements.Where(Function(x) vues.ContainsKey(x)).ToList()
 
             Dim groupes As List(Of FacturationBaseGroupeDocument(Of T)) = GroupesDocuments(mode).ToList()
-            If _Elements.Count > 0 AndAlso groupes.Count > 0 Then PromptUserBeforePrinterChoice(mode)
+            If entites.Count > 0 AndAlso groupes.Count > 0 Then PromptUserBeforePrinterChoice(mode)
             Dim textes As New Dictionary(Of T, Text.StringBuilder)
             For Each groupe As FacturationBaseGroupeDocument(Of T) In groupes
                 For Each document In groupe.Documents
                     Using document
-                        For Each entity As T In _Elements
+                        For Each entity As T In entites
                             Dim texte As String = document.Fusionner(entity, mode, vues(entity))
                             If texte Is Nothing Then Continue For
                             If Not textes.ContainsKey(entity) Then textes(entity) = New Text.StringBuilder
@@ -192,7 +198,7 @@ Namespace Editions.Publipostages
             Next
 
             Dim fichiers As New List(Of String)
-            Dim produits As List(Of T) = _Elements.Where(Function(x) textes.ContainsKey(x)).ToList()
+            Dim produits As List(Of T) = entites.Where(Function(x) textes.ContainsKey(x)).ToList()
             If produits.Count > 0 Then
                 Directory.CreateDirectory(Parametres.DossierSortie)
                 Dim nom As String = Path.Combine(Parametres.DossierSortie, $"{CodeModele}_{Date.Now:yyyyMMdd-HHmmss-fffffff}")
