@@ -399,9 +399,12 @@ Namespace Objets
             End Get
         End Property
 
+        ''' <summary>
+        ''' The tiers the invoice was made for, as it was on the day it was made.
+        ''' </summary>
         Public ReadOnly Property Tiers As Tiers
             Get
-                Return ChargerTiers(NumeroTiers)
+                Return ChargerTiers(NumeroTiers, DateCreation)
             End Get
         End Property
 

@@ -41,8 +41,8 @@ Namespace Objets
         End Function
 
         ''' <summary>
-        ''' The tiers of a billing object as recorded today: a herd for a breeder, a plain tiers
-        ''' otherwise.
+        ''' The tiers of a billing object as recorded on that day (today by default): a herd for a
+        ''' breeder, a plain tiers otherwise.
         ''' </summary>
         Friend Function ChargerTiers(id As IdentifiantTiers, Optional dateRef As DateOnly = Nothing) As Tiers
             If id Is Nothing Then Return Nothing

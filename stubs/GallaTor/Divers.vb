@@ -84,8 +84,8 @@ Namespace GallaTor.Extensions
     Public Module Int32Extensions
 
         <Extension>
-        Public Function ToNumberString(value As Integer) As String
-            Return value.ToString("N0", CultureInfo.CurrentCulture)
+        Public Function ToNumberString(value As Integer, Optional decimals As Integer = 0) As String
+            Return value.ToString("N" & decimals, CultureInfo.CurrentCulture)
         End Function
 
         <Extension>

@@ -73,7 +73,9 @@ Public Class ControleLaitierTests
         Dim notifiees As New List(Of String)
         AddHandler ligne.PropertyChanged, Sub(s As Object, e As PropertyChangedEventArgs) notifiees.Add(e.PropertyName)
         ligne.LibelleNombreVPPassage2 = "44"
-        ligne.LibelleDatePassage1 = "2015-02-20"
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        ligne.LibelleDatePassage1 = "20/02/2015"
+        Globalization.CultureInfo.CurrentCulture = Globalization.CultureInfo.InvariantCulture
         Assert.Equal(42D, ligne.NombreVachesMoyenne)
         Assert.Equal(TypageProtocolePeseeCL.Robot, ligne.TypeProtocoleCalcule)
         Assert.Equal(1D, ligne.NombreLocationPreleveurRobot)

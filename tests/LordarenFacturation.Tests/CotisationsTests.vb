@@ -51,6 +51,7 @@ Public Class CotisationsTests
         Dim r = Lancer("editer", "CotisationOvineCaprineQuarelia", "2011", "PremierePrise", "9")
         Assert.Equal({"Lettre - Appel Cotisation Ovine/Caprine - Année 2011", "Appel Cotisation Elevage Quarelia - Année 2011"}, Titres(r.Sortie).Where(Function(t) Not t.StartsWith("Information")))
         Assert.Contains("COULEUR", r.Erreurs)
+        Assert.Equal({"40"}, Champ(r.Sortie, "REOVLA").Distinct())
         Assert.StartsWith("Lettre - Rappel Cotisation Ovine/Caprine", Titres(Lancer("editer", "CotisationOvineCaprineQuarelia", "2011", "PremierRappel", "9").Sortie)(0))
     End Sub
 

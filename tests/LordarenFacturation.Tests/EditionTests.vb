@@ -80,6 +80,13 @@ Public Class EditionTests
         avis.AjouterElement(Facture.Load(4))
         avis.AjouterElement(Facture.Load(2))
         Assert.Equal({2, 4}, avis.Elements.Select(Function(f) f.IdFacture))
+
+        ' A receipt of a herd that has ceased since is made out to its holder of the time.
+        Executer("INSERT INTO TIERS (Numero, TypeTiers, NumeroDetenteur, DateDebutActivite, DateFinActivite, Destinataire1) VALUES ('67000003', 1, '67000003', '2005-01-01', '2013-06-30', 'M. ANCIEN');
+                  INSERT INTO ADRESSE (Numero, TypeTiers, TypeAdresse, Destinataire1, AdresseSeule, CodePostal, Commune) VALUES ('67000003', 1, 'COURRIER', 'M. ANCIEN', '2 rue Haute', '67120', 'MOLSHEIM');
+                  CREATE TEMP TABLE t AS SELECT * FROM FACTURE WHERE IdFacture = 1; UPDATE t SET IdFacture = 17, Annee = 2012, Numero = '67000003', DateCreation = '2012-05-02'; INSERT INTO FACTURE SELECT * FROM t;
+                  INSERT INTO FACTURE_ARTICLE (IdFacture, Ligne, IdTarifArticle, NombreElement, MontantUnitBrutHT) VALUES (17, 1, 4, 2, 3.20);")
+        Assert.Contains("NomEleveur : M. ANCIEN", Documents(Lancer("editer", "RecuBovin", "2012", "Normal", "17").Sortie).Single())
     End Sub
 
     <Fact>
