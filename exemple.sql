@@ -138,9 +138,9 @@ INSERT INTO COTISATION (IdFacture, IdTypeCotisation, CodeModeSelection, Sequence
     (11, 6, 'LB', '5010100011', 45, 1), (12, 7, 'SQ', '5010100012', 80, 1), (13, 8, 'DTOC', '5110100013', 0, 0), (14, 9, 'LB', '3010300014', 0, 0), (15, 10, 'LB', '3010100015', 0, 0);
 INSERT INTO COTISATION_ARTICLE (IdFacture, CodeArticle, IdTarifArticle, NombreElement, MontantUnitBrutHT, Observations, Selectionne, Facultatif) VALUES
     (12, 'BASE', 11, 80, 1.10, NULL, 1, 0), (12, 'COUPDUR', 12, 80, 0.30, NULL, 1, 1);
--- Letters sent to herds and archived: a sheep and goat order form, a bovine holder letter, a C.P.B letter.
-INSERT INTO EDIT_HISTO (IdEditHisto, TypeDocument, CodeModele, CodeOrganisme, Annee, TypeLien, IdLien, Numero, TypeTiers, Archive) VALUES
-    (200, 9, 21005, 'CRAEL', 2009, 'Cheptel', '67000001', '67000001', 1, 'Bon de commande ovins/caprins (BS) - cheptel 67000001 - 20 boucles BS'),
-    (201, 12, 20001, 'CRAEL', 2009, 'Cheptel', '68000002', '68000002', 1, 'Courrier au nouveau détenteur bovin - cheptel 68000002'),
-    (202, 10, 20201, 'CRAEL', 2009, 'Cheptel', '67000001', '67000001', 1, 'Courrier de nouvelle adhésion C.P.B - cheptel 67000001');
+-- Letters sent to herds: a sheep and goat order form, a bovine holder letter, a C.P.B letter.
+INSERT INTO EDIT_HISTO (IdEditHisto, TypeDocument, CodeModele, CodeOrganisme, Annee, TypeLien, IdLien, Numero, TypeTiers) VALUES
+    (200, 9, 21005, 'CRAEL', 2009, 'Cheptel', '67000001', '67000001', 1),
+    (201, 12, 20001, 'CRAEL', 2009, 'Cheptel', '68000002', '68000002', 1),
+    (202, 10, 20201, 'CRAEL', 2009, 'Cheptel', '67000001', '67000001', 1);
 INSERT INTO EDIT_HISTO_SUIVI (IdEditHisto, Rang, DateHeureEdition) VALUES (200, 0, '2009-03-02 08:00:00'), (201, 0, '2009-05-04 08:00:00'), (202, 0, '2009-06-08 08:00:00');

@@ -78,11 +78,10 @@ CREATE TABLE IF NOT EXISTS COTISATION_ARTICLE (
 
 -- Edition history: one entry per billing object and kind of document, one row per edition (rank 0) and reminder.
 -- The edited object is TypeLien ('Facture', 'Commande', 'Adhesion', 'Tiers', or 'Cheptel' for the archived letters of a herd)
--- and IdLien (its id, or the tiers or herd number); Numero and TypeTiers are the tiers of the object; Archive is the text
--- of an archived letter.
+-- and IdLien (its id, or the tiers or herd number); Numero and TypeTiers are the tiers of the object.
 CREATE TABLE IF NOT EXISTS EDIT_HISTO (
     IdEditHisto INTEGER PRIMARY KEY AUTOINCREMENT, TypeDocument INTEGER NOT NULL, CodeModele INTEGER, CodeOrganisme TEXT, Annee INTEGER,
-    TypeLien TEXT NOT NULL, IdLien TEXT NOT NULL, Numero TEXT, TypeTiers INTEGER, Archive TEXT);
+    TypeLien TEXT NOT NULL, IdLien TEXT NOT NULL, Numero TEXT, TypeTiers INTEGER);
 CREATE TABLE IF NOT EXISTS EDIT_HISTO_SUIVI (
     IdEditHisto INTEGER NOT NULL REFERENCES EDIT_HISTO (IdEditHisto), Rang INTEGER NOT NULL, DateHeureEdition TEXT NOT NULL, CodeReponse TEXT);
 

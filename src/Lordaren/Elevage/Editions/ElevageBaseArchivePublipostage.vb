@@ -8,8 +8,8 @@ Imports Microsoft.Data.SqlClient
 Namespace Global.Lordaren.Elevage.Editions
 
     ''' <summary>
-    ''' A letter sent to a herd and archived when it was sent: an entry of the edition history
-    ''' (TypeLien 'Cheptel') that keeps the text of the letter.
+    ''' A letter sent to a herd: an entry of the edition history (TypeLien 'Cheptel') that links
+    ''' the herd and the model of the letter.
     ''' </summary>
     Public NotInheritable Class EditHistoElevage
         Inherits BaseEditHisto
@@ -21,18 +21,12 @@ Namespace Global.Lordaren.Elevage.Editions
             IdEditHisto = row.GetInteger("IdEditHisto")
             CodeModele = row.GetInteger("CodeModele")
             Annee = New Annee(row.GetInteger("Annee"))
-            Archive = row.GetString("Archive")
             _NumeroCheptel = row.GetString("IdLien")
         End Sub
 
         Public ReadOnly Property IdEditHisto As Integer
         Public ReadOnly Property CodeModele As Integer
         Public ReadOnly Property Annee As Annee
-
-        ''' <summary>
-        ''' The text of the letter as it was sent.
-        ''' </summary>
-        Public ReadOnly Property Archive As String
 
         ''' <summary>
         ''' The herd the letter was sent to, with its holder as of today.
@@ -44,7 +38,7 @@ Namespace Global.Lordaren.Elevage.Editions
         End Property
 
         ''' <summary>
-        ''' The archived letter of that history entry, or Nothing when the entry is not one.
+        ''' The herd letter of that history entry, or Nothing when the entry is not one.
         ''' </summary>
         Public Shared Function Load(idEditHisto As Integer) As EditHistoElevage
             Dim worker As Lordaren.Core.Data.NewLordarenDataWorker = Lordaren.Data.NewInterServicesDataWorker.NewInstance()
@@ -56,13 +50,14 @@ Namespace Global.Lordaren.Elevage.Editions
     End Class
 
     ''' <summary>
-    ''' An archived letter of the breeding service: its entities come from their history entries,
-    ''' and a run prints again, for each, the letter kept in the entry. Nothing new is recorded.
+    ''' An archived letter of the breeding service: its entities, herds, come from their history
+    ''' entries, and a run merges each again into the template of the model (Modeles/Elevage/
+    ''' CodeModele.doc), dated as the entry. Nothing new is recorded.
     ''' </summary>
     Public MustInherit Class ElevageBaseArchivePublipostage(Of T As Class)
 
         Private ReadOnly _Elements As New List(Of T)
-        Private ReadOnly _Archives As New Dictionary(Of T, String)
+        Private ReadOnly _Historiques As New Dictionary(Of T, EditHistoElevage)
 
         Protected Sub New(annee As Annee)
             ArgumentNullException.ThrowIfNull(annee)
@@ -95,19 +90,19 @@ Namespace Global.Lordaren.Elevage.Editions
         End Property
 
         ''' <summary>
-        ''' Adds the entity of a history entry of this model with the letter archived in it.
+        ''' Adds the entity of a history entry of this model.
         ''' </summary>
         Public Sub AjouterElementHistorique(edit As IEditHisto)
             Dim entity As T = LoadEntity(edit)
             If CType(edit, EditHistoElevage).CodeModele <> CodeModele Then Throw New ArgumentException($"Cet historique n'est pas un courrier {CodeModele}.", NameOf(edit))
             If entity Is Nothing Then Throw New ArgumentException("Le cheptel de cet historique n'existe plus.", NameOf(edit))
             If Not _Elements.Contains(entity) Then _Elements.Add(entity)
-            _Archives(entity) = CType(edit, EditHistoElevage).Archive
+            _Historiques(entity) = CType(edit, EditHistoElevage)
         End Sub
 
         ''' <summary>
-        ''' Writes again the archived letter of each entity, one output document each. Returns the
-        ''' files written.
+        ''' Writes again the letter of each herd, with its current holder, one output document each.
+        ''' Returns the files written.
         ''' </summary>
         Public Function Editer(mode As ModeEditionDocument) As IReadOnlyList(Of String)
             Dim fichiers As New List(Of String)
@@ -115,8 +110,15 @@ Namespace Global.Lordaren.Elevage.Editions
             Directory.CreateDirectory(Lordaren.Facturation.Parametres.DossierSortie)
             Dim nom As String = Path.Combine(Lordaren.Facturation.Parametres.DossierSortie, $"{CodeModele}_{Date.Now:yyyyMMdd-HHmmss-fffffff}")
             For i As Integer = 0 To _Elements.Count - 1
+                Dim herd As Cheptel = CType(CObj(_Elements(i)), Cheptel)
+                Dim document As New GallaTor.Office.Interop.WordDocument(Path.Combine(Lordaren.Core.Editions.ParametresEditions.DossierModeles, "Elevage", $"{CodeModele}.doc"))
+                document.FormFieldSetValue("NumCheptel", herd.NumeroCheptel.Numero)
+                document.FormFieldSetValue("NomEleveur", herd.Destinataire1)
+                document.FormFieldSetValue("Adresse", herd.AdresseSeuleFormatted)
+                document.FormFieldSetValue("CPVille", herd.CodePostalCommune)
+                document.FormFieldSetValue("DtEdition", _Historiques(_Elements(i)).EditHistoViewCollection.First().DateHeureEdition.ToShortDateString())
                 fichiers.Add($"{nom}_{i + 1}.txt")
-                File.WriteAllText(fichiers.Last(), $"===== {Titre} ====={Environment.NewLine}{_Archives(_Elements(i))}{Environment.NewLine}")
+                File.WriteAllText(fichiers.Last(), $"===== {Titre} ====={Environment.NewLine}{document.Texte()}")
             Next
             Return fichiers
         End Function
