@@ -12,7 +12,10 @@ Public Class AutresOrganismesTests
 
     <Fact>
     Public Sub CotisationDorbeTec_AppelStandardOuAvecFacultatifEtRappel()
+        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot ' || IdFacture WHERE IdFacture IN (11, 12)")
         Dim docs() As String = Documents(Lancer("editer", "CotisationBovineDorbeTec", "2015", "Normal", "11", "12").Sortie)
+        Assert.Contains("Cotisation GDS par bovin" & vbLf & "(Lot 11)", docs(0))
+        Assert.Contains("Caisse coup dur (facultative)" & vbLf & "(Lot 12)", docs(1))
         Assert.StartsWith("===== Appel de cotisation - DorbeTec", docs(0))
         Assert.Equal("FR76 1000 0000 0000 0000 0000 001", Ligne(docs(0), "Iban"))
         Assert.Equal("EXGDFRPP", Ligne(docs(0), "Bic"))
@@ -36,7 +39,9 @@ Public Class AutresOrganismesTests
 
     <Fact>
     Public Sub CotisationAtmVolaille_DocumentsDepuis2015EtRappel()
+        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot 14' WHERE IdFacture = 14")
         Dim doc As String = Documents(Lancer("editer", "CotisationAtmVolaille", "2015", "Edit", "14").Sortie).Single()
+        Assert.Contains("Cotisation ATM pour 1000 volailles" & vbLf & "(Lot 14)", doc)
         Assert.Equal(4, doc.Split("=====").Length \ 2)
         Assert.Contains("Attestation d'adhésion ATM", doc)
         Assert.Contains("(Copie compta.)", doc)
@@ -45,6 +50,7 @@ Public Class AutresOrganismesTests
         Dim rappel As String = Documents(Lancer("editer", "CotisationAtmVolaille", "2015", "Edit_2eEdition", "14").Sortie).Single()
         Assert.Equal(1, rappel.Split("=====").Length \ 2)
         Assert.Equal("1", Ligne(rappel, "Rg1"))
+        Assert.Single(Documents(Lancer("editer", "CotisationAtmVolaille", "2011", "Edit_2eEdition", "14").Sortie))
     End Sub
 
     <Fact>

@@ -119,6 +119,7 @@ Public Class ControleLaitierTests
         Assert.Equal(0D, lignes("67000001").NombreVachesMoyenne)
         Assert.Equal({22}, Codes(lignes("67000002")))
         Assert.Equal(11D, lignes("67000002").NombreVachesMoyenne)
+        Assert.Equal(4, lignes("67000002").NombrePassages)
         Assert.Equal({25}, Codes(lignes("67000003")))
         Assert.Equal(11, CInt(lignes("67000003").TypeProtocoleCalcule))
         Assert.Equal(0, CInt(lignes("67000003").TypeProtocoleFacture))
@@ -155,6 +156,9 @@ Public Class ControleLaitierTests
         Assert.Equal(("P", 1D, 1D), (lignes("67000001").TypeFacture, lignes("67000001").NombreLocationPreleveurRobot, lignes("67000001").NombreCotisationBase))
         Assert.Equal(("F", 0.5D, 1D), (lignes("67000002").TypeFacture, lignes("67000002").NombreLocationPreleveurRobot, lignes("67000002").NombreCotisationBase))
         Assert.Equal({11, 12}, Codes(lignes("67000002")))
+        Dim copie As ControleLaitierQuarelia = lignes("67000002").Copy()
+        copie.LibelleNombreVPPassage1 = "31"
+        Assert.Equal({11, 12}, Codes(copie))
         Assert.Equal((False, 0D, 0D), (lignes("67000003").LocationPreleveurRobot, lignes("67000003").NombreLocationPreleveurRobot, lignes("67000003").NombreCotisationBase))
         Assert.Equal((False, 0D, 0.5D), (lignes("67000004").LocationPreleveurRobot, lignes("67000004").NombreLocationPreleveurRobot, lignes("67000004").NombreCotisationBase))
     End Sub

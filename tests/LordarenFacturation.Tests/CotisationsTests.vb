@@ -19,8 +19,11 @@ Public Class CotisationsTests
 
     <Fact>
     Public Sub CotisationBovine_PremiereEditionReimpressionEtRappels()
+        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot 8' WHERE IdFacture = 8 AND Ligne = 1")
         Dim r = Lancer("editer", "CotisationBovineQuarelia", "2013", "PremierePrise", "8")
         Assert.Equal(3, Titres(r.Sortie).Length)
+        Assert.Contains("Cotisation de base" & vbLf & "(Lot 8)", Documents(r.Sortie).Single())
+        Assert.StartsWith("3." & vbTab & "Votre livre des bovins", Champ(r.Sortie, "Complement1Titre").Single())
         Assert.StartsWith("Liste d", Titres(r.Sortie)(1))
         Assert.Equal({"751.20 €"}, Champ(r.Sortie, "Montant1"))
         Assert.Contains(New Date(2013, 3, 15).ToShortDateString(), Champ(r.Sortie, "DtLimite"))
@@ -42,6 +45,7 @@ Public Class CotisationsTests
     Public Sub CotisationBovineForfait_AppelEtRappel()
         Dim r = Lancer("editer", "CotisationBovineForfaitQuarelia", "2010", "PremierePrise", "10")
         Assert.StartsWith("Lettre - Appel Cotisation Bovine Forfaitaire", Titres(r.Sortie)(0))
+        Assert.StartsWith("4." & vbTab & "A l'automne 2009", Champ(r.Sortie, "Complement1A").Single())
         Assert.Contains("Appel Cotisation Elevage Quarelia - Année 2010", Titres(r.Sortie))
         Assert.StartsWith("Lettre - Rappel Cotisation Bovine", Titres(Lancer("editer", "CotisationBovineForfaitQuarelia", "2010", "PremierRappel", "10").Sortie)(0))
     End Sub

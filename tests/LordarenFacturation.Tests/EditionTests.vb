@@ -28,7 +28,7 @@ Public Class EditionTests
         Assert.Contains("NumRecu : CRAEL/2013/000015", doc)
         Assert.Contains("NomEleveur : EARL DU TILLEUL - M. HOFFMANN" & vbLf & "Adresse : Ferme du Tilleul, Lieu-dit Bruch", doc.Replace(vbCr, ""))
         Assert.Contains($"DtPaiement : {New DateOnly(2013, 3, 5).ToShortDateString()}" & vbLf & "ModePaiement : Chèque", doc.Replace(vbCr, ""))
-        Assert.Contains("10 | Boucle électronique\n(Lot de mars) | 3.20 € | 32.00 € | 2", doc)
+        Assert.Contains("10 | Boucle électronique" & vbLf & "(Lot de mars) | 3.20 € | 32.00 € | 2", doc)
         Assert.Contains("Total TTC | 38.40 €", doc)
 
         Assert.Empty(Documents(Lancer("editer", "RecuBovin", "2013", "Normal", "1").Sortie))
@@ -52,11 +52,22 @@ Public Class EditionTests
         Assert.Contains("Remise : Remise 3.00 %", docs(1))
         Assert.Contains("2.50 | Passage du contrôleur | 12.50 € | 12.125 € | 30.31 € | 1", docs(1))
         Assert.Single(Lire("SELECT * FROM EDIT_HISTO WHERE TypeDocument = 2 AND TypeLien = 'Facture' AND IdLien = '3'").Rows)
+
+        ' Outside the C.L category, the observations go on a second line under the label.
+        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot 4' WHERE IdFacture = 4")
+        Dim r = Lancer("editer", "AvisPrelevementAutoBovin", "2013", "Normal", "4")
+        Assert.Contains("1 | Cotisation de base" & vbLf & "(Lot 4) | 80.00 € | 78.400 €", Documents(r.Sortie).Single())
+        Executer("UPDATE FACTURE SET TauxRemiseFacture = 0 WHERE IdFacture = 4")
+        Dim histo As String = r.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Assert.Contains("1 | Cotisation de base" & vbLf & "(Lot 4) | 80.00 € | 80.00 €", Documents(Lancer("reediter", "AvisPrelevementAutoBovin", histo, "Reedition").Sortie).Single())
     End Sub
 
     <Fact>
     Public Sub AvisPrelevementCotisation_ParCotisationOuParFacture()
-        Assert.Contains("TypeAvis : Cotisation bovine - Campagne 2013", Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2013", "Normal", "4", "--facture").Sortie).Single())
+        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot 4' WHERE IdFacture = 4")
+        Dim doc As String = Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2013", "Normal", "4", "--facture").Sortie).Single()
+        Assert.Contains("TypeAvis : Cotisation bovine - Campagne 2013", doc)
+        Assert.Contains("Cotisation de base" & vbLf & "(Lot 4)", doc)
         Assert.Empty(Documents(Lancer("editer", "AvisPrelevementAutoCotisationBovine", "2013", "Normal", "4").Sortie))
 
         Dim avis As New AvisPrelevementAutoCotisationOC(Nothing, New Annee(2013))

@@ -37,7 +37,9 @@ Public Class LettresTests
 
     <Fact>
     Public Sub DetailTitre_CopieDuTitreDesFacturesFacturees()
+        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot 5' WHERE IdFacture = 5")
         Dim doc As String = Documents(Lancer("editer", "DetailTitre", "2013", "Normal", "5", "1").Sortie).Single()
+        Assert.Contains("20 | Boucle électronique" & vbLf & "(Lot 5)", doc)
         Assert.Contains("NumTitreComplet : 2013/T000043", doc)
         Assert.Contains("NumDemFact : DF 000012", doc)
         Assert.Contains("Total TTC | 76.80 €", doc)
@@ -52,7 +54,7 @@ Public Class LettresTests
         Assert.Contains("NbRappel : 2", docs(1))
         Assert.Contains($"DatesRappel : {New Date(2011, 4, 15).ToShortDateString()}, {New Date(2011, 6, 15).ToShortDateString()}", docs(1))
         Assert.Contains("Espece1 : Bovins (Forfait)", docs(2))
-        Assert.Contains("1 | C.V.O transférée à l'A.T.M\n(Transfert 2011) | 12.00 € | 12.00 € | 2", docs(2))
+        Assert.Contains("1 | C.V.O transférée à l'A.T.M" & vbLf & "(Transfert 2011) | 12.00 € | 12.00 € | 2", docs(2))
         Assert.Contains("Total TTC | 110.40 €", docs(2))
 
         Executer("UPDATE FACTURE SET Annee = 2010 WHERE IdFacture = 6; UPDATE TYPE_COTISATION SET Campagne = 2010 WHERE IdTypeCotisation = 2")

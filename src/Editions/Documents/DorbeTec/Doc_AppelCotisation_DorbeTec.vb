@@ -217,7 +217,7 @@ Friend NotInheritable Class Doc_AppelCotisation_DorbeTec
                     If String.IsNullOrEmpty(article.Observations) Then
                         .TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, article.TarifArticleLibelle)
                     Else
-                        .TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, "{0}\n({1})".ToFormatInvariant(article.TarifArticleLibelle, article.Observations))
+                        .TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, ("{0}" & vbLf & "({1})").ToFormatInvariant(article.TarifArticleLibelle, article.Observations))
                     End If
                     'Le tarif en prix unitaire HT
                     .TableauSetValeurCellule("Tableau_Articles", 2 + index, 3, article.TarifArticleMontantUnitHT.ToCurrencyString(2))

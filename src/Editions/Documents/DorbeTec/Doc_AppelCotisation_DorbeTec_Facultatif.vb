@@ -326,7 +326,7 @@ Namespace Editions.Documents.DorbeTec
                     If String.IsNullOrEmpty(Article.Observations) Then
                         .TableauSetValeurCellule("Tableau_Articles", 2 + Ligne, 2, Article.TarifArticleLibelle)
                     Else
-                        .TableauSetValeurCellule("Tableau_Articles", 2 + Ligne, 2, StringExtensions.ToFormatInvariant("{0}\n({1})",
+                        .TableauSetValeurCellule("Tableau_Articles", 2 + Ligne, 2, StringExtensions.ToFormatInvariant("{0}" & vbLf & "({1})",
                                 Article.TarifArticleLibelle, Article.Observations))
                     End If
                     .TableauSetValeurCellule("Tableau_Articles", 2 + Ligne, 3, Article.TarifArticleMontantUnitHT.ToCurrencyString(2))

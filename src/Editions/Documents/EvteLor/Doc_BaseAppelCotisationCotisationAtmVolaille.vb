@@ -154,7 +154,7 @@ Namespace Editions.Documents.EvteLor
                         If String.IsNullOrEmpty(article.Observations) Then
                             .TableauSetValeurCellule("Tableau_Articles", 2 + i, 2, article.TarifArticleLibelle)
                         Else
-                            .TableauSetValeurCellule("Tableau_Articles", 2 + i, 2, "{0}\n({1})".ToFormatInvariant(article.TarifArticleLibelle, article.Observations))
+                            .TableauSetValeurCellule("Tableau_Articles", 2 + i, 2, ("{0}" & vbLf & "({1})").ToFormatInvariant(article.TarifArticleLibelle, article.Observations))
                         End If
                         If article.TarifArticleRefTypeSpecial = "CVOV" Or
                            article.TarifArticleRefTypeSpecial = "CDVO" Then

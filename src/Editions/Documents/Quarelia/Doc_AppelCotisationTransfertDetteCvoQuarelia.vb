@@ -151,7 +151,7 @@ Namespace Editions.Documents.Quarelia
                 If String.IsNullOrEmpty(regroupementArticle.Observations) Then
                     doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, regroupementArticle.TarifArticleLibelle)
                 Else
-                    doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, "{0}\n({1})".ToFormatInvariant(regroupementArticle.TarifArticleLibelle, regroupementArticle.Observations))
+                    doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, ("{0}" & vbLf & "({1})").ToFormatInvariant(regroupementArticle.TarifArticleLibelle, regroupementArticle.Observations))
                 End If
 
                 doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 3, regroupementArticle.TarifArticleMontantUnitHT.ToCurrencyString(2))

@@ -163,7 +163,7 @@ Namespace Editions.Documents.Quarelia
                     If String.IsNullOrEmpty(article.Observations) Or facture.CodeCategoriePrestation = "CLAIT" Then
                         doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, article.TarifArticleLibelle)
                     Else
-                        doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, "{0}\n({1})".ToFormatInvariant(article.TarifArticleLibelle, article.Observations))
+                        doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 2, ("{0}" & vbLf & "({1})").ToFormatInvariant(article.TarifArticleLibelle, article.Observations))
                     End If
 
                     doc.TableauSetValeurCellule("Tableau_Articles", 2 + index, 3, article.TarifArticleMontantUnitHT.ToCurrencyString(2))

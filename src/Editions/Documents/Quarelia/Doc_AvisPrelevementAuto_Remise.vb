@@ -155,7 +155,7 @@ Namespace Editions.Documents.Quarelia
                         If String.IsNullOrEmpty(a.Observations) Or facture.CodeCategoriePrestation = "CLAIT" Then
                             .TableauSetValeurCellule("Tableau_Articles", 2 + cpt, 2, a.TarifArticleLibelle)
                         Else
-                            .TableauSetValeurCellule("Tableau_Articles", 2 + cpt, 2, "{0}\n({1})".ToFormatInvariant(a.TarifArticleLibelle, a.Observations))
+                            .TableauSetValeurCellule("Tableau_Articles", 2 + cpt, 2, ("{0}" & vbLf & "({1})").ToFormatInvariant(a.TarifArticleLibelle, a.Observations))
                         End If
                         .TableauSetValeurCellule("Tableau_Articles", 2 + cpt, 3, a.MontantUnitBrutHT.ToCurrencyString(2))
                         ' The total unit amount is printed with three decimals, while the other

@@ -141,7 +141,7 @@ Namespace Editions.Documents.Quarelia
       Else
        ' Observations go on a second line, in parentheses, under the tariff label.
        .TableauSetValeurCellule("Tableau_Articles", 2 + i, 2,
-        "{0}\n({1})".ToFormatInvariant(
+        ("{0}" & vbLf & "({1})").ToFormatInvariant(
          Article.TarifArticleLibelle,
          Article.Observations))
       End If

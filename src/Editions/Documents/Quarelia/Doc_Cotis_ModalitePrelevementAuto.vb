@@ -45,9 +45,9 @@ Namespace Editions.Documents.Quarelia
             Dim cotisation As Cotisation = e.DataEntity
             Dim facture As Facture = cotisation.Facture
 
-            ' Only natural persons get this notice, and invoices of type "P" are skipped whatever
+            ' Only breeders get this notice, and invoices of type "P" are skipped whatever
             ' the species.
-            If facture.Tiers.NumeroTiers.TypeTiers <> TypeTiersEnum.PersonnePhysique OrElse cotisation.TypeFacture = "P" Then
+            If facture.Tiers.NumeroTiers.TypeTiers <> TypeTiersEnum.Eleveur OrElse cotisation.TypeFacture = "P" Then
                 e.Cancel = True
                 Return
             End If

@@ -147,7 +147,7 @@ Namespace Editions.Documents.Quarelia
                     If String.IsNullOrEmpty(article.Observations) Or facture.CodeCategoriePrestation = "CLAIT" Then
                         .TableauSetValeurCellule("Tableau_Articles", 2 + indexLigne, 2, article.TarifArticleLibelle)
                     Else
-                        .TableauSetValeurCellule("Tableau_Articles", 2 + indexLigne, 2, StringExtensions.ToFormatInvariant("{0}\n({1})", article.TarifArticleLibelle, article.Observations))
+                        .TableauSetValeurCellule("Tableau_Articles", 2 + indexLigne, 2, StringExtensions.ToFormatInvariant("{0}" & vbLf & "({1})", article.TarifArticleLibelle, article.Observations))
                     End If
                     .TableauSetValeurCellule("Tableau_Articles", 2 + indexLigne, 3, article.TarifArticleMontantUnitHT.ToCurrencyString(2))
                     .TableauSetValeurCellule("Tableau_Articles", 2 + indexLigne, 4, article.Net.HT.ToCurrencyString(2))

@@ -232,7 +232,7 @@ ImprimerCourrier:
                         ' Index starts at 4 in the 2010 template. The register item takes 4 and
                         ' pushes the debit item to 5. When the register item is absent, the debit
                         ' item is numbered 4.
-                        InfoEnvoi = "{0}.\tVotre livre des bovins pour 2009.".ToFormatInvariant(Index)
+                        InfoEnvoi = ("{0}." & vbTab & "Votre livre des bovins pour 2009.").ToFormatInvariant(Index)
                         Index += 1
                     End If
                 Else
@@ -260,14 +260,14 @@ ImprimerCourrier:
                         ' A new debit is only proposed when the net amount including tax is at
                         ' least 100. Below that, no debit paragraph is printed.
                         If Facture.Net.Ttc >= 100 Then
-                            InfoTitrePrel = "{1}.\tUne autorisation de pr�l�vement, � retourner � la place de votre r�glement avant le {0}, si vous souhaitez b�n�ficier de ce mode de paiement et de ses avantages (remise de 3 % sur votre cotisation).".ToFormatInvariant(Facture.DateLimitePaiement.ToShortDateString, Index)
+                            InfoTitrePrel = ("{1}." & vbTab & "Une autorisation de pr�l�vement, � retourner � la place de votre r�glement avant le {0}, si vous souhaitez b�n�ficier de ce mode de paiement et de ses avantages (remise de 3 % sur votre cotisation).").ToFormatInvariant(Facture.DateLimitePaiement.ToShortDateString, Index)
                             InfoTextePrel = String.Empty
                         Else
                             InfoTitrePrel = String.Empty
                             InfoTextePrel = String.Empty
                         End If
                     Else
-                        InfoTitrePrel = "{0}.\tA l'automne 2009, vous avez choisi de ne pas demander l'extension du pr�l�vement automatique � l'Identification Bovine. Vous pouvez n�anmoins revenir sur votre choix et b�n�ficier du pr�l�vement automatique".ToFormatInvariant(Index)
+                        InfoTitrePrel = ("{0}." & vbTab & "A l'automne 2009, vous avez choisi de ne pas demander l'extension du pr�l�vement automatique � l'Identification Bovine. Vous pouvez n�anmoins revenir sur votre choix et b�n�ficier du pr�l�vement automatique").ToFormatInvariant(Index)
                         ' In 2010 the contact deadline is 15 days before the payment limit. From
                         ' 2011 on it is 7 days before. Example: a limit on day 30 of a month gives
                         ' day 15 here and day 23 from 2011.
@@ -453,7 +453,7 @@ ImprimerCourrier:
                 If EditLbAnneePrec Is Nothing Then
                     InfoLBIT1 = String.Empty : InfoLBIT2 = String.Empty : InfoLBIT3 = String.Empty
                 Else
-                    InfoLBIT1 = "{0}.\tVotre livre des bovins et votre r�capitulatif fiscal pour 2010.".ToFormatInvariant(Index)
+                    InfoLBIT1 = ("{0}." & vbTab & "Votre livre des bovins et votre r�capitulatif fiscal pour 2010.").ToFormatInvariant(Index)
                     InfoLBIT2 = "Le livre des bovins et le r�capitualitif fiscal vous sont envoy�s par d�faut pour l'ann�e 2010 (01/01 au 31/12)."
                     InfoLBIT3 = "A compter de cette ann�e, nous vous proposons de vous envoyer ces documents en fonction de vos besoins, en particulier comptables. Si vous �tes int�ress�, pensez � nous retourner le document pr�vu � cet effet !"
                     Index += 1
@@ -475,7 +475,7 @@ ImprimerCourrier:
                     End If
                     If ProposerRemiseN98 Then
                         If Facture.Net.Ttc >= 100 Then
-                            InfoTitrePrel = "{0}.\tUn nouveau mode de paiement : le pr�l�vement automatique.".ToFormatInvariant(Index)
+                            InfoTitrePrel = ("{0}." & vbTab & "Un nouveau mode de paiement : le pr�l�vement automatique.").ToFormatInvariant(Index)
                             InfoTextePrel = "Pour payer cette cotisation, nous vous proposons depuis 2010 de souscrire au pr�l�vement automatique et de b�n�ficier d'une remise de 3 % sur cette somme."
                             ' The deadline to ask for a debit mandate is 7 days before the payment
                             ' limit.
@@ -486,7 +486,7 @@ ImprimerCourrier:
                             InfoTexteComp3 = String.Empty
                         End If
                     Else
-                        InfoTitrePrel = "{0}.\tPayer cette cotisation par pr�l�vement automatique, c'est encore possible !".ToFormatInvariant(Index)
+                        InfoTitrePrel = ("{0}." & vbTab & "Payer cette cotisation par pr�l�vement automatique, c'est encore possible !").ToFormatInvariant(Index)
                         InfoTextePrel = "Vous avez souscrit au pr�l�vement automatique pour d'autres prestations de la Maison Exemple des Producteurs."
                         InfoTexteComp3 = "Si vous souhaitez inclure la cotisation I.P.P � votre autorisation de pr�l�vement et b�n�ficier de la remise de 3 %, vous pouvez nous contacter au 01.99.00.11.11 avant le {0}.".ToFormatInvariant(Facture.DateLimitePaiement.AddDays(-7).ToShortDateString)
                     End If
@@ -669,7 +669,7 @@ ImprimerCourrier:
 
                 ' Le LBIT.
                 If EditLbAnneePrec IsNot Nothing Then
-                    ListeEnPlus.Enqueue("{0}.\tVotre livre des bovins et votre r�capitulatif fiscal pour 2011.".ToFormatInvariant(Index))
+                    ListeEnPlus.Enqueue(("{0}." & vbTab & "Votre livre des bovins et votre r�capitulatif fiscal pour 2011.").ToFormatInvariant(Index))
                     ListeEnPlus.Enqueue("Le livre des bovins et le r�capitualitif fiscal vous sont envoy�s par d�faut pour l'ann�e 2011 (01/01 au 31/12).")
                     ' Unlike 2011, the third register line gives a phone number instead of asking
                     ' for a return form.
@@ -692,7 +692,7 @@ ImprimerCourrier:
                     End If
                     If ProposerRemiseN98 Then
                         If Facture.Net.Ttc >= 100 Then
-                            ListeEnPlus.Enqueue("{0}.\tUn nouveau mode de paiement : le pr�l�vement automatique.".ToFormatInvariant(Index))
+                            ListeEnPlus.Enqueue(("{0}." & vbTab & "Un nouveau mode de paiement : le pr�l�vement automatique.").ToFormatInvariant(Index))
                             ListeEnPlus.Enqueue("Pour payer cette cotisation, nous vous proposons depuis 2010 de souscrire au pr�l�vement automatique et de b�n�ficier d'une remise de 3 % sur cette somme.")
                             ListeEnPlus.Enqueue("Si vous �tes int�ress�, vous pouvez nous contacter au 01.99.00.11.11 avant le {0}. Vous recevrez ensuite les documents n�cessaires � la mise en place de ce pr�l�vement automatique.".ToFormatInvariant(Facture.DateLimitePaiement.AddDays(-7).ToShortDateString))
                             ' The branch for Net.Ttc below 100 enqueues nothing and leaves Index
@@ -700,7 +700,7 @@ ImprimerCourrier:
                             Index += 1
                         End If
                     Else
-                        ListeEnPlus.Enqueue("{0}.\tPayer cette cotisation par pr�l�vement automatique, c'est encore possible !".ToFormatInvariant(Index))
+                        ListeEnPlus.Enqueue(("{0}." & vbTab & "Payer cette cotisation par pr�l�vement automatique, c'est encore possible !").ToFormatInvariant(Index))
                         ListeEnPlus.Enqueue("Vous avez souscrit au pr�l�vement automatique pour d'autres prestations de la Maison Exemple des Producteurs.")
                         ListeEnPlus.Enqueue("Si vous souhaitez inclure la cotisation I.P.G � votre autorisation de pr�l�vement et b�n�ficier de la remise de 3 %, vous pouvez nous contacter au 01.99.00.11.11 avant le {0}.".ToFormatInvariant(Facture.DateLimitePaiement.AddDays(-7).ToShortDateString))
                         Index += 1
@@ -711,7 +711,7 @@ ImprimerCourrier:
                 If Cotisation.AvecFactBouclesN10 Or Cotisation.AvecFactBouclesR2Elec Then
                     ' The ear-tag paragraph is always the last one queued. That is why Index is
                     ' not incremented after it.
-                    ListeEnPlus.Enqueue("{0}.\tLa liste des boucles �lectroniques command�es en 2011.".ToFormatInvariant(Index))
+                    ListeEnPlus.Enqueue(("{0}." & vbTab & "La liste des boucles �lectroniques command�es en 2011.").ToFormatInvariant(Index))
                     ListeEnPlus.Enqueue("Comme pr�vu, l'appel de cotisation 2012 comporte cette ann�e la refacturation du surco�t des boucles �l�ctroniques que vous avez command� en 2011.")
                     ListeEnPlus.Enqueue("Vous trouverez ci-joint une liste d�taillant l'ensemble des boucles qui vous sont refactur�es au titre de 2011.")
                 End If
@@ -870,7 +870,7 @@ ImprimerCourrier:
 
                 ' Le LBIT.
                 If EditLbAnneePrec IsNot Nothing Then
-                    ListeEnPlus.Enqueue("{0}.\tVotre livre des bovins et votre r�capitulatif fiscal pour 2012.".ToFormatInvariant(Index))
+                    ListeEnPlus.Enqueue(("{0}." & vbTab & "Votre livre des bovins et votre r�capitulatif fiscal pour 2012.").ToFormatInvariant(Index))
                     ListeEnPlus.Enqueue("Le livre des bovins et le r�capitualitif fiscal vous sont envoy�s par d�faut pour l'ann�e 2012 (01/01 au 31/12).")
                     ListeEnPlus.Enqueue("Depuis 2011, nous vous proposons de vous envoyer ces documents � un autre moment de l'ann�e, en fonction de vos besoins, en particulier comptables. Si vous �tes int�ress�, merci de nous contacter au " & Telephone & ".")
                     Index += 1
@@ -889,13 +889,13 @@ ImprimerCourrier:
                     End If
                     If ProposerRemiseN98 Then
                         If Facture.Net.Ttc >= 100 Then
-                            ListeEnPlus.Enqueue("{0}.\tUn nouveau mode de paiement : le pr�l�vement automatique.".ToFormatInvariant(Index))
+                            ListeEnPlus.Enqueue(("{0}." & vbTab & "Un nouveau mode de paiement : le pr�l�vement automatique.").ToFormatInvariant(Index))
                             ListeEnPlus.Enqueue("Pour payer cette cotisation, nous vous proposons depuis 2010 de souscrire au pr�l�vement automatique et de b�n�ficier d'une remise de 3 % sur cette somme.")
                             ListeEnPlus.Enqueue("Si vous �tes int�ress�, vous pouvez nous contacter au 01.99.00.11.11 avant le {0}. Vous recevrez ensuite les documents n�cessaires � la mise en place de ce pr�l�vement automatique.".ToFormatInvariant(Facture.DateLimitePaiement.AddDays(-7).ToShortDateString))
                             Index += 1
                         End If
                     Else
-                        ListeEnPlus.Enqueue("{0}.\tPayer cette cotisation par pr�l�vement automatique, c'est encore possible !".ToFormatInvariant(Index))
+                        ListeEnPlus.Enqueue(("{0}." & vbTab & "Payer cette cotisation par pr�l�vement automatique, c'est encore possible !").ToFormatInvariant(Index))
                         ListeEnPlus.Enqueue("Vous avez souscrit au pr�l�vement automatique pour d'autres prestations de la Maison Exemple des Producteurs.")
                         ListeEnPlus.Enqueue("Si vous souhaitez inclure la cotisation I.P.G � votre autorisation de pr�l�vement et b�n�ficier de la remise de 3 %, vous pouvez nous contacter au 01.99.00.11.11 avant le {0}.".ToFormatInvariant(Facture.DateLimitePaiement.AddDays(-7).ToShortDateString))
                         Index += 1
@@ -906,7 +906,7 @@ ImprimerCourrier:
                 If Cotisation.AvecFactBouclesN10 Or Cotisation.AvecFactBouclesR2Elec Then
                     ' The tags listed are those ordered in the year before the cotisation, which
                     ' is refactured on this call.
-                    ListeEnPlus.Enqueue("{0}.\tLa liste des boucles �lectroniques command�es en 2012.".ToFormatInvariant(Index))
+                    ListeEnPlus.Enqueue(("{0}." & vbTab & "La liste des boucles �lectroniques command�es en 2012.").ToFormatInvariant(Index))
                     ListeEnPlus.Enqueue("Comme pr�vu, l'appel de cotisation 2013 comporte cette ann�e la refacturation du surco�t des boucles �l�ctroniques que vous avez command� en 2012.")
                     ListeEnPlus.Enqueue("Vous trouverez ci-joint une liste d�taillant l'ensemble des boucles qui vous sont refactur�es au titre de 2012.")
                 End If

@@ -174,7 +174,7 @@ Namespace Editions.Documents.Quarelia
                         complement1 = String.Empty
                     Else
                         .FormFieldSetValue("EstInternet", String.Empty)
-                        complement1 = "{0}.\tVotre livre des bovins pour 2009.".ToFormatInvariant(compteurComplement)
+                        complement1 = ("{0}." & vbTab & "Votre livre des bovins pour 2009.").ToFormatInvariant(compteurComplement)
                         compteurComplement += 1
                     End If
                 Else
@@ -205,7 +205,7 @@ Namespace Editions.Documents.Quarelia
                         ' least 100.
                         If fac.Net.Ttc() >= 100 Then
                             ' On demande l'autorisation de pr�l�vement automatique
-                            complement2 = "{1}.\tUne autorisation de pr�l�vement, � retourner � la place de votre r�glement avant le {0}, si vous souhaitez b�n�ficier de ce mode de paiement et de ses avantages (remise de 3 % sur votre cotisation).".ToFormatInvariant(fac.DateLimitePaiement.ToShortDateString(), compteurComplement)
+                            complement2 = ("{1}." & vbTab & "Une autorisation de pr�l�vement, � retourner � la place de votre r�glement avant le {0}, si vous souhaitez b�n�ficier de ce mode de paiement et de ses avantages (remise de 3 % sur votre cotisation).").ToFormatInvariant(fac.DateLimitePaiement.ToShortDateString(), compteurComplement)
                             complement2Suite = String.Empty
                         Else
                             ' On ne notifie rien
@@ -213,7 +213,7 @@ Namespace Editions.Documents.Quarelia
                             complement2Suite = String.Empty
                         End If
                     Else
-                        complement2 = "{0}.\tA l'automne 2009, vous avez choisi de ne pas demander l'extension du pr�l�vement automatique � l'Identification Bovine. Vous pouvez n�anmoins revenir sur votre choix et b�n�ficier du pr�l�vement automatique".ToFormatInvariant(compteurComplement)
+                        complement2 = ("{0}." & vbTab & "A l'automne 2009, vous avez choisi de ne pas demander l'extension du pr�l�vement automatique � l'Identification Bovine. Vous pouvez n�anmoins revenir sur votre choix et b�n�ficier du pr�l�vement automatique").ToFormatInvariant(compteurComplement)
                         ' The contact deadline is 15 days before the payment deadline, e.g. a
                         ' deadline of 31/03 gives 16/03.
                         complement2Suite = "et de la remise de 3 % sur cette cotisation. Si tel est le cas, merci de nous contacter au 01.23.45.67.89 avant le {0}.".ToFormatInvariant(fac.DateLimitePaiement.AddDays(-15).ToShortDateString())

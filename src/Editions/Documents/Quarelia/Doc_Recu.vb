@@ -159,7 +159,7 @@ Namespace Editions.Documents.Quarelia
                     If String.IsNullOrEmpty(art.Observations) Or facture.CodeCategoriePrestation = "CLAIT" Then
                         .TableauSetValeurCellule("Tableau_Articles", 2 + icntLigneTA, 2, art.TarifArticleLibelle)
                     Else
-                        .TableauSetValeurCellule("Tableau_Articles", 2 + icntLigneTA, 2, "{0}\n({1})".ToFormatInvariant(art.TarifArticleLibelle, art.Observations))
+                        .TableauSetValeurCellule("Tableau_Articles", 2 + icntLigneTA, 2, ("{0}" & vbLf & "({1})").ToFormatInvariant(art.TarifArticleLibelle, art.Observations))
                     End If
                     .TableauSetValeurCellule("Tableau_Articles", 2 + icntLigneTA, 3, art.TarifArticleMontantUnitHT.ToCurrencyString(2))
                     .TableauSetValeurCellule("Tableau_Articles", 2 + icntLigneTA, 4, art.Net.HT.ToCurrencyString(2))

@@ -18,9 +18,8 @@ Friend NotInheritable Class Grp_CotisationAtmVolaille_Rappel : Inherits GrpBaseC
 	''' <exception cref="ArgumentNullException">Si l'ann�e est <see langword="Nothing"/>.</exception>
 	Public Sub New(services As IServiceProvider, annee As Annee)
 		MyBase.New(annee)
-		' Strictly greater. A 2011 edition, though listed in Annees, gets no document, while 2012
-		' onward does.
-		If annee > 2011 Then
+		' Every year listed in Annees, 2011 onward, gets the document.
+		If annee >= 2011 Then
 			' Standard model, not one of the numbered models used by the 2010 groups.
 			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument.Standard)
 				MyBase.AddDocument(doc)

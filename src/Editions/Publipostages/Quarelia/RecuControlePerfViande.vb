@@ -17,7 +17,7 @@ Namespace Editions.Publipostages.Quarelia
 		End Sub
 
 		Public Sub New(ByVal services As IServiceProvider, ByVal annee As GallaTor.Objets.References.Annee)
-			MyBase.New(New Lordaren.Facturation.Editions.GroupeDocuments.Quarelia.Grp_Recu_ControlePerfViande(Nothing, annee))
+			MyBase.New(New Lordaren.Facturation.Editions.GroupeDocuments.Quarelia.Grp_Recu_ControlePerfViande(services, annee))
 		End Sub
 
 #End Region

@@ -38,7 +38,7 @@ Namespace Objets.Extractions.Quarelia
 
         Private _Passages As RefletCLCollection
         Private _Errors As New ProcessErrorCollection
-        Private ReadOnly _CatPrest As Facturation.Objets.CategoriePrestation
+        Private _CatPrest As Facturation.Objets.CategoriePrestation
 
         Private WithEvents _Controle1 As PassageCL
         Private WithEvents _Controle2 As PassageCL
@@ -233,6 +233,7 @@ With writer
 .Write(_AvecReducConseil)
 .WriteOptimized(_NbLocationPreleveurRobot)
 .WriteOptimized(Commentaire)
+.WriteObject(_CatPrest)
 End With
 End Sub
 
@@ -298,6 +299,7 @@ _TypeConseilFacture = CType(.ReadObject(), TypageConseilCL)
 _AvecReducConseil = .ReadBoolean()
 _NbLocationPreleveurRobot = .ReadOptimizedDecimal()
 Commentaire = .ReadOptimizedString()
+_CatPrest = CType(.ReadObject(), Facturation.Objets.CategoriePrestation)
 End With
 End Sub
 
@@ -532,8 +534,8 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
 
     Public ReadOnly Property NombrePassages As Integer
         Get
-            If _Contrats IsNot Nothing Then
-                Return _Contrats.Count
+            If _Passages IsNot Nothing Then
+                Return _Passages.Count
             End If
             Return 0
         End Get
