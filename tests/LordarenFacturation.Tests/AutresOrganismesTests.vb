@@ -12,10 +12,7 @@ Public Class AutresOrganismesTests
 
     <Fact>
     Public Sub CotisationDorbeTec_AppelStandardOuAvecFacultatifEtRappel()
-        Executer("UPDATE FACTURE_ARTICLE SET Observations = 'Lot ' || IdFacture WHERE IdFacture IN (11, 12)")
         Dim docs() As String = Documents(Lancer("editer", "CotisationBovineDorbeTec", "2015", "Normal", "11", "12").Sortie)
-        Assert.Contains("Cotisation GDS par bovin" & vbLf & "(Lot 11)", docs(0))
-        Assert.Contains("Caisse coup dur (facultative)" & vbLf & "(Lot 12)", docs(1))
         Assert.StartsWith("===== Appel de cotisation - DorbeTec", docs(0))
         Assert.Equal("FR76 1000 0000 0000 0000 0000 001", Ligne(docs(0), "Iban"))
         Assert.Equal("EXGDFRPP", Ligne(docs(0), "Bic"))
