@@ -28,7 +28,7 @@ Public Class AutresOrganismesTests
     Public Sub LettreRenvoiChequeDorbeTec_ReponsesEtRelances()
         Dim r = Lancer("editer", "LettreRenvoiChequeDorbeTec", "2015", "Normal", "11")
         Assert.StartsWith("===== Renvoi ch", Documents(r.Sortie).Single())
-        Dim histo As String = r.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Dim histo As String = Historique(r.Sortie)
         Assert.Contains("rang 1", Lancer("relancer", "LettreRenvoiChequeDorbeTec", "2015", "0").Sortie)
         Lancer("reponse", "LettreRenvoiChequeDorbeTec", histo, "RECU")
         Assert.DoesNotContain("Historique", Lancer("non-reponses", "LettreRenvoiChequeDorbeTec", "2015").Sortie)

@@ -68,6 +68,13 @@ Public MustInherit Class Base
         Return sortie.Split(Environment.NewLine).Where(Function(l) l.StartsWith("Document écrit : ")).Select(Function(l) File.ReadAllText(l.Substring(17))).ToArray()
     End Function
 
+    ''' <summary>
+    ''' The history number that a run of the start printed first.
+    ''' </summary>
+    Protected Shared Function Historique(sortie As String) As String
+        Return sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+    End Function
+
     Protected Shared Sub Executer(sql As String)
         Lordaren.Data.NewInterServicesDataWorker.NewInstance().ExecuteNonQuery(CommandType.Text, sql)
     End Sub

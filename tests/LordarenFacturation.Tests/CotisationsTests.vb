@@ -72,7 +72,7 @@ Public Class CotisationsTests
     <Fact>
     Public Sub ReponsesEtRelancesDesAppels()
         Dim r = Lancer("editer", "CotisationBovineQuarelia", "2013", "PremierePrise", "8")
-        Dim histo As String = r.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Dim histo As String = Historique(r.Sortie)
         Assert.Contains($"Historique {histo}", Lancer("non-reponses", "CotisationBovineQuarelia", "2013", "--departement", "67").Sortie)
         Assert.Contains("rang 1", Lancer("relancer", "CotisationBovineQuarelia", "2013", "0").Sortie)
         Lancer("reponse", "CotisationBovineQuarelia", histo, "PAYE")
@@ -93,7 +93,7 @@ Public Class CotisationsTests
         r = Lancer("editer", "CotisationBovineQuarelia", "2013", "PremierePrise", "8")
         Assert.Equal({"1"}, Champ(r.Sortie, "Rg1"))
         Assert.Contains(", rang 1 le", r.Sortie)
-        Dim histo As String = r.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Dim histo As String = Historique(r.Sortie)
         Assert.Equal({""}, Champ(Lancer("reediter", "CotisationBovineQuarelia", histo, "RePrise").Sortie, "Rg1"))
         Assert.Equal({"1"}, Champ(Lancer("reediter", "CotisationBovineQuarelia", histo, "DeuxiemeRappel").Sortie, "Rg1"))
 

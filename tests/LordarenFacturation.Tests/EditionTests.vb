@@ -24,7 +24,7 @@ Public Class EditionTests
     Public Sub Recu_ImprimeUneFoisPuisSeReimprimeDepuisLHistoriqueALaPremiereDate()
         Dim premiere = Lancer("editer", "RecuBovin", "2013", "Normal", "1")
         Dim doc As String = Documents(premiere.Sortie).Single()
-        Dim histo As String = premiere.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Dim histo As String = Historique(premiere.Sortie)
         Assert.Contains("NumRecu : CRAEL/2013/000015", doc)
         Assert.Contains("NomEleveur : EARL DU TILLEUL - M. HOFFMANN" & vbLf & "Adresse : Ferme du Tilleul, Lieu-dit Bruch", doc.Replace(vbCr, ""))
         Assert.Contains($"DtPaiement : {New DateOnly(2013, 3, 5).ToShortDateString()}" & vbLf & "ModePaiement : Chèque", doc.Replace(vbCr, ""))
@@ -58,7 +58,7 @@ Public Class EditionTests
         Dim r = Lancer("editer", "AvisPrelevementAutoBovin", "2013", "Normal", "4")
         Assert.Contains("1 | Cotisation de base" & vbLf & "(Lot 4) | 80.00 € | 78.400 €", Documents(r.Sortie).Single())
         Executer("UPDATE FACTURE SET TauxRemiseFacture = 0 WHERE IdFacture = 4")
-        Dim histo As String = r.Sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
+        Dim histo As String = Historique(r.Sortie)
         Assert.Contains("1 | Cotisation de base" & vbLf & "(Lot 4) | 80.00 € | 80.00 €", Documents(Lancer("reediter", "AvisPrelevementAutoBovin", histo, "Reedition").Sortie).Single())
     End Sub
 

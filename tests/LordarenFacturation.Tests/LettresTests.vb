@@ -5,10 +5,6 @@ Public Class LettresTests
         Exemple()
     End Sub
 
-    Private Shared Function Historique(sortie As String) As String
-        Return sortie.Split(Environment.NewLine).First(Function(l) l.StartsWith("Historique ")).Split(" "c)(1)
-    End Function
-
     <Fact>
     Public Sub LettreRenvoiCheque_ReponseNonReponsesEtRelance()
         Dim r = Lancer("editer", "LettreRenvoiChequeQuarelia", "2013", "Normal", "1")
