@@ -1,5 +1,4 @@
 Imports System.Runtime.Versioning
-Imports GallaTor.Core
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Office.Interop
 Imports GallaTor.Objets.References

@@ -4,7 +4,6 @@ Option Infer Off
 
 Imports Lordaren.Core.Entities
 Imports Lordaren.Core.Editions
-Imports GallaTor.Core.Entities
 Imports GallaTor.Office.Interop
 Imports GallaTor.Extensions
 Imports GallaTor.Objets
@@ -14,7 +13,6 @@ Imports Lordaren.InterServices.Objets
 Imports Lordaren.Facturation.Objets
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
-Imports System.IO.Abstractions
 
 Namespace Editions.Documents.Quarelia
 

@@ -50,7 +50,6 @@ Namespace Editions.Documents.Quarelia
             Dim adresse As IAdresse
 
             ' Prestation
-            Dim typePrestation As String
             Dim prestationLibelle As String
 
             ' Initialisation des variables

@@ -5,7 +5,6 @@ Option Strict On
 Imports System.ComponentModel
 Imports GallaTor
 Imports GallaTor.Extensions
-Imports GallaTor.Obsolete.Objets.References
 Imports GallaTor.Domain.Entities
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References

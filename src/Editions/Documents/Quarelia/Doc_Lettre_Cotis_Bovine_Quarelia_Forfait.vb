@@ -3,7 +3,6 @@ Imports Lordaren.Core.Editions
 Imports Lordaren.Facturation.Objets
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
-Imports Lordaren.Facturation.Editions.Documents.Forfaitaire
 Imports GallaTor.Office.Interop
 Imports GallaTor.Office
 Imports GallaTor.Extensions

@@ -1,4 +1,3 @@
-Imports System.IO.Abstractions
 Imports GallaTor.Extensions
 Imports GallaTor.Objets.Editions
 Imports Lordaren.Core.Editions
