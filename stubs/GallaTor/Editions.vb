@@ -4,10 +4,10 @@
 Namespace GallaTor.Objets.Editions
 
     ''' <summary>
-    ''' How an edition runs. The files name each mode under several spellings; spellings of the same
+    ''' How an edition runs. Each family of editions names the modes its own way; names of the same
     ''' role share one value: first edition, re-edition (reprint or preview, nothing recorded),
-    ''' reminder (next rank recorded), re-edition of a reminder, and the runs in which some
-    ''' documents produce nothing.
+    ''' reminder (next rank recorded), re-edition of a reminder, and the replay at the recorded date
+    ''' and time, in which some documents produce nothing.
     ''' </summary>
     Public Enum ModeEditionDocument
         Normal = 1
@@ -16,32 +16,13 @@ Namespace GallaTor.Objets.Editions
         Reedition = 2
         Preview = 2
         RePrise = 2
-        Consultation = 2
-        ModificationAuFilElectronique = 2
-        EditionReprint = 2
-        Duplicita = 2
-        EditionHistorique = 2
         Rappel = 3
         Edit_2eEdition = 3
         PremierRappel = 3
         RéeditionRappel = 4
         Preview_2eEdition = 4
         DeuxiemeRappel = 4
-        Retirage = 4
-        ReeditionParCollection = 4
-        ConsultationSuivi = 4
-        ModificationEditions = 4
-        EditionFichier = 4
-        Re_Impression = 4
-        ReImpressionListeNominative = 4
         DateHeureEditionEnregistree = 5
-        Redition = 5
-        GenerationFactureEmpty = 5
-        Statistique = 5
-        InsertionLigneEnteteTableau = 5
-        Document = 5
-        Editique = 5
-        EditionInitialSauvegardeImpossible = 5
     End Enum
 
     ''' <summary>

@@ -70,7 +70,7 @@ Friend NotInheritable Class Doc_AppelCotisation_DorbeTec
             If fct.EditionAppelCotisation Is Nothing Then
                 dateEdition = Date.Now
                 rangEdition = 0
-            ElseIf e.ModeEdition = ModeEditionDocument.Consultation Or e.ModeEdition = ModeEditionDocument.Retirage Then
+            ElseIf e.ModeEdition = ModeEditionDocument.Reedition Or e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
                 rangEdition = e.EditHistoView.Rang
                 dateEdition = e.EditHistoView.DateHeureEdition
             Else

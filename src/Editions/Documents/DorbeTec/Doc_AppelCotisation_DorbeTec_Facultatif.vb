@@ -95,8 +95,8 @@ Namespace Editions.Documents.DorbeTec
             If Facture.EditionAppelCotisation Is Nothing Then
                 DtEdition = Date.Now
                 Rang = 0
-            ElseIf (e.ModeEdition = GallaTor.Objets.Editions.ModeEditionDocument.ModificationAuFilElectronique _
-                    Or e.ModeEdition = GallaTor.Objets.Editions.ModeEditionDocument.ReeditionParCollection) Then
+            ElseIf (e.ModeEdition = GallaTor.Objets.Editions.ModeEditionDocument.Reedition _
+                    Or e.ModeEdition = GallaTor.Objets.Editions.ModeEditionDocument.RéeditionRappel) Then
                 ' Rank and date come from the history entry being re-edited, not from today.
                 Rang = e.EditHistoView.Rang
                 DtEdition = e.EditHistoView.DateHeureEdition

@@ -70,10 +70,10 @@ Namespace Editions.Documents.EvteLor
                         dateEdition = If(typeCotis.UtiliserDateMiseFacturation,
                                              facture.DateMiseFacturation.ToDateTime(),
                                              e.EditHistoView.DateHeureEdition)
-                    ElseIf e.ModeEdition = ModeEditionDocument.ConsultationSuivi Then
+                    ElseIf e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
                         'Consultation d'un suivi
                         rangEdition = e.EditHistoView.Rang
-                        ' Follow-up consultation always shows the history date, even when
+                        ' A reprint of a reminder always shows the history date, even when
                         ' UtiliserDateMiseFacturation is set.
                         dateEdition = e.EditHistoView.DateHeureEdition
                     Else
@@ -337,7 +337,7 @@ Namespace Editions.Documents.EvteLor
             ' The letter uses the farm's mailing address, whereas the payment request uses the
             ' address on the invoice.
             Dim adresseCourrierTiers = cotis.Tiers.AdresseCourrier
-            ' Unlike the payment request, there is no follow-up consultation case. Any mode other
+            ' Unlike the payment request, there is no reminder reprint case. Any mode other
             ' than reprint uses the current date unless the invoicing date applies.
             Dim dateEdition = If(e.ModeEdition = ModeEditionDocument.Reedition,
                                     If(typeCotis.UtiliserDateMiseFacturation,

@@ -143,7 +143,7 @@ Namespace Editions.Documents.Quarelia
                     rangLettre = 0
                 Else
                     'en reprint (édition) de rappel
-                    If e.ModeEdition = ModeEditionDocument.EditionReprint Or e.ModeEdition = ModeEditionDocument.ModificationEditions Then
+                    If e.ModeEdition = ModeEditionDocument.Reedition Or e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
                         'en reprint => récupération infos du rappel
                         rangLettre = e.EditHistoView.Rang
                         dateEditionLettre = e.EditHistoView.DateHeureEdition

@@ -77,7 +77,7 @@ Namespace Editions.Documents.Quarelia
             Dim Commande = e.DataEntity
             With e.Document
                 ' -----
-                If e.ModeEdition = ModeEditionDocument.EditionHistorique Then
+                If e.ModeEdition = ModeEditionDocument.Reedition Then
                     .FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
                 Else
                     .FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)

@@ -63,8 +63,8 @@ Namespace Editions.Documents.Quarelia
    MyBase.OnDocumentBeginWriteData(e)
    ArgumentNullException.ThrowIfNull(e, NameOf(e))
 
-   ' In EditionInitialSauvegardeImpossible mode the form is cancelled and nothing is written.
-   If e.ModeEdition = ModeEditionDocument.EditionInitialSauvegardeImpossible Then
+   ' In a replay at the recorded date and time the form is cancelled and nothing is written.
+   If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
     e.Cancel = True
     e.Handled = True
    Else

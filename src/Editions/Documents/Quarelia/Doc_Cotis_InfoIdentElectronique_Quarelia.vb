@@ -70,8 +70,8 @@ Namespace Editions.Documents.Quarelia
    MyBase.OnDocumentBeginWriteData(e)
    ArgumentNullException.ThrowIfNull(e, NameOf(e))
 
-   ' In EditionInitialSauvegardeImpossible mode the note is cancelled without checking the herd.
-   If e.ModeEdition = ModeEditionDocument.EditionInitialSauvegardeImpossible Then
+   ' In a replay at the recorded date and time the note is cancelled without checking the herd.
+   If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
     e.Cancel = True
     e.Handled = True
 

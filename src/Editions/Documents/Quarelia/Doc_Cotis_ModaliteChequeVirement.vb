@@ -52,7 +52,7 @@ Namespace Editions.Documents.Quarelia
     Else
      ' Duplicates and file editions reuse the stored rang and edition date, so a reprint shows the
      ' same deadline as when it was first issued.
-     If e.ModeEdition = ModeEditionDocument.Duplicita Or e.ModeEdition = ModeEditionDocument.EditionFichier Then
+     If e.ModeEdition = ModeEditionDocument.Reedition Or e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
       Rang = e.EditHistoView.Rang
       DateEdit = e.EditHistoView.DateHeureEdition
      Else

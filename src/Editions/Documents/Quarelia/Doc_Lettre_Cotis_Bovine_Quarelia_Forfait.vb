@@ -78,9 +78,9 @@ Namespace Editions.Documents.Quarelia
         Protected Overrides Sub OnDocumentBeginWriteData(ByVal e As DocumentWriteDataEventArgs(Of Facturation.Objets.Cotisation, WordDocument))
             MyBase.OnDocumentBeginWriteData(e)
             ArgumentNullException.ThrowIfNull(e, NameOf(e))
-            ' Empty invoice generation writes nothing. The document is cancelled and marked
+            ' A replay at the recorded date and time writes nothing. The document is cancelled and marked
             ' handled.
-            If e.ModeEdition = ModeEditionDocument.GenerationFactureEmpty Then
+            If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
                 e.Cancel = True
                 e.Handled = True
                 Return

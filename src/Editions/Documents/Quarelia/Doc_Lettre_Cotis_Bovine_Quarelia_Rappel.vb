@@ -92,9 +92,9 @@ Namespace Editions.Documents.Quarelia
 			MyBase.OnDocumentBeginWriteData(e)
 			ArgumentNullException.ThrowIfNull(e)
 
-			' Statistical runs are cancelled and marked handled before any year branch, so they
-			' print nothing here.
-			If e.ModeEdition = ModeEditionDocument.Statistique Then
+			' A replay at the recorded date and time is cancelled and marked handled before any
+			' year branch, so it prints nothing here.
+			If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
 				' Document statistique
 				'  - l'impression est inhibee
 				'  - ce document ne peut �tre edite que via l'option du menu contextuel "Re-imprimer"
@@ -141,7 +141,7 @@ Namespace Editions.Documents.Quarelia
 			Dim dtEdition As Date
 			' A reprint reuses the stored date and rank, so its deadline and reminder number match
 			' the letter first sent.
-			If e.ModeEdition = ModeEditionDocument.Re_Impression Then
+			If e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
 				dtEdition = e.EditHistoView.DateHeureEdition
 				rang = e.EditHistoView.Rang
 			Else
@@ -210,7 +210,7 @@ Namespace Editions.Documents.Quarelia
 
 			Dim rang As Byte
 			Dim dtEdition As Date
-			If e.ModeEdition = ModeEditionDocument.Re_Impression Then
+			If e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
 				dtEdition = e.EditHistoView.DateHeureEdition
 				rang = e.EditHistoView.Rang
 			Else
@@ -270,7 +270,7 @@ Namespace Editions.Documents.Quarelia
 
 			Dim rang As Byte
 			Dim dtEdition As Date
-			If e.ModeEdition = ModeEditionDocument.Re_Impression Then
+			If e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
 				dtEdition = e.EditHistoView.DateHeureEdition
 				rang = e.EditHistoView.Rang
 			Else

@@ -141,9 +141,9 @@ Namespace Editions.Documents.Quarelia
 
          ArgumentNullException.ThrowIfNull(e)
 
-         ' Reprints are refused outright: the event is cancelled and marked handled, so no letter
-         ' is produced in reprint mode for any year.
-         If e.ModeEdition = ModeEditionDocument.Redition Then
+         ' A replay at the recorded date and time is refused outright: the event is cancelled and
+         ' marked handled, so no letter is produced in that mode for any year.
+         If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
             e.Cancel = True
             e.Handled = True
             Return
@@ -205,7 +205,7 @@ suite:   ' Récupération du document Word
          ' Ecriture des données dans le document Word
 
          ' Edition #
-         If e.ModeEdition = ModeEditionDocument.Redition Then
+         If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
             _Doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
          Else
             _Doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)
@@ -275,7 +275,7 @@ suite:   ' Récupération du document Word
          End If
 
          ' Edition #
-         If e.ModeEdition = ModeEditionDocument.Redition Then
+         If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
             _Doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
          Else
             _Doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)
@@ -380,7 +380,7 @@ Annuler:   ' Annulation de l'impression
          ' Ecriture des données dans le document Word
 
          ' Edition #
-         If e.ModeEdition = ModeEditionDocument.Redition Then
+         If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
             _Doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
          Else
             _Doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)
@@ -475,7 +475,7 @@ Annuler:   ' Annulation de l'impression
          ' Ecriture des données dans le document Word
 
          ' Edition #
-         If e.ModeEdition = ModeEditionDocument.Redition Then
+         If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
             _Doc.FormFieldSetValue("DtEdition", e.EditHistoView.DateHeureEdition.ToShortDateString)
          Else
             _Doc.FormFieldSetValue("DtEdition", Date.Now.ToShortDateString)

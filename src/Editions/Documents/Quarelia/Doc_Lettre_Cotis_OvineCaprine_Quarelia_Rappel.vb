@@ -77,7 +77,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 		MyBase.OnDocumentBeginWriteData(e)
 		ArgumentNullException.ThrowIfNull(e, NameOf(e))
 
-		If e.ModeEdition = ModeEditionDocument.InsertionLigneEnteteTableau Then
+		If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
 			' Pas de tableau dans ce mod�le.
 			e.Cancel = True
 			e.Handled = True
@@ -123,7 +123,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 		' A reprint reuses the recorded date and rank so the letter matches the one first sent. A
 		' new reminder ranks one above the last follow-up: last rank 1 gives rank 2. CByte throws
 		' on overflow past 255.
-		If e.ModeEdition = ModeEditionDocument.ReImpressionListeNominative Then
+		If e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
 			dtEdition = e.EditHistoView.DateHeureEdition
 			rang = e.EditHistoView.Rang
 		Else
@@ -191,7 +191,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 			Throw New InvalidOperationException("Aucun historique d'�dition n'a �t� trouv� pour la facture ID={0}.".ToFormatInvariant(f.IdFacture))
 		End If
 
-		If e.ModeEdition = ModeEditionDocument.ReImpressionListeNominative Then
+		If e.ModeEdition = ModeEditionDocument.RéeditionRappel Then
 			dtEdition = e.EditHistoView.DateHeureEdition
 			rang = e.EditHistoView.Rang
 		Else

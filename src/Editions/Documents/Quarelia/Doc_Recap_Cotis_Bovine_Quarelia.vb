@@ -108,9 +108,9 @@ Namespace Editions.Documents.Quarelia
             MyBase.OnDocumentBeginWriteData(e)
             ArgumentNullException.ThrowIfNull(e, "e")
 
-            ' When ModeEdition is Document, nothing is written. The entry is cancelled and marked
+            ' In a replay at the recorded date and time, nothing is written. The entry is cancelled and marked
             ' handled before any year-specific code runs.
-            If e.ModeEdition = ModeEditionDocument.Document Then
+            If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
                 e.Cancel = True
                 e.Handled = True
 

@@ -76,9 +76,9 @@ Namespace Editions.Documents.Quarelia
 
             ArgumentNullException.ThrowIfNull(e)
 
-            ' This recap is not produced in Editique mode. The event is cancelled and handled
+            ' This recap is not produced in a replay at the recorded date and time. The event is cancelled and handled
             ' before any field is written.
-            If e.ModeEdition = ModeEditionDocument.Editique Then
+            If e.ModeEdition = ModeEditionDocument.DateHeureEditionEnregistree Then
                 e.Cancel = True
                 e.Handled = True
                 Return
