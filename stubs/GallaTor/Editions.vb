@@ -26,30 +26,14 @@ Namespace GallaTor.Objets.Editions
     End Enum
 
     ''' <summary>
-    ''' Which model of a document to print. The files name each model under several spellings;
-    ''' spellings of the same position share one value (0 for none or the standard model).
+    ''' Which model of a document to print: its position among the models of the document, or
+    ''' Aucun for none.
     ''' </summary>
     Public Enum NumeroModeleDocument
         Aucun = 0
-        Standard = 0
-        ModeleDeReference = 1
-        Modele_1 = 1
-        _001 = 1
-        DocumentNumero1 = 1
-        NumeroMod1 = 1
-        Une = 1
         Document1 = 1
-        Modele2 = 1
-        Modele1 = 2
-        Modele_2 = 2
-        _002 = 2
-        DocumentNumero2 = 2
-        NumeroMod2 = 2
-        Deux = 2
         Document2 = 2
-        Modele3 = 2
         Document3 = 3
-        Modele4 = 3
         Document4 = 4
         Document5 = 5
     End Enum

@@ -35,9 +35,9 @@ Namespace Editions.Documents.EvteLor
                 ' and any other model gets the generic title.
                 If _Annee > 2010 Then
 
-                    If _NumModele = NumeroModeleDocument.DocumentNumero1 Then
+                    If _NumModele = NumeroModeleDocument.Document1 Then
                         Return "Appel Cotisation ATM Volaille Chair - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
-                    ElseIf _NumModele = NumeroModeleDocument.DocumentNumero2 Then
+                    ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                         Return "Appel Cotisation ATM Volaille Label - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
                     Else
                         Return "Appel Cotisation ATM Volaille - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)

@@ -117,9 +117,9 @@ Namespace Editions.Documents.EvteLor
 
                     ' The model number only changes the year label on Annee1. Any other model
                     ' prints the bare year.
-                    If _NumModele = NumeroModeleDocument.NumeroMod1 Then
+                    If _NumModele = NumeroModeleDocument.Document1 Then
                         .FormFieldSetValue("Annee1", facture.Annee.Notation4Chiffres & " (CHAIR)")
-                    ElseIf _NumModele = NumeroModeleDocument.NumeroMod2 Then
+                    ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                         .FormFieldSetValue("Annee1", facture.Annee.Notation4Chiffres & " (LABEL)")
                     Else
                         .FormFieldSetValue("Annee1", facture.Annee.Notation4Chiffres)

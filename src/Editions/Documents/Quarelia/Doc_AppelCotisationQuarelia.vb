@@ -53,15 +53,15 @@ Namespace Editions.Documents.Quarelia
 
         Public Overrides ReadOnly Property Description As String
             Get
-                ' Titles exist only for 2009 to 2013, and 2009 needs Modele2, Modele3 or Modele4.
+                ' Titles exist only for 2009 to 2013, and 2009 needs Document1, Document2 or Document3.
                 ' Any other combination returns an error marker string instead of throwing.
                 Select Case _Annee
                     Case 2009
-                        If _NumModele = NumeroModeleDocument.Modele2 Then
+                        If _NumModele = NumeroModeleDocument.Document1 Then
                             Return "67 - Appel Cotisation Elevage Quarelia - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
-                        ElseIf _NumModele = NumeroModeleDocument.Modele3 Then
+                        ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                             Return "68 - Appel Cotisation Elevage Quarelia - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
-                        ElseIf _NumModele = NumeroModeleDocument.Modele4 Then
+                        ElseIf _NumModele = NumeroModeleDocument.Document3 Then
                             Return "Appel Cotisation Elevage Quarelia - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
                         Else
                             Return "!! ERROR !!"
@@ -85,15 +85,15 @@ Namespace Editions.Documents.Quarelia
             ' For 2009 with model Aucun, and for years outside 2009 to 2013, ModeleFileName is
             ' left as the base class set it.
             If _Annee = 2009 Then
-                If _NumModele = NumeroModeleDocument.Modele2 Then
+                If _NumModele = NumeroModeleDocument.Document1 Then
                     e.ModeleFileName = Path.Combine(chemin, "COTIS_DALROLOR_67_Facture.doc")
-                ElseIf _NumModele = NumeroModeleDocument.Modele3 Then
+                ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                     e.ModeleFileName = Path.Combine(chemin, "COTIS_DALROLOR_68_Facture.doc")
-                ElseIf _NumModele = NumeroModeleDocument.Modele4 Then
+                ElseIf _NumModele = NumeroModeleDocument.Document3 Then
                     e.ModeleFileName = Path.Combine(chemin, "COTIS_DALROLOR_Facture.doc")
                 End If
             ElseIf _Annee >= 2010 And _Annee <= 2013 Then
-                If _NumModele = NumeroModeleDocument.Modele4 Then
+                If _NumModele = NumeroModeleDocument.Document3 Then
                     e.ModeleFileName = Path.Combine(chemin, "COTIS_DALROLOR_Facture.doc")
                 Else
                     e.ModeleFileName = Path.Combine(chemin, "COTIS_DALROLOR_Facture et Modalités de paiement.doc")
@@ -111,18 +111,18 @@ Namespace Editions.Documents.Quarelia
             Dim espece As TypeCotisation = appel.TypeCotisation
             Dim cheptel As String = facture.Tiers.FormattedNumeroTiers
 
-            ' Only invoices of type "F" print. Aucun and Modele4 accept any department. Modele2
-            ' accepts only Bas-Rhin herds, and Modele3 accepts only herds outside Bas-Rhin. Every
+            ' Only invoices of type "F" print. Aucun and Document3 accept any department. Document1
+            ' accepts only Bas-Rhin herds, and Document2 accepts only herds outside Bas-Rhin. Every
             ' other case cancels.
             If facture.TypeFacture = "F" AndAlso
                 (
-                    (_NumModele = NumeroModeleDocument.Aucun Or _NumModele = NumeroModeleDocument.Modele4) OrElse
-                    If(appel.NumeroTiers.ToDepartement = Departement.BasRhin, _NumModele = NumeroModeleDocument.Modele2, _NumModele = NumeroModeleDocument.Modele3)
+                    (_NumModele = NumeroModeleDocument.Aucun Or _NumModele = NumeroModeleDocument.Document3) OrElse
+                    If(appel.NumeroTiers.ToDepartement = Departement.BasRhin, _NumModele = NumeroModeleDocument.Document1, _NumModele = NumeroModeleDocument.Document2)
                 ) Then
 
                 ' Barcode models need the Code 128 font. Without it the user is warned and the
                 ' method returns without setting Cancel or Handled.
-                If Not GallaTor.Common.WindowsFont.CheckFont("Code 128") And (_NumModele = NumeroModeleDocument.Modele4 Or _NumModele = NumeroModeleDocument.Aucun) Then
+                If Not GallaTor.Common.WindowsFont.CheckFont("Code 128") And (_NumModele = NumeroModeleDocument.Document3 Or _NumModele = NumeroModeleDocument.Aucun) Then
                     UserMessage.MessageCritical("Edition impossible", "L'édition de cet appel de cotisation n'est pas possible car la police 'Code 128' n'est pas installée correctement sur votre poste.")
                     Exit Sub
                 End If
@@ -303,9 +303,9 @@ Namespace Editions.Documents.Quarelia
                     .FormFieldSetValue("Annee5", facture.Annee.Notation4Chiffres)
                     .FormFieldSetValue("MontantTalon", facture.Net.Ttc.ToCurrencyString(2))
 
-                    ' The barcode is written only for Aucun and Modele4, the same models that
+                    ' The barcode is written only for Aucun and Document3, the same models that
                     ' require the Code 128 font.
-                    If _NumModele = NumeroModeleDocument.Modele4 Or _NumModele = NumeroModeleDocument.Aucun Then
+                    If _NumModele = NumeroModeleDocument.Document3 Or _NumModele = NumeroModeleDocument.Aucun Then
                         .FormFieldSetValue("CodeBarre", appel.SequenceCodeBarrePourImpression)
                     End If
 

@@ -29,9 +29,9 @@ Namespace Editions.Documents.Quarelia
    Get
     ' Only 2010 with model 1 or 2 has a real description and template.
     If _Annee = 2010 Then
-     If _NumModele = 1 Then
+     If _NumModele = NumeroModeleDocument.Document1 Then
       Return "Bon de commande Ovins/Caprins - Ann�e {0} (Standard)".ToFormatInvariant(_Annee.Notation4Chiffres)
-     ElseIf _NumModele = 2 Then
+     ElseIf _NumModele = NumeroModeleDocument.Document2 Then
       Return "Bon de commande Ovins/Caprins - Ann�e {0} (Sp�cial Ch�vres)".ToFormatInvariant(_Annee.Notation4Chiffres)
      Else
       Return "!! ERROR !!"
@@ -47,11 +47,11 @@ Namespace Editions.Documents.Quarelia
    ArgumentNullException.ThrowIfNull(e, NameOf(e))
 
    If _Annee = 2010 Then
-    If (_NumModele = 1) Then
+    If (_NumModele = NumeroModeleDocument.Document1) Then
      e.ModeleFileName = IO.Path.Combine(
       ModeleDirectory.FullName, "Cotisation", "2010",
       "COTIS_DALROLOR_OC_Bon commande 2010 (Standard).doc")
-    ElseIf (_NumModele = 2) Then
+    ElseIf (_NumModele = NumeroModeleDocument.Document2) Then
      e.ModeleFileName = IO.Path.Combine(
       ModeleDirectory.FullName, "Cotisation", "2010",
       "COTIS_DALROLOR_OC_Bon commande 2010 (Sp�cial ch�vres).doc")
@@ -84,8 +84,8 @@ Namespace Editions.Documents.Quarelia
    ' Model 1 goes to every herd except goat-only herds with 20 or more breeding goats. Model 2
    ' goes to any herd with 20 or more. A herd with 25 goats and 10 sheep gets both; 25 goats and 0
    ' sheep gets only model 2.
-   If (_NumModele = 1 AndAlso Not (Cotiz.TotalCaprinsReproducteurs >= 20 And Cotiz.TotalOvinsReproducteurs = 0)) OrElse
-    (_NumModele = 2 AndAlso Cotiz.TotalCaprinsReproducteurs >= 20) Then
+   If (_NumModele = NumeroModeleDocument.Document1 AndAlso Not (Cotiz.TotalCaprinsReproducteurs >= 20 And Cotiz.TotalOvinsReproducteurs = 0)) OrElse
+    (_NumModele = NumeroModeleDocument.Document2 AndAlso Cotiz.TotalCaprinsReproducteurs >= 20) Then
 
     With e.Document
      .FormFieldSetValue("Cheptel", Cheptel.FormattedNumeroTiers)

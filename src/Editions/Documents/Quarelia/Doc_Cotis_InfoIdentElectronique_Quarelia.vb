@@ -25,9 +25,9 @@ Namespace Editions.Documents.Quarelia
   Public Overrides ReadOnly Property Description As String
    Get
     If _Annee = 2010 Or _Annee = 2011 Then
-     If _NumModele = 1 Then
+     If _NumModele = NumeroModeleDocument.Document1 Then
       Return "Information identification �lectronique - Ovins"
-     ElseIf _NumModele = 2 Then
+     ElseIf _NumModele = NumeroModeleDocument.Document2 Then
       Return "Information identification �lectronique - Caprins"
      Else
       Return "!! ERROR !!"
@@ -43,22 +43,22 @@ Namespace Editions.Documents.Quarelia
    ArgumentNullException.ThrowIfNull(e, NameOf(e))
 
    If _Annee = 2010 Then
-    If _NumModele = 1 Then
+    If _NumModele = NumeroModeleDocument.Document1 Then
      e.ModeleFileName = IO.Path.Combine(
       ModeleDirectory.FullName, "Cotisation", "2010",
       "Note Information Identification Electronique - Ovins.doc")
-    ElseIf _NumModele = 2 Then
+    ElseIf _NumModele = NumeroModeleDocument.Document2 Then
      e.ModeleFileName = IO.Path.Combine(
       ModeleDirectory.FullName, "Cotisation", "2010",
       "Note Information Identification Electronique - Caprins.doc")
     End If
 
    ElseIf _Annee = 2011 Then
-    If _NumModele = 1 Then
+    If _NumModele = NumeroModeleDocument.Document1 Then
      e.ModeleFileName = IO.Path.Combine(
       ModeleDirectory.FullName, "Cotisation", "2011",
       "Note Information Identification Electronique - Ovins.doc")
-    ElseIf _NumModele = 2 Then
+    ElseIf _NumModele = NumeroModeleDocument.Document2 Then
      e.ModeleFileName = IO.Path.Combine(
       ModeleDirectory.FullName, "Cotisation", "2011",
       "Note Information Identification Electronique - Caprins.doc")
@@ -93,7 +93,7 @@ Namespace Editions.Documents.Quarelia
    Dim Cotiz = e.DataEntity
 
    ' Ovins
-   If _NumModele = 1 Then
+   If _NumModele = NumeroModeleDocument.Document1 Then
     ' The sheep note is dropped only for goat-only herds with 20 or more breeding goats. For
     ' example, 20 goats and 0 sheep cancels, while 20 goats and 1 sheep keeps it.
     If Not (Cotiz.TotalCaprinsReproducteurs >= 20 And Cotiz.TotalOvinsReproducteurs = 0) Then
@@ -101,7 +101,7 @@ Namespace Editions.Documents.Quarelia
     End If
 
     ' Caprins
-   ElseIf _NumModele = 2 Then
+   ElseIf _NumModele = NumeroModeleDocument.Document2 Then
     ' The goat note needs at least 20 breeding goats; 19 cancels it.
     If Cotiz.TotalCaprinsReproducteurs >= 20 Then
      Exit Sub
@@ -118,13 +118,13 @@ Namespace Editions.Documents.Quarelia
    Dim Cotiz = e.DataEntity
 
    ' Ovins
-   If _NumModele = 1 Then
+   If _NumModele = NumeroModeleDocument.Document1 Then
     If Not (Cotiz.TotalCaprinsReproducteurs >= 20 And Cotiz.TotalOvinsReproducteurs = 0) Then
      Exit Sub
     End If
 
     ' Caprins
-   ElseIf _NumModele = 2 Then
+   ElseIf _NumModele = NumeroModeleDocument.Document2 Then
     If Cotiz.TotalCaprinsReproducteurs >= 20 Then
      Exit Sub
     End If

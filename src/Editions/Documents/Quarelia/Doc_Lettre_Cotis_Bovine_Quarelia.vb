@@ -27,7 +27,7 @@ Namespace Editions.Documents.Quarelia
         ' --------------
         Private ReadOnly _Annee As Annee
         ''' <summary>
-        ''' The model number is read only for 2009 and stays Nothing when the three-argument
+        ''' The model number is read only for 2009 and stays Aucun when the three-argument
         ''' constructor is used.
         ''' </summary>
         Private ReadOnly _NumModele As NumeroModeleDocument
@@ -38,7 +38,7 @@ Namespace Editions.Documents.Quarelia
 
             ' With no model number, a 2009 instance matches none of the four templates. Its
             ' description then returns the error marker.
-            Me.New(services, nombreExemplaires, annee, Nothing)
+            Me.New(services, nombreExemplaires, annee, NumeroModeleDocument.Aucun)
 
         End Sub
 
@@ -46,7 +46,7 @@ Namespace Editions.Documents.Quarelia
 
             MyBase.New(services, nombreExemplaires)
 
-            ' annee is required, while numModele may be Nothing.
+            ' annee is required, while numModele may be Aucun.
             ArgumentNullException.ThrowIfNull(annee, NameOf(annee))
             _Annee = annee
             _NumModele = numModele
@@ -58,10 +58,10 @@ Namespace Editions.Documents.Quarelia
                 ' For 2009 only model numbers 1 to 4 have a description. 2010 to 2013 share one
                 ' wording, and any other year returns the error marker.
                 If _Annee = 2009 Then
-                    If _NumModele = 1 Then Return "67 - Lettre - Appel Cotisation Bovine - Ann�e {0} (Avec remise N98)".ToFormatInvariant(_Annee.Notation4Chiffres)
-                    If _NumModele = 2 Then Return "67 - Lettre - Appel Cotisation Bovine - Ann�e {0} (Sans remise N98)".ToFormatInvariant(_Annee.Notation4Chiffres)
-                    If _NumModele = 3 Then Return "68 - Lettre - Appel Cotisation Bovine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
-                    If _NumModele = 4 Then Return "68 - Lettre - Appel Cotisation Bovine - Ann�e {0} (Sp�cial Veaux de boucherie)".ToFormatInvariant(_Annee.Notation4Chiffres)
+                    If _NumModele = NumeroModeleDocument.Document1 Then Return "67 - Lettre - Appel Cotisation Bovine - Ann�e {0} (Avec remise N98)".ToFormatInvariant(_Annee.Notation4Chiffres)
+                    If _NumModele = NumeroModeleDocument.Document2 Then Return "67 - Lettre - Appel Cotisation Bovine - Ann�e {0} (Sans remise N98)".ToFormatInvariant(_Annee.Notation4Chiffres)
+                    If _NumModele = NumeroModeleDocument.Document3 Then Return "68 - Lettre - Appel Cotisation Bovine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
+                    If _NumModele = NumeroModeleDocument.Document4 Then Return "68 - Lettre - Appel Cotisation Bovine - Ann�e {0} (Sp�cial Veaux de boucherie)".ToFormatInvariant(_Annee.Notation4Chiffres)
                     Return "!! ERROR !!"
                 ElseIf 2010 <= _Annee And _Annee <= 2013 Then
                     Return "Lettre - Appel Cotisation Bovine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
@@ -82,13 +82,13 @@ Namespace Editions.Documents.Quarelia
             ' This method does not assign ModeleFileName for a 2009 model outside 1 to 4 or for a
             ' year outside 2009–2013.
             If Me._Annee = 2009 Then
-                If _NumModele = 1 Then
+                If _NumModele = NumeroModeleDocument.Document1 Then
                     e.ModeleFileName = System.IO.Path.Combine(Path, "2009", "COTIS_CRAEL_67_Courrier 2009.doc")
-                ElseIf _NumModele = 2 Then
+                ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                     e.ModeleFileName = System.IO.Path.Combine(Path, "2009", "COTIS_CRAEL_67_Courrier 2009 sans remise N98.doc")
-                ElseIf _NumModele = 3 Then
+                ElseIf _NumModele = NumeroModeleDocument.Document3 Then
                     e.ModeleFileName = System.IO.Path.Combine(Path, "2009", "COTIS_CRAEL_68_Courrier 2009.doc")
-                ElseIf _NumModele = 4 Then
+                ElseIf _NumModele = NumeroModeleDocument.Document4 Then
                     e.ModeleFileName = System.IO.Path.Combine(Path, "2009", "COTIS_CRAEL_68_Courrier 2009 - Veaux boucherie.doc")
                 End If
             ElseIf _Annee = 2010 Then
@@ -148,14 +148,14 @@ Namespace Editions.Documents.Quarelia
                 ' template 1, without it to template 2. Every other department is split by
                 ' AvecNombreBovins: template 3 when set, template 4 otherwise.
                 If Cotisation.AvecRemboursementN98 Then
-                    If _NumModele = 1 Then GoTo ImprimerCourrier
+                    If _NumModele = NumeroModeleDocument.Document1 Then GoTo ImprimerCourrier
                 Else
-                    If _NumModele = 2 Then GoTo ImprimerCourrier
+                    If _NumModele = NumeroModeleDocument.Document2 Then GoTo ImprimerCourrier
                 End If
             ElseIf Cotisation.AvecNombreBovins Then
-                If _NumModele = 3 Then GoTo ImprimerCourrier
+                If _NumModele = NumeroModeleDocument.Document3 Then GoTo ImprimerCourrier
             Else
-                If _NumModele = 4 Then GoTo ImprimerCourrier
+                If _NumModele = NumeroModeleDocument.Document4 Then GoTo ImprimerCourrier
             End If
             ' Any cotisation that did not jump to ImprimerCourrier is left out of this template's
             ' run. No field is written for it.

@@ -41,9 +41,9 @@ Namespace Editions.Documents.Quarelia
             Get
                 ' Any year or model not listed here gives an error label rather than an exception.
                 If Me._Annee = 2009 Then
-                    If Me._NumModele = NumeroModeleDocument.Une Then
+                    If Me._NumModele = NumeroModeleDocument.Document1 Then
                         Return "67 - Lettre - Appel Cotisation Bovine Forfaitaire - Ann�e {0}".ToFormatInvariant(Me._Annee.Notation4Chiffres)
-                    ElseIf Me._NumModele = NumeroModeleDocument.Deux Then
+                    ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
                         Return "68 - Lettre - Appel Cotisation Bovine Forfaitaire - Ann�e {0}".ToFormatInvariant(Me._Annee.Notation4Chiffres)
                     Else
                         Return "!! ERROR !!"
@@ -64,9 +64,9 @@ Namespace Editions.Documents.Quarelia
             Dim dossierCotisation As String = Path.Combine(Me.ModeleDirectory.FullName, "Cotisation")
             ' No template name is set for other year and model combinations.
             If Me._Annee = 2009 Then
-                If Me._NumModele = NumeroModeleDocument.Une Then
+                If Me._NumModele = NumeroModeleDocument.Document1 Then
                     e.ModeleFileName = Path.Combine(dossierCotisation, "2009", "COTIS_DALROLOR_FORFAIT_67_Courrier 2009.doc")
-                ElseIf Me._NumModele = NumeroModeleDocument.Deux Then
+                ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
                     e.ModeleFileName = Path.Combine(dossierCotisation, "2009", "COTIS_DALROLOR_FORFAIT_68_Courrier 2009.doc")
                 End If
             ElseIf Me._Annee = 2010 Then
@@ -103,10 +103,10 @@ Namespace Editions.Documents.Quarelia
 
             Dim deptEleveur As Departement = cotis.NumeroTiers.ToDepartement()
 
-            ' Model Une serves department 67 herds and model Deux serves all others. A
+            ' Model Document1 serves department 67 herds and model Document2 serves all others. A
             ' contribution that does not match the model is cancelled, so each model run prints
             ' only its own department.
-            If (deptEleveur = 67 AndAlso Me._NumModele = NumeroModeleDocument.Une) OrElse (deptEleveur <> 67 AndAlso Me._NumModele = NumeroModeleDocument.Deux) Then
+            If (deptEleveur = 67 AndAlso Me._NumModele = NumeroModeleDocument.Document1) OrElse (deptEleveur <> 67 AndAlso Me._NumModele = NumeroModeleDocument.Document2) Then
                 With e.Document
                     ' A reprint shows the original edition date, not today's date.
                     If e.ModeEdition = ModeEditionDocument.Reedition Then

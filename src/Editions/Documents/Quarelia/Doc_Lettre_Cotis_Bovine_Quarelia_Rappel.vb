@@ -44,9 +44,9 @@ Namespace Editions.Documents.Quarelia
 				' For 2009 the department number in the description follows the model number, so a
 				' run on model 1 is labelled 67.
 				If _Annee = 2009 Then
-					If _NumModele = 1 Then
+					If _NumModele = NumeroModeleDocument.Document1 Then
 						Return "67 - Lettre - Rappel Cotisation Bovine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
-					ElseIf _NumModele = 2 Then
+					ElseIf _NumModele = NumeroModeleDocument.Document2 Then
 						Return "68 - Lettre - Rappel Cotisation Bovine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
 					Else
 						Return "!! ERROR !!"
@@ -68,9 +68,9 @@ Namespace Editions.Documents.Quarelia
 			Dim strCotisationModeleDirName As String = IO.Path.Combine(ModeleDirectory.FullName, "Cotisation")
 			' A year or model with no branch here leaves the template name untouched.
 			If _Annee = 2009 Then
-				If _NumModele = 1 Then
+				If _NumModele = NumeroModeleDocument.Document1 Then
 					e.ModeleFileName = IO.Path.Combine(strCotisationModeleDirName, "2009", "COTIS_DALROLOR_67_Courrier 2009 RAPPEL.doc")
-				ElseIf _NumModele = 2 Then
+				ElseIf _NumModele = NumeroModeleDocument.Document2 Then
 					e.ModeleFileName = IO.Path.Combine(strCotisationModeleDirName, "2009", "COTIS_DALROLOR_68_Courrier 2009 RAPPEL.doc")
 				End If
 			Else
@@ -132,7 +132,7 @@ Namespace Editions.Documents.Quarelia
 
 			' A 2009 run prints only the farmers whose department matches the template. Any
 			' department other than 67 is matched against model 2.
-			If Not If(cot.NumeroTiers.ToDepartement() = 67, _NumModele = 1, _NumModele = 2) Then
+			If Not If(cot.NumeroTiers.ToDepartement() = 67, _NumModele = NumeroModeleDocument.Document1, _NumModele = NumeroModeleDocument.Document2) Then
 				e.Cancel = True
 				Exit Sub
 			End If

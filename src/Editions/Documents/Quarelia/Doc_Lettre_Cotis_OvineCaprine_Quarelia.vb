@@ -21,7 +21,7 @@ Namespace Editions.Documents.Quarelia
       ' ============================================================================================================
       Private ReadOnly _Annee As Annee
       ''' <summary>
-      ''' May be Nothing; it selects the template variant and filter only for 2009 and 2010.
+      ''' May be Aucun; it selects the template variant and filter only for 2009 and 2010.
       ''' </summary>
       Private ReadOnly _NumModele As NumeroModeleDocument
 
@@ -30,7 +30,7 @@ Namespace Editions.Documents.Quarelia
       Public Sub New(services As IServiceProvider, nombreExemplaires As Integer, annee As Annee)
          ' Without a model number only 2011 and 2012 produce a description and template; 2009 and
          ' 2010 need one.
-         Me.New(services, nombreExemplaires, annee, Nothing)
+         Me.New(services, nombreExemplaires, annee, NumeroModeleDocument.Aucun)
       End Sub
 
       Public Sub New(services As IServiceProvider, nombreExemplaires As Integer, annee As Annee, numModele As NumeroModeleDocument)
@@ -57,9 +57,9 @@ Namespace Editions.Documents.Quarelia
             ' year, or a missing model for 2009 and 2010, yields "!! ERROR !!".
             If Me._Annee = 2009 Then
 
-               If Me._NumModele = NumeroModeleDocument.Modele_1 Then
+               If Me._NumModele = NumeroModeleDocument.Document1 Then
                   Return StringExtensions.ToFormatInvariant("67 - Lettre - Appel Cotisation Ovine/Caprine - Année {0}", Me._Annee.Notation4Chiffres)
-               ElseIf Me._NumModele = NumeroModeleDocument.Modele_2 Then
+               ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
                   Return StringExtensions.ToFormatInvariant("68 - Lettre - Appel Cotisation Ovine/Caprine - Année {0}", Me._Annee.Notation4Chiffres)
                Else
                   Return "!! ERROR !!"
@@ -67,9 +67,9 @@ Namespace Editions.Documents.Quarelia
 
             ElseIf Me._Annee = 2010 Then
 
-               If Me._NumModele = NumeroModeleDocument.Modele_1 Then
+               If Me._NumModele = NumeroModeleDocument.Document1 Then
                   Return StringExtensions.ToFormatInvariant("Lettre - Appel Cotisation Ovine/Caprine - Année {0}", Me._Annee.Notation4Chiffres)
-               ElseIf Me._NumModele = NumeroModeleDocument.Modele_2 Then
+               ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
                   Return StringExtensions.ToFormatInvariant("Lettre - Appel Cotisation Ovine/Caprine - Année {0} (avec possiblité de prél. auto.)", Me._Annee.Notation4Chiffres)
                Else
                   Return "!! ERROR !!"
@@ -98,11 +98,11 @@ Namespace Editions.Documents.Quarelia
 
          If Me._Annee = 2009 Then
 
-            If Me._NumModele = NumeroModeleDocument.Modele_1 Then
+            If Me._NumModele = NumeroModeleDocument.Document1 Then
 
                e.ModeleFileName = Path.Combine(_ModeleFolder, "2009", "COTIS_DALROLOR_67_Courrier 2009 Ovins Caprins.doc")
 
-            ElseIf Me._NumModele = NumeroModeleDocument.Modele_2 Then
+            ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
 
                e.ModeleFileName = Path.Combine(_ModeleFolder, "2009", "COTIS_DALROLOR_68_Courrier 2009 Ovins Caprins.doc")
 
@@ -110,11 +110,11 @@ Namespace Editions.Documents.Quarelia
 
          ElseIf Me._Annee = 2010 Then
 
-            If Me._NumModele = NumeroModeleDocument.Modele_1 Then
+            If Me._NumModele = NumeroModeleDocument.Document1 Then
 
                e.ModeleFileName = Path.Combine(_ModeleFolder, "2010", "COTIS_DALROLOR_Courrier 2010 Ovins Caprins.doc")
 
-            ElseIf Me._NumModele = NumeroModeleDocument.Modele_2 Then
+            ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
 
                e.ModeleFileName = Path.Combine(_ModeleFolder, "2010", "COTIS_DALROLOR_Courrier 2010 Ovins Caprins avec prelevement.doc")
 
@@ -191,9 +191,9 @@ Namespace Editions.Documents.Quarelia
          If _Ag.NumeroTiers.ToDepartement = Departement.Bas_Rhin Then
             ' A Bas-Rhin breeder gets a letter only with model 1, and any other breeder only with
             ' model 2. Every other pairing, including a missing model, jumps to Annuler.
-            If Me._NumModele = NumeroModeleDocument.Modele_1 Then GoTo suite
+            If Me._NumModele = NumeroModeleDocument.Document1 Then GoTo suite
             GoTo Annuler
-         ElseIf Me._NumModele = NumeroModeleDocument.Modele_2 Then
+         ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
             GoTo suite
          Else
             GoTo Annuler
@@ -247,13 +247,13 @@ Annuler:   ' Annulation de l'impression
          Dim _NumCheptel As String = _Facture.Tiers.FormattedNumeroTiers
 
          ' Vérification du minimum de reproducteur = 100 et rédaction exclusive avec le bon modèle
-         If Me._NumModele = NumeroModeleDocument.Modele_1 Then
+         If Me._NumModele = NumeroModeleDocument.Document1 Then
             ' Model 1 takes herds with at most 100 breeding animals and model 2 those with more,
             ' so 100 goes to model 1 and 101 to model 2. Any other model value matches neither
             ' branch and the letter is written.
             If _Ag.TotalReproducteurs <= 100 Then GoTo suite
             GoTo Annuler
-         ElseIf Me._NumModele = NumeroModeleDocument.Modele_2 Then
+         ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
             If _Ag.TotalReproducteurs <= 100 Then GoTo Annuler
          End If
 
@@ -264,11 +264,11 @@ suite:   ' Récupération du document Word
 
          ' Prélèvement Bloc Cap
 
-         If _Ag.TotalCaprinsReproducteurs >= 20 And Me._NumModele = NumeroModeleDocument.Modele_2 Then
+         If _Ag.TotalCaprinsReproducteurs >= 20 And Me._NumModele = NumeroModeleDocument.Document2 Then
             _Doc.FormFieldSetValue("InfoEnvoi", "Bc Cap. - Prel.")
-         ElseIf _Ag.TotalCaprinsReproducteurs >= 20 And Not Me._NumModele = NumeroModeleDocument.Modele_2 Then
+         ElseIf _Ag.TotalCaprinsReproducteurs >= 20 And Not Me._NumModele = NumeroModeleDocument.Document2 Then
             _Doc.FormFieldSetValue("InfoEnvoi", "Bc Cap.")
-         ElseIf _Ag.TotalCaprinsReproducteurs < 20 And Me._NumModele = NumeroModeleDocument.Modele_2 Then
+         ElseIf _Ag.TotalCaprinsReproducteurs < 20 And Me._NumModele = NumeroModeleDocument.Document2 Then
             _Doc.FormFieldSetValue("InfoEnvoi", "Prel.")
          Else
             _Doc.FormFieldSetValue("InfoEnvoi", String.Empty)

@@ -17,7 +17,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 
 
 	Public Sub New(services As IServiceProvider, nombreExemplaires As Integer, annee As Annee)
-		Me.New(services, nombreExemplaires, annee, Nothing)
+		Me.New(services, nombreExemplaires, annee, NumeroModeleDocument.Aucun)
 	End Sub
 
 	Public Sub New(services As IServiceProvider, nombreExemplaires As Integer, annee As Annee, numModele As NumeroModeleDocument)
@@ -35,9 +35,9 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 			' Only 2009 has two templates, chosen by model number (1 or 2). 2010 to 2012 share one
 			' label. Any other year, or a 2009 model other than 1 or 2, gets the error text.
 			Return If(_Annee = 2009,
-				(If(_NumModele = 1,
+				(If(_NumModele = NumeroModeleDocument.Document1,
 					"67 - Lettre - Rappel Cotisation Ovine/Caprine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres),
-					If(_NumModele = 2,
+					If(_NumModele = NumeroModeleDocument.Document2,
 						"68 - Lettre - Rappel Cotisation Ovine/Caprine - Ann�e {0}".ToFormatInvariant(_Annee.Notation4Chiffres),
 						"!! ERROR !!"
 					)
@@ -59,9 +59,9 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 		' Only 2009 is split by model number. For other years, or 2009 with a model other than 1
 		' or 2, the template name is left as the base set it.
 		If _Annee = 2009 Then
-			If _NumModele = 1 Then
+			If _NumModele = NumeroModeleDocument.Document1 Then
 				e.ModeleFileName = System.IO.Path.Combine(basePath, "2009", "COTIS_DALROLOR_67_Courrier Ovins Caprins 2009 RAPPEL.doc")
-			ElseIf _NumModele = 2 Then
+			ElseIf _NumModele = NumeroModeleDocument.Document2 Then
 				e.ModeleFileName = System.IO.Path.Combine(basePath, "2009", "COTIS_DALROLOR_68_Courrier Ovins Caprins 2009 RAPPEL.doc")
 			End If
 		ElseIf _Annee = 2010 Then
@@ -111,11 +111,11 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 		If f.EditionAppelCotisation Is Nothing Then
 			Throw New InvalidOperationException("Aucun historique d'�dition n'a �t� trouv� pour la facture ID={0}.".ToFormatInvariant(f.IdFacture))
 		ElseIf cotis.NumeroTiers.ToDepartement() = 67 Then
-			If _NumModele <> 1 Then
+			If _NumModele <> NumeroModeleDocument.Document1 Then
 				e.Cancel = True
 				Return
 			End If
-		ElseIf _NumModele <> 2 Then
+		ElseIf _NumModele <> NumeroModeleDocument.Document2 Then
 			e.Cancel = True
 			Return
 		End If

@@ -33,9 +33,9 @@ Namespace Editions.Documents.Quarelia
                 ' error label.
                 If _Annee = 2009 Then
 
-                    If _NumModele = NumeroModeleDocument.DocumentNumero1 Then
+                    If _NumModele = NumeroModeleDocument.Document1 Then
                         Return "67 - Récapitulatif - Appel Cotisation Ovine/Caprine - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
-                    ElseIf _NumModele = NumeroModeleDocument.DocumentNumero2 Then
+                    ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                         Return "68 - Récapitulatif - Appel Cotisation Ovine/Caprine - Année {0}".ToFormatInvariant(_Annee.Notation4Chiffres)
                     End If
 
@@ -56,10 +56,10 @@ Namespace Editions.Documents.Quarelia
             ' For any year other than 2009 this method does not set ModeleFileName.
             If _Annee = 2009 Then
 
-                If _NumModele = NumeroModeleDocument.DocumentNumero1 Then
+                If _NumModele = NumeroModeleDocument.Document1 Then
                     e.ModeleFileName = IO.Path.Combine(cotisDirectory, "2009", "COTIS_DALROLOR_67_Récap Cotis 2009 Ovins Caprins.doc")
                     Return
-                ElseIf _NumModele = NumeroModeleDocument.DocumentNumero2 Then
+                ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                     e.ModeleFileName = IO.Path.Combine(cotisDirectory, "2009", "COTIS_DALROLOR_68_Récap Cotis 2009 Ovins Caprins.doc")
                     Return
                 End If
@@ -103,14 +103,14 @@ Namespace Editions.Documents.Quarelia
             ' yields no document.
             If cotis.NumeroTiers.ToDepartement = 67 Then
 
-                If _NumModele = NumeroModeleDocument.DocumentNumero1 Then
+                If _NumModele = NumeroModeleDocument.Document1 Then
                     ' OK, go
                 Else
                     e.Cancel = True
                     Return True
                 End If
 
-            ElseIf _NumModele = NumeroModeleDocument.DocumentNumero2 Then
+            ElseIf _NumModele = NumeroModeleDocument.Document2 Then
                 ' Ok, Go
             Else
                 e.Cancel = True

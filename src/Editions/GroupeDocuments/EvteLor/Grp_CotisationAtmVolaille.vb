@@ -20,7 +20,7 @@ Namespace Editions.GroupeDocuments.EvteLor
                 Case Is < 2010
                 ' 2010 to 2014 print only the call itself, with no letter, attestation or copy.
                 Case 2010 , 2011 , 2012 , 2013 , 2014
-                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Standard)
+                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Aucun)
                         Me.AddDocument(c)
                     End Using
                 ' Case Else takes every year after 2014. Later years therefore get the
@@ -30,13 +30,13 @@ Namespace Editions.GroupeDocuments.EvteLor
                     Using c As New Doc_Lettre_AppelCotisationAtmVolaille(services , 1 , annee)
                         Me.AddDocument(c)
                     End Using
-                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Standard)
+                    Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Aucun)
                         Me.AddDocument(c)
                     End Using
                     Using c As New Doc_Attestation_AtmVolaille(services , 1 , annee)
                         Me.AddDocument(c)
                     End Using
-                    Using c As New Doc_AppelCotisationCotisationAtmVolailleCopie(services , 1 , annee , NumeroModeleDocument.Standard)
+                    Using c As New Doc_AppelCotisationCotisationAtmVolailleCopie(services , 1 , annee , NumeroModeleDocument.Aucun)
                         Me.AddDocument(c)
                     End Using
             End Select
@@ -90,7 +90,7 @@ Namespace Editions.GroupeDocuments.EvteLor
 
 
     ''' <summary>
-    ''' Broiler ATM group for 2010 only. Its single document uses ModeleDeReference, and any other
+    ''' Broiler ATM group for 2010 only. Its single document uses Document1, and any other
     ''' year leaves the group empty.
     ''' </summary>
     <UnsupportedOSPlatform("windows")> <SupportedOSPlatform("windows6.1.7600")> Friend NotInheritable Class Grp_CotisationAtmVolailleChair
@@ -99,7 +99,7 @@ Namespace Editions.GroupeDocuments.EvteLor
         Public Sub New(ByVal services As IServiceProvider , ByVal annee As Annee)
             MyBase.New(annee)
             If annee = 2010 Then
-                Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_AppelCotisationCotisationAtmVolaille(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
             End If

@@ -21,9 +21,9 @@ Friend NotInheritable Class Grp_CotisationAtmVolailleChair_Rappel : Inherits Grp
 		' Any other year leaves the group empty. Annees offers only 2010, so other years are not
 		' listed.
 		If annee = 2010 Then
-			' Model _001 sets this layout apart from the label groups, which build the same
-			' document class with _002.
-			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument._001)
+			' Model Document1 sets this layout apart from the label groups, which build the same
+			' document class with Document2.
+			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument.Document1)
 				' The document is disposed when the Using block ends, right after AddDocument
 				' returns.
 				MyBase.AddDocument(doc)

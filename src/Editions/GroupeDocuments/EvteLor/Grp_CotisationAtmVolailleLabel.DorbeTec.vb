@@ -19,9 +19,9 @@ Friend NotInheritable Class Grp_CotisationAtmVolailleLabel : Inherits GrpBaseCot
 	Public Sub New(services As IServiceProvider, annee As Annee)
 		MyBase.New(annee)
 		If annee = 2010 Then
-			' Same document class as the chair reminder, but with model _002. The label reminder
-			' group also uses _002.
-			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument._002)
+			' Same document class as the chair reminder, but with model Document2. The label reminder
+			' group also uses Document2.
+			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument.Document2)
 				MyBase.AddDocument(doc)
 			End Using
 		End If

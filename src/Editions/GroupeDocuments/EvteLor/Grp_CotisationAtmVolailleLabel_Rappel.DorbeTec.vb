@@ -21,7 +21,7 @@ Friend NotInheritable Class Grp_CotisationAtmVolailleLabel_Rappel : Inherits Grp
 		MyBase.New(annee)
 		' For any year but 2010 the group is built with no document.
 		If annee = 2010 Then
-			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument._002)
+			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument.Document2)
 				MyBase.AddDocument(doc)
 			End Using
 		End If

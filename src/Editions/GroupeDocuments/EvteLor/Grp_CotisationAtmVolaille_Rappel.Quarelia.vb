@@ -21,7 +21,7 @@ Friend NotInheritable Class Grp_CotisationAtmVolaille_Rappel : Inherits GrpBaseC
 		' Every year listed in Annees, 2011 onward, gets the document.
 		If annee >= 2011 Then
 			' Standard model, not one of the numbered models used by the 2010 groups.
-			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument.Standard)
+			Using doc As New Documents.EvteLor.Doc_AppelCotisationCotisationAtmVolaille(services, 1, annee, NumeroModeleDocument.Aucun)
 				MyBase.AddDocument(doc)
 			End Using
 		End If

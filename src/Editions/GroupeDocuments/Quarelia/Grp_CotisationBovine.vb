@@ -27,43 +27,43 @@ Namespace Editions.GroupeDocuments.Quarelia
                 ' summaries 1 to 4, then calls 1 and 2. The last argument selects the variant.
                 Case 2009
 
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, 1)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document1)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, 2)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document2)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, 3)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document3)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, 4)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document4)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, 1)
+                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document1)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, 2)
+                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document2)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, 3)
+                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document3)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, 4)
+                    Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document4)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 1)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Document1)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 2)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Document2)
                         Me.AddDocument(doc)
                     End Using
 
@@ -80,7 +80,7 @@ Namespace Editions.GroupeDocuments.Quarelia
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 3)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Document3)
                         Me.AddDocument(doc)
                     End Using
 
@@ -108,7 +108,7 @@ Namespace Editions.GroupeDocuments.Quarelia
 
                     ' 2011 to 2013 use call variant 0. 2012 and 2013 also place
                     ' Doc_DetailRefacturationBoucleElecBovin between the letter and the call.
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 0)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Aucun)
                         Me.AddDocument(doc)
                     End Using
 
@@ -122,7 +122,7 @@ Namespace Editions.GroupeDocuments.Quarelia
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 0)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Aucun)
                         Me.AddDocument(doc)
                     End Using
 
@@ -136,7 +136,7 @@ Namespace Editions.GroupeDocuments.Quarelia
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 0)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Aucun)
                         Me.AddDocument(doc)
                     End Using
 

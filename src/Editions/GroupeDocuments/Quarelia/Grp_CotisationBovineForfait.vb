@@ -21,27 +21,27 @@ Namespace Editions.GroupeDocuments.Quarelia
 
                 ' 2009 uses Forfait letter variants 1 and 2, then summary variant 5 before variant
                 ' 4, then calls 1 and 2.
-                Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Forfait(services, 1, annee, 1)
+                Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Forfait(services, 1, annee, NumeroModeleDocument.Document1)
                     Me.AddDocument(doc)
                 End Using
 
-                Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Forfait(services, 1, annee, 2)
+                Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Forfait(services, 1, annee, NumeroModeleDocument.Document2)
                     Me.AddDocument(doc)
                 End Using
 
-                Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, 5)
+                Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document5)
                     Me.AddDocument(doc)
                 End Using
 
-                Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, 4)
+                Using doc As New Doc_Recap_Cotis_Bovine_Quarelia(services, 1, annee, NumeroModeleDocument.Document4)
                     Me.AddDocument(doc)
                 End Using
 
-                Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 1)
+                Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Document1)
                     Me.AddDocument(doc)
                 End Using
 
-                Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 2)
+                Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Document2)
                     Me.AddDocument(doc)
                 End Using
             ElseIf annee = 2010 Then
@@ -59,7 +59,7 @@ Namespace Editions.GroupeDocuments.Quarelia
                 End Using
 
 
-                Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, 3)
+                Using doc As New Doc_AppelCotisationQuarelia(services, 1, annee, NumeroModeleDocument.Document3)
                     Me.AddDocument(doc)
                 End Using
 

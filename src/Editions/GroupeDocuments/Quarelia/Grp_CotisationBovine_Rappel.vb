@@ -19,30 +19,30 @@ Namespace Editions.GroupeDocuments.Quarelia
             Select Case an
                 Case 2009
 
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Rappel(services, 1, an, 1)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Rappel(services, 1, an, NumeroModeleDocument.Document1)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Rappel(services, 1, an, 2)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Rappel(services, 1, an, NumeroModeleDocument.Document2)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, an, 1)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, an, NumeroModeleDocument.Document1)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, an, 2)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, an, NumeroModeleDocument.Document2)
                         Me.AddDocument(doc)
                     End Using
 
                 ' 2010 to 2013 share one layout. A new year needs its own Case here as well as a
                 ' wider range in Annees.
                 Case 2010, 2011, 2012, 2013
-                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Rappel(services, 1, an, 0)
+                    Using doc As New Doc_Lettre_Cotis_Bovine_Quarelia_Rappel(services, 1, an, NumeroModeleDocument.Aucun)
                         Me.AddDocument(doc)
                     End Using
 
-                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, an, 0)
+                    Using doc As New Doc_AppelCotisationQuarelia(services, 1, an, NumeroModeleDocument.Aucun)
                         Me.AddDocument(doc)
                     End Using
 

@@ -20,43 +20,43 @@ Namespace Editions.GroupeDocuments.Quarelia
         Public Sub New(ByVal services As IServiceProvider , ByVal annee As Annee)
             MyBase.New(annee)
             ' For 2009 the letter and the recap are each added twice, once per model. The call
-            ' follows in Modele2.
+            ' follows in Document1.
             If annee = 2009 Then
-                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Recap_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Recap_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Recap_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Recap_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_AppelCotisationQuarelia(services , 1 , annee , NumeroModeleDocument.Modele2)
+                Using c As New Doc_AppelCotisationQuarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
             ElseIf annee = 2010 Then
                 ' 2010 adds the letter, the electronic identification notice and the order form in
                 ' both models. Then come the call and the three direct-debit documents, which are
                 ' built without the year.
-                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Cotis_BonCommandeOC_Quarelia(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Cotis_BonCommandeOC_Quarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Cotis_BonCommandeOC_Quarelia(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Cotis_BonCommandeOC_Quarelia(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
                 Using c As New Doc_AppelCotisationQuarelia(services , 1 , annee)
@@ -78,10 +78,10 @@ Namespace Editions.GroupeDocuments.Quarelia
                 Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia(services , 1 , annee)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Cotis_InfoIdentElectronique_Quarelia(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
 

@@ -16,15 +16,15 @@ Namespace Editions.GroupeDocuments.Quarelia
         Public Sub New(ByVal services As IServiceProvider , ByVal annee As Annee)
             MyBase.New(annee)
             ' For 2009 the reminder letter is added in both models, followed by the call in
-            ' Modele2. Years outside 2009–2012 get no documents.
+            ' Document1. Years outside 2009–2012 get no documents.
             If annee = 2009 Then
-                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel(services , 1 , annee , NumeroModeleDocument.ModeleDeReference)
+                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel(services , 1 , annee , NumeroModeleDocument.Modele1)
+                Using c As New Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel(services , 1 , annee , NumeroModeleDocument.Document2)
                     Me.AddDocument(c)
                 End Using
-                Using c As New Doc_AppelCotisationQuarelia(services , 1 , annee , NumeroModeleDocument.Modele2)
+                Using c As New Doc_AppelCotisationQuarelia(services , 1 , annee , NumeroModeleDocument.Document1)
                     Me.AddDocument(c)
                 End Using
             ElseIf annee = 2010 Or annee = 2011 Or annee = 2012 Then
