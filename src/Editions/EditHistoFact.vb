@@ -8,26 +8,14 @@ Imports Microsoft.Data.SqlClient
 Namespace Editions
 
     ''' <summary>
-    ''' The kind of document of an edition, under which its history is kept. The files name one
-    ''' kind under several spellings; spellings of the same kind share one value.
+    ''' The kind of document of an edition, under which its history is kept: the levy calls of
+    ''' every organisation, their reminders included, are one kind.
     ''' </summary>
     Public Enum TypeDocEdit
         Recu = 1
         AvisPrelevement = 2
-        Rappels = 2
         AppelCotisation = 3
-        CotisationElevage = 3
-        AppelCotisationAnnuelle = 3
-        CotisationVegetaux = 3
-        Cotisation = 3
-        CotisationOvinCaprin = 3
-        RequeteCotisation = 3
-        CotisationAtmVolailleLabel = 3
-        Facture = 3
-        AppelCotisationAnnuelle_AtmVolaille = 3
-        Rappel = 3
         LettreRenvoiCheque = 4
-        Courrier = 4
         DetailTitre = 5
         LettreInfo_AbandonCvo = 6
         BonCommande = 7

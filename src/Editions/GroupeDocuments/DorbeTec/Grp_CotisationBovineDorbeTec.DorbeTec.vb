@@ -47,7 +47,7 @@ Friend NotInheritable Class Grp_CotisationBovineDorbeTec : Inherits GrpBaseCotis
 	End Property
 	Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
 		Get
-			Return TypeDocEdit.Facture
+			Return TypeDocEdit.AppelCotisation
 		End Get
 	End Property
 #End Region

@@ -48,8 +48,8 @@ Friend NotInheritable Class Grp_CotisationBovineDorbeTec_Rappel : Inherits GrpBa
 	End Property
 	Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
 		Get
-			' Same Facture type as the bovine fee group.
-			Return TypeDocEdit.Facture
+			' Same levy-call type as the bovine fee group.
+			Return TypeDocEdit.AppelCotisation
 		End Get
 	End Property
 #End Region

@@ -40,7 +40,7 @@ Friend NotInheritable Class Grp_CourrierRenvoiChequeDorbeTec : Inherits GrpBaseF
 	End Property
 	Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
 		Get
-			Return TypeDocEdit.Courrier
+			Return TypeDocEdit.LettreRenvoiCheque
 		End Get
 	End Property
 #End Region

@@ -56,7 +56,7 @@ Namespace Editions.GroupeDocuments.EvteLor
 
         Public Overrides ReadOnly Property TypeDocument() As TypeDocEdit
             Get
-                Return Editions.TypeDocEdit.AppelCotisationAnnuelle_AtmVolaille
+                Return Editions.TypeDocEdit.AppelCotisation
             End Get
         End Property
 
@@ -121,7 +121,7 @@ Namespace Editions.GroupeDocuments.EvteLor
 
         Public Overrides ReadOnly Property TypeDocument() As TypeDocEdit
             Get
-                Return Editions.TypeDocEdit.AppelCotisationAnnuelle_AtmVolaille
+                Return Editions.TypeDocEdit.AppelCotisation
             End Get
         End Property
 

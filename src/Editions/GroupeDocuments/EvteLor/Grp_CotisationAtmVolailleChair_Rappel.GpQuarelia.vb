@@ -45,7 +45,7 @@ Friend NotInheritable Class Grp_CotisationAtmVolailleChair_Rappel : Inherits Grp
 	End Property
 	Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
 		Get
-			Return TypeDocEdit.Rappel
+			Return TypeDocEdit.AppelCotisation
 		End Get
 	End Property
 #End Region

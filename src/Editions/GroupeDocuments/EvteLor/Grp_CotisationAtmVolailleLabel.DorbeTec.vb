@@ -42,7 +42,7 @@ Friend NotInheritable Class Grp_CotisationAtmVolailleLabel : Inherits GrpBaseCot
 	End Property
 	Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
 		Get
-			Return TypeDocEdit.Rappel
+			Return TypeDocEdit.AppelCotisation
 		End Get
 	End Property
 #End Region

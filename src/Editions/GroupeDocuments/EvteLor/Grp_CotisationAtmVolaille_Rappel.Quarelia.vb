@@ -41,7 +41,7 @@ Friend NotInheritable Class Grp_CotisationAtmVolaille_Rappel : Inherits GrpBaseC
 	End Property
 	Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
 		Get
-			Return TypeDocEdit.Rappel
+			Return TypeDocEdit.AppelCotisation
 		End Get
 	End Property
 #End Region

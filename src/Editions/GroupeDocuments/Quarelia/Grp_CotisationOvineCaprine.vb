@@ -117,7 +117,7 @@ Namespace Editions.GroupeDocuments.Quarelia
 
         Public Overrides ReadOnly Property TypeDocument() As TypeDocEdit
             Get
-                Return Editions.TypeDocEdit.AppelCotisationAnnuelle
+                Return Editions.TypeDocEdit.AppelCotisation
             End Get
         End Property
 

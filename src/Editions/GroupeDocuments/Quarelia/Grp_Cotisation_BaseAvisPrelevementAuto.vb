@@ -48,7 +48,7 @@ Namespace Editions.GroupeDocuments.Quarelia
 
         Public Overrides ReadOnly Property TypeDocument() As TypeDocEdit
             Get
-                Return Editions.TypeDocEdit.Rappels
+                Return Editions.TypeDocEdit.AvisPrelevement
             End Get
         End Property
 

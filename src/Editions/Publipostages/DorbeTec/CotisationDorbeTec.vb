@@ -131,9 +131,8 @@ Namespace Editions.Publipostages.DorbeTec
 
 		Public Overrides ReadOnly Property TypeDocument As Editions.TypeDocEdit
 			Get
-				' Cattle notices use the plain Cotisation type, while the sheep/goat document uses
-				' CotisationOvinCaprin.
-				Return Editions.TypeDocEdit.Cotisation
+				' Cattle calls are kept as levy calls, like the sheep/goat calls.
+				Return Editions.TypeDocEdit.AppelCotisation
 			End Get
 		End Property
 
@@ -303,7 +302,7 @@ Namespace Editions.Publipostages.DorbeTec
 
         Public Overrides ReadOnly Property TypeDocument As Editions.TypeDocEdit
             Get
-                Return Editions.TypeDocEdit.CotisationOvinCaprin
+                Return Editions.TypeDocEdit.AppelCotisation
             End Get
         End Property
 

@@ -115,7 +115,7 @@ Namespace Editions.Publipostages.EvteLor
 
 		Public Overrides ReadOnly Property TypeDocument() As TypeDocEdit
 			Get
-				Return TypeDocEdit.RequeteCotisation
+				Return TypeDocEdit.AppelCotisation
 			End Get
 		End Property
 

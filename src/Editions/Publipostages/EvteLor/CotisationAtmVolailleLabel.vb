@@ -132,7 +132,7 @@ Namespace Editions.Publipostages.EvteLor
 
         Public Overrides ReadOnly Property TypeDocument As Editions.TypeDocEdit
             Get
-                Return Editions.TypeDocEdit.CotisationAtmVolailleLabel
+                Return Editions.TypeDocEdit.AppelCotisation
 			End Get
         End Property
 

@@ -147,7 +147,7 @@ Public NotInheritable Class CotisationBovineForfaitQuarelia
 
     Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
         Get
-            Return TypeDocEdit.CotisationElevage
+            Return TypeDocEdit.AppelCotisation
         End Get
     End Property
 

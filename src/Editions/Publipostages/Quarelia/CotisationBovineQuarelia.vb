@@ -150,7 +150,7 @@ Public NotInheritable Class CotisationBovineQuarelia
 
     Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
         Get
-            Return TypeDocEdit.CotisationElevage
+            Return TypeDocEdit.AppelCotisation
         End Get
     End Property
 

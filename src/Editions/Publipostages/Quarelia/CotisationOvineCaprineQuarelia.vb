@@ -159,7 +159,7 @@ Public NotInheritable Class CotisationOvineCaprineQuarelia
 
     Public Overrides ReadOnly Property TypeDocument As TypeDocEdit
         Get
-            Return TypeDocEdit.CotisationElevage
+            Return TypeDocEdit.AppelCotisation
         End Get
     End Property
 
