@@ -25,7 +25,7 @@ Namespace Objets
         ''' The pattern of the tiers numbers of a department: "67%" or "68%", "%" for any other value.
         ''' </summary>
         Friend Function MotifDepartement(dep As GallaTor.Objets.References.Departement) As String
-            Return If(dep = GallaTor.Objets.References.Departement.Departement67 OrElse dep = GallaTor.Objets.References.Departement.Departement68, CInt(dep) & "%", "%")
+            Return If(dep = GallaTor.Objets.References.Departement.Bas_Rhin OrElse dep = GallaTor.Objets.References.Departement.Haut_Rhin, CInt(dep) & "%", "%")
         End Function
 
         ''' <summary>

@@ -167,13 +167,10 @@ Namespace GallaTor.Objets.References
     End Class
 
     ''' <summary>
-    ''' French department number; the files name each one under several spellings.
+    ''' French department number.
     ''' </summary>
     Public Enum Departement
-        Departement67 = 67
-        BasRhin = 67
         Bas_Rhin = 67
-        Departement68 = 68
         Haut_Rhin = 68
     End Enum
 

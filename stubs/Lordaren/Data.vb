@@ -100,14 +100,10 @@ End Namespace
 Namespace Lordaren.Core.Entities
 
     ''' <summary>
-    ''' The kind of a tiers. The files name the kind of the breeders billed under four spellings
-    ''' that play the same role, so they share one value; other kinds have no name here.
+    ''' The kind of a tiers: the breeders billed; other kinds have no name here.
     ''' </summary>
     Public Enum TypeTiersEnum
         Eleveur = 1
-        Client = 1
-        PersonnePhysique = 1
-        TiersPrincipal = 1
     End Enum
 
 End Namespace

@@ -51,7 +51,7 @@ Public Class CotisationCpbTests
         Assert.Equal({"67000001"}, cheptels())
         extracteur.Rechercher(New Annee(2015), "", Nothing, 0, False, False, True, True)
         Assert.Equal({"67000002", "67000003"}, cheptels())
-        extracteur.Rechercher(New Annee(2015), "", Departement.Departement67, 2, True, True, True, True)
+        extracteur.Rechercher(New Annee(2015), "", Departement.Bas_Rhin, 2, True, True, True, True)
         Assert.Equal({"67000001", "67000002"}, cheptels())
 
         CType(extracteur.Data, CotisationCpbCollection)(1).Selected = True

@@ -156,7 +156,7 @@ Friend NotInheritable Class Doc_AppelCotisation_DorbeTec
                 .FormFieldSetValue("Iban", optionsComptaChambre.Iban)
                 .FormFieldSetValue("Bic", optionsComptaChambre.Bic)
                 ' Spécifique 2015 pour le Bas-Rhin : on ajoute un avertissement : 
-                If cot.Campagne = 2015 And DeptTiers = Departement.BAS_RHIN Then
+                If cot.Campagne = 2015 And DeptTiers = Departement.Bas_Rhin Then
                     .FormFieldSetValue("txtAvertissement", "ATTENTION : NOUVEAU COMPTE BANCAIRE !")
                 Else
                     .FormFieldSetValue("txtAvertissement", String.Empty)

@@ -227,7 +227,7 @@ Namespace Editions.Documents.DorbeTec
 
                 ' The warning appears only for campaign 2015 with a third-party department equal
                 ' to 67. Every other case blanks the field so no template text remains.
-                If (Cotisation.Campagne = 2015 And DeptTiers = 67) Then
+                If (Cotisation.Campagne = 2015 And DeptTiers = GallaTor.Objets.References.Departement.Bas_Rhin) Then
                     .FormFieldSetValue("txtAvertissement", "ATTENTION : NOUVEAU COMPTE BANCAIRE !")
                 Else
                     .FormFieldSetValue("txtAvertissement", String.Empty)

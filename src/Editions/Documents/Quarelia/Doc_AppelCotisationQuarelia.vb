@@ -117,7 +117,7 @@ Namespace Editions.Documents.Quarelia
             If facture.TypeFacture = "F" AndAlso
                 (
                     (_NumModele = NumeroModeleDocument.Aucun Or _NumModele = NumeroModeleDocument.Document3) OrElse
-                    If(appel.NumeroTiers.ToDepartement = Departement.BasRhin, _NumModele = NumeroModeleDocument.Document1, _NumModele = NumeroModeleDocument.Document2)
+                    If(appel.NumeroTiers.ToDepartement = Departement.Bas_Rhin, _NumModele = NumeroModeleDocument.Document1, _NumModele = NumeroModeleDocument.Document2)
                 ) Then
 
                 ' Barcode models need the Code 128 font. Without it the user is warned and the

@@ -44,7 +44,7 @@ Namespace Editions.Documents.Quarelia
 
             ' Only a principal tiers gets this document. Any other type cancels the edition before
             ' any field is written, yet Handled is still set by the caller.
-            If tiers.NumeroTiers.TypeTiers = Core.Entities.TypeTiersEnum.TiersPrincipal Then
+            If tiers.NumeroTiers.TypeTiers = Core.Entities.TypeTiersEnum.Eleveur Then
                 Dim doc As WordDocument = e.Document
                 doc.FormFieldSetValue("Cheptel", numeroTiers)
                 doc.FormFieldSetValue("NomEleveur", adresse.Destinataire1)

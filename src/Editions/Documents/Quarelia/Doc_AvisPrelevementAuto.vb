@@ -49,7 +49,7 @@ Namespace Editions.Documents.Quarelia
                 Dim numTiers As String = facture.Tiers.FormattedNumeroTiers
                 ' A Cheptel is looked for only on a principal tiers. TryCast yields Nothing when
                 ' the tiers is not a Cheptel, and the invoice's own address is then used.
-                If facture.Tiers.NumeroTiers.TypeTiers = Core.Entities.TypeTiersEnum.TiersPrincipal Then
+                If facture.Tiers.NumeroTiers.TypeTiers = Core.Entities.TypeTiersEnum.Eleveur Then
                     cheptel = TryCast(facture.Tiers, Elevage.Objets.Arsoe.Cheptel)
                 End If
 

@@ -61,8 +61,8 @@ Namespace Editions.Documents.Quarelia
             ' Formatted before the type check, so it is computed even for tiers that end up
             ' cancelled.
             Dim numeroTiersFormatted As String = tiers.FormattedNumeroTiers
-            ' Only natural persons get the bank form; any other tiers type cancels it.
-            If tiers.NumeroTiers.TypeTiers <> TypeTiersEnum.PersonnePhysique Then
+            ' Only breeders get the bank form; any other tiers type cancels it.
+            If tiers.NumeroTiers.TypeTiers <> TypeTiersEnum.Eleveur Then
                 e.Cancel = True
                 Return
             End If

@@ -45,8 +45,8 @@ Namespace Editions.Documents.Quarelia
             Dim tiers As Tiers = e.DataEntity
             Dim numeroTiersFormatted As String = tiers.FormattedNumeroTiers
 
-            ' Only natural persons get the bank form; any other tiers type cancels it.
-            If tiers.NumeroTiers.TypeTiers <> TypeTiersEnum.PersonnePhysique Then
+            ' Only breeders get the bank form; any other tiers type cancels it.
+            If tiers.NumeroTiers.TypeTiers <> TypeTiersEnum.Eleveur Then
                 e.Cancel = True
                 Return
             End If

@@ -54,9 +54,9 @@ Namespace Editions.Documents.Quarelia
 
             ' Initialisation des variables
             numeroTiersFormatted = facture.Tiers.FormattedNumeroTiers
-            ' Only natural persons are looked up as a Cheptel; TryCast gives Nothing when the
+            ' Only breeders are looked up as a Cheptel; TryCast gives Nothing when the
             ' tiers is not one.
-            If facture.Tiers.NumeroTiers.TypeTiers = TypeTiersEnum.PersonnePhysique Then
+            If facture.Tiers.NumeroTiers.TypeTiers = TypeTiersEnum.Eleveur Then
                 cheptel = TryCast(facture.Tiers, Cheptel)
             End If
 

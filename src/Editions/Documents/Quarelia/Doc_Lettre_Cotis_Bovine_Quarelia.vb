@@ -143,7 +143,7 @@ Namespace Editions.Documents.Quarelia
             Dim NumTiers As String = Facture.Tiers.FormattedNumeroTiers
 
             'Si c'est un exemplaire adh�rent avec 98
-            If Cotisation.NumeroTiers.ToDepartement() = 67 Then
+            If Cotisation.NumeroTiers.ToDepartement() = Departement.Bas_Rhin Then
                 ' Department 67 is split by the N98 refund flag: with the refund it goes to
                 ' template 1, without it to template 2. Every other department is split by
                 ' AvecNombreBovins: template 3 when set, template 4 otherwise.
@@ -222,7 +222,7 @@ ImprimerCourrier:
                 Dim InfoEnvoi As String = String.Empty
                 ' The " - INT" marker and the paper herd-register item apply only to department
                 ' 67. Other departments always get an empty marker and no register item.
-                If numDpt = 67 Then
+                If numDpt = Departement.Bas_Rhin Then
                     If Cotisation.AdherantNotificationElectronique Then
                         Call .FormFieldSetValue("EstInternet", " - INT")
                         InfoEnvoi = String.Empty
@@ -409,9 +409,9 @@ ImprimerCourrier:
                     ' The contact line is set only for departments 67 and 68, and only when no
                     ' movement was notified electronically. Any other department leaves this field
                     ' as the template has it.
-                    If numDpt = 67 Then
+                    If numDpt = Departement.Bas_Rhin Then
                         Call .FormFieldSetValue("InfoContactNotifElec", "Si ce service vous int�resse, vous pouvez nous contacter au 01.99.00.33.33 pour plus de renseignements.")
-                    ElseIf numDpt = 68 Then
+                    ElseIf numDpt = Departement.Haut_Rhin Then
                         Call .FormFieldSetValue("InfoContactNotifElec", "Si ce service vous int�resse, vous pouvez nous contacter au 01.99.00.44.44 pour plus de renseignements.")
                     End If
                 Else
@@ -526,7 +526,7 @@ ImprimerCourrier:
                 End If
 
                 ' Num�ros de t�l�phone.
-                If numDpt = 68 Then
+                If numDpt = Departement.Haut_Rhin Then
                     ' Department 68 lists its own number first. Every other department, 67
                     ' included, gets the Bas-Rhin number first.
                     Call .FormFieldSetValue("TelA", "Haut-Rhin : 01.99.00.22.22")
@@ -567,7 +567,7 @@ ImprimerCourrier:
 
                 ' Department 67 gets its own line number, and every other department gets the
                 ' other one. The number is reused in the herd-register paragraph.
-                Telephone = If(numDpt = 67, "01.99.00.11.11", "01.99.00.22.22")
+                Telephone = If(numDpt = Departement.Bas_Rhin, "01.99.00.11.11", "01.99.00.22.22")
 
                 ' Information de mise sous pli.
                 Dim InfoMiseSousPli As String = String.Empty
@@ -631,9 +631,9 @@ ImprimerCourrier:
 
                 ' Paragraphe service notifications �lectroniques (isol�).
                 If Cotisation.NombreMouvementElectronique = 0 Then
-                    If numDpt = 67 Then
+                    If numDpt = Departement.Bas_Rhin Then
                         Call .FormFieldSetValue("InfoContactNotifElec", "Si ce service vous int�resse, vous pouvez nous contacter au 01.99.00.33.33 pour plus de renseignements.")
-                    ElseIf numDpt = 68 Then
+                    ElseIf numDpt = Departement.Haut_Rhin Then
                         Call .FormFieldSetValue("InfoContactNotifElec", "Si ce service vous int�resse, vous pouvez nous contacter au 01.99.00.44.44 pour plus de renseignements.")
                     End If
                 Else
@@ -773,7 +773,7 @@ ImprimerCourrier:
             With e.Document
 
                 ' The department rule for the phone number is the same as in 2012.
-                Telephone = If(numDpt = 67, "01.99.00.11.11", "01.99.00.22.22")
+                Telephone = If(numDpt = Departement.Bas_Rhin, "01.99.00.11.11", "01.99.00.22.22")
 
                 ' Information de mise sous pli.
                 Dim InfoMiseSousPli As String = String.Empty
@@ -835,9 +835,9 @@ ImprimerCourrier:
 
                 ' Paragraphe service notifications �lectroniques (isol�).
                 If Cotisation.NombreMouvementElectronique = 0 Then
-                    If numDpt = 67 Then
+                    If numDpt = Departement.Bas_Rhin Then
                         Call .FormFieldSetValue("InfoContactNotifElec", "Si ce service vous int�resse, vous pouvez nous contacter au 01.99.00.33.33 pour plus de renseignements.")
-                    ElseIf numDpt = 68 Then
+                    ElseIf numDpt = Departement.Haut_Rhin Then
                         Call .FormFieldSetValue("InfoContactNotifElec", "Si ce service vous int�resse, vous pouvez nous contacter au 01.99.00.44.44 pour plus de renseignements.")
                     End If
                 Else

@@ -106,7 +106,7 @@ Namespace Editions.Documents.Quarelia
             ' Model Document1 serves department 67 herds and model Document2 serves all others. A
             ' contribution that does not match the model is cancelled, so each model run prints
             ' only its own department.
-            If (deptEleveur = 67 AndAlso Me._NumModele = NumeroModeleDocument.Document1) OrElse (deptEleveur <> 67 AndAlso Me._NumModele = NumeroModeleDocument.Document2) Then
+            If (deptEleveur = Departement.Bas_Rhin AndAlso Me._NumModele = NumeroModeleDocument.Document1) OrElse (deptEleveur <> Departement.Bas_Rhin AndAlso Me._NumModele = NumeroModeleDocument.Document2) Then
                 With e.Document
                     ' A reprint shows the original edition date, not today's date.
                     If e.ModeEdition = ModeEditionDocument.Reedition Then
@@ -167,7 +167,7 @@ Namespace Editions.Documents.Quarelia
                 complement1 = String.Empty
                 ' Only department 67 herds get the herd book note, and only when they are not
                 ' notified electronically. Electronic ones are tagged " - INT" instead.
-                If deptEleveur = 67 Then
+                If deptEleveur = Departement.Bas_Rhin Then
                     If cotis.AdherantNotificationElectronique Then
                         .FormFieldSetValue("EstInternet", " - INT")
                         complement1 = String.Empty

@@ -132,7 +132,7 @@ Namespace Editions.Documents.Quarelia
 
 			' A 2009 run prints only the farmers whose department matches the template. Any
 			' department other than 67 is matched against model 2.
-			If Not If(cot.NumeroTiers.ToDepartement() = 67, _NumModele = NumeroModeleDocument.Document1, _NumModele = NumeroModeleDocument.Document2) Then
+			If Not If(cot.NumeroTiers.ToDepartement() = Departement.Bas_Rhin, _NumModele = NumeroModeleDocument.Document1, _NumModele = NumeroModeleDocument.Document2) Then
 				e.Cancel = True
 				Exit Sub
 			End If

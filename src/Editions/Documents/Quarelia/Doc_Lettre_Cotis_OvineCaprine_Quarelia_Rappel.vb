@@ -110,7 +110,7 @@ Friend NotInheritable Class Doc_Lettre_Cotis_OvineCaprine_Quarelia_Rappel
 		' A missing edition history throws, whatever the department or model.
 		If f.EditionAppelCotisation Is Nothing Then
 			Throw New InvalidOperationException("Aucun historique d'�dition n'a �t� trouv� pour la facture ID={0}.".ToFormatInvariant(f.IdFacture))
-		ElseIf cotis.NumeroTiers.ToDepartement() = 67 Then
+		ElseIf cotis.NumeroTiers.ToDepartement() = Departement.Bas_Rhin Then
 			If _NumModele <> NumeroModeleDocument.Document1 Then
 				e.Cancel = True
 				Return

@@ -101,7 +101,7 @@ Namespace Editions.Documents.Quarelia
             ' Department 67 holdings go on model 1 and all other holdings on model 2. A holding
             ' reached with the other model is cancelled, so a 67 holding edited with model 2
             ' yields no document.
-            If cotis.NumeroTiers.ToDepartement = 67 Then
+            If cotis.NumeroTiers.ToDepartement = GallaTor.Objets.References.Departement.Bas_Rhin Then
 
                 If _NumModele = NumeroModeleDocument.Document1 Then
                     ' OK, go

@@ -84,7 +84,7 @@ Namespace Editions.Publipostages.Quarelia
 			' Rejects Nothing before NumeroTiers is read.
 			ArgumentNullException.ThrowIfNull(entity)
 			' Si ce n'est pas un tiers "client", on s'en fout
-			If entity.NumeroTiers.TypeTiers <> Core.Entities.TypeTiersEnum.Client Then Return False
+			If entity.NumeroTiers.TypeTiers <> Core.Entities.TypeTiersEnum.Eleveur Then Return False
 			' Only client tiers reach the base check. Any other tier type is refused first,
 			' returning False rather than throwing.
 			Return MyBase.CheckElementValidity(entity)

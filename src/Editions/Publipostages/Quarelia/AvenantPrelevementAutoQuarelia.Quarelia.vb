@@ -90,7 +90,7 @@ Public NotInheritable Class AvenantPrelevementAutoQuarelia : Inherits ElevageFac
 		' Rejects Nothing before NumeroTiers and EstActif are read.
 		ArgumentNullException.ThrowIfNull(entity)
 		' Si ce n'est pas un tiers "client", on s'en fout
-		If entity.NumeroTiers.TypeTiers <> Core.Entities.TypeTiersEnum.Client Then Return False
+		If entity.NumeroTiers.TypeTiers <> Core.Entities.TypeTiersEnum.Eleveur Then Return False
 		' Si la demande n'est pas active, on peut la refaire tranquillement
 		If Not entity.EstActif Then Return False
 		' Reached only for active mandates of client tiers. A non-client or inactive mandate is

@@ -104,9 +104,9 @@ Namespace Objets.Extractions.Quarelia
 
             ' The department is sent as a prefix pattern ending in "%". Any other value sends the
             ' bare "%" in place of a 67 or 68 prefix.
-            If dep = Departement.Departement67 Then
+            If dep = Departement.Bas_Rhin Then
                 dpt = "67%"
-            ElseIf dep = Departement.Departement68 Then
+            ElseIf dep = Departement.Haut_Rhin Then
                 dpt = "68%"
             Else
                 dpt = "%"
