@@ -120,7 +120,7 @@ Namespace Editions
         ''' <summary>
         ''' The kind and id of the edited object, and its tiers.
         ''' </summary>
-        Private Shared Function Lien(entite As Object) As (TypeLien As String, IdLien As String, Tiers As IdentifiantTiers)
+        Private Shared Function Lien(entite As Object) As (TypeLien As String, IdLien As String, NumeroTiers As IdentifiantTiers)
             Select Case True
                 Case TypeOf entite Is Facture
                     Return ("Facture", CType(entite, Facture).IdFacture.ToString(), CType(entite, Facture).NumeroTiers)
@@ -192,7 +192,7 @@ Namespace Editions
                     " VALUES (@TypeDocument, @CodeModele, @CodeOrganisme, @Annee, @TypeLien, @IdLien, @Numero, @TypeTiers) RETURNING IdEditHisto",
                     New SqlParameter("@TypeDocument", CInt(typeDocument)), New SqlParameter("@CodeModele", codeModele), New SqlParameter("@CodeOrganisme", codeOrganisme),
                     New SqlParameter("@Annee", annee.Valeur), New SqlParameter("@TypeLien", l.TypeLien), New SqlParameter("@IdLien", l.IdLien),
-                    New SqlParameter("@Numero", l.Tiers.Numero), New SqlParameter("@TypeTiers", CInt(l.Tiers.TypeTiers))))
+                    New SqlParameter("@Numero", l.NumeroTiers.Numero), New SqlParameter("@TypeTiers", CInt(l.NumeroTiers.TypeTiers))))
             Else
                 id = histo.IdEditHisto
             End If

@@ -44,7 +44,7 @@ Friend NotInheritable Class Doc_AppelCotisation_DorbeTec
         Dim typeCot As TypeCotisation = cot.TypeCotisation
         Dim fct As Facture = cot.Facture
         Dim DeptTiers As Departement = fct.NumeroTiers.ToDepartement
-        Dim comptaTiers As InterServices.Objets.Comptabilite = cot.Comptabilite
+        Dim comptaOrganisme As InterServices.Objets.Comptabilite = cot.Comptabilite
         ' On récupère le n° de tiers pour l'imprimer en code barre
         Dim NumeroTiers As String = fct.Tiers.FormattedNumeroTiers
         ' On vérifie la présence de la police de code-barres :
@@ -152,7 +152,7 @@ Friend NotInheritable Class Doc_AppelCotisation_DorbeTec
                 .FormFieldSetValue("Cheptel2", NumeroTiers)
                 .FormFieldSetValue("NumFactSeul", fct.LibelleNumeroOrdreComplet)
                 ' On injecte les infos bancaires spécifiques 
-                Dim optionsComptaChambre As InterServices.Objets.OptionsComptabilite = comptaTiers.GetOptions(Date.Now)
+                Dim optionsComptaChambre As InterServices.Objets.OptionsComptabilite = comptaOrganisme.GetOptions(Date.Now)
                 .FormFieldSetValue("Iban", optionsComptaChambre.Iban)
                 .FormFieldSetValue("Bic", optionsComptaChambre.Bic)
                 ' Spécifique 2015 pour le Bas-Rhin : on ajoute un avertissement : 

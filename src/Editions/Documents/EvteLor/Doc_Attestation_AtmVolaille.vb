@@ -61,7 +61,7 @@ Namespace Editions.Documents.EvteLor
             Dim typeCotis As TypeCotisation = cotis.TypeCotisation
 
             ' Informations Client
-            Dim raisonSociale As String = facture.Tiers.FormattedNumeroTiers
+            Dim numeroTiers As String = facture.Tiers.FormattedNumeroTiers
 
             ' Adresse de Facturation (ici, c'est l'adresse BELTEREX)
             Dim adrFact As GallaTor.Domain.Entities.IAdresse = cotis.Tiers.AdresseCourrier
@@ -90,7 +90,7 @@ Namespace Editions.Documents.EvteLor
 
             ' Remplissage des champs
             With e.Document
-                .FormFieldSetValue("Cheptel", raisonSociale)
+                .FormFieldSetValue("Cheptel", numeroTiers)
                 .FormFieldSetValue("NomEleveur", adrFact.Destinataire1)
                 .FormFieldSetValue("Adresse", adrFact.AdresseSeuleFormatted.ToPrintString())
                 .FormFieldSetValue("CPVille", adrFact.CodePostalCommune)

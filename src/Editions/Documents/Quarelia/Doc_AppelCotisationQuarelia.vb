@@ -108,7 +108,7 @@ Namespace Editions.Documents.Quarelia
 
             Dim facture As Facture = e.DataEntity.Facture
             Dim appel As Cotisation = e.DataEntity
-            Dim espece As TypeCotisation = appel.TypeCotisation
+            Dim typeCotis As TypeCotisation = appel.TypeCotisation
             Dim cheptel As String = facture.Tiers.FormattedNumeroTiers
 
             ' Only invoices of type "F" print. Aucun and Document3 accept any department. Document1
@@ -176,14 +176,14 @@ Namespace Editions.Documents.Quarelia
                 Dim especeAbrege As String
                 ' An unknown species prints "#ERROR#" in all three labels and does not cancel the
                 ' document.
-                Select Case espece.Espece.ValRef
+                Select Case typeCotis.Espece.ValRef
                     Case "BO"
                         especeLib = "Bovins"
                         especeLibPourEntrgmt = "bovine"
                         especeAbrege = "Bovine"
                         ' The FOIP sub-type appends " (Forfait)" only to the long label, which is
                         ' used in Espece1 and Espece4.
-                        If espece.CodeSousTypeCotisation = "FOIP" Then
+                        If typeCotis.CodeSousTypeCotisation = "FOIP" Then
                             especeLib &= " (Forfait)"
                         End If
                     Case "OC"

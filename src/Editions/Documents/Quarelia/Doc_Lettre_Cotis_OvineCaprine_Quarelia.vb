@@ -182,13 +182,13 @@ Namespace Editions.Documents.Quarelia
       Private Sub Write2009(e As DocumentWriteDataEventArgs(Of Cotisation, WordDocument))
 
          ' Objet principal
-         Dim _Ag As Cotisation = e.DataEntity
-         Dim _Facture As Facture = _Ag.Facture
-         Dim _Adresse As IAdresse = _Ag.Tiers.AdresseCourrier
+         Dim _Cotis As Cotisation = e.DataEntity
+         Dim _Facture As Facture = _Cotis.Facture
+         Dim _Adresse As IAdresse = _Cotis.Tiers.AdresseCourrier
          Dim _NumCheptel As String = _Facture.Tiers.FormattedNumeroTiers
 
          ' Vérification du département et rédaction exclusive pour le Bas-Rhin avec le bon modèle
-         If _Ag.NumeroTiers.ToDepartement = Departement.Bas_Rhin Then
+         If _Cotis.NumeroTiers.ToDepartement = Departement.Bas_Rhin Then
             ' A Bas-Rhin breeder gets a letter only with model 1, and any other breeder only with
             ' model 2. Every other pairing, including a missing model, jumps to Annuler.
             If Me._NumModele = NumeroModeleDocument.Document1 Then GoTo suite
@@ -239,11 +239,11 @@ Annuler:   ' Annulation de l'impression
       Private Sub Write2010(e As DocumentWriteDataEventArgs(Of Cotisation, WordDocument))
 
          ' Objet principal
-         Dim _Ag As Cotisation = e.DataEntity
+         Dim _Cotis As Cotisation = e.DataEntity
 
          ' Sous objet facture
-         Dim _Facture As Facture = _Ag.Facture
-         Dim _Adresse As IAdresse = _Ag.Tiers.AdresseCourrier
+         Dim _Facture As Facture = _Cotis.Facture
+         Dim _Adresse As IAdresse = _Cotis.Tiers.AdresseCourrier
          Dim _NumCheptel As String = _Facture.Tiers.FormattedNumeroTiers
 
          ' Vérification du minimum de reproducteur = 100 et rédaction exclusive avec le bon modèle
@@ -251,10 +251,10 @@ Annuler:   ' Annulation de l'impression
             ' Model 1 takes herds with at most 100 breeding animals and model 2 those with more,
             ' so 100 goes to model 1 and 101 to model 2. Any other model value matches neither
             ' branch and the letter is written.
-            If _Ag.TotalReproducteurs <= 100 Then GoTo suite
+            If _Cotis.TotalReproducteurs <= 100 Then GoTo suite
             GoTo Annuler
          ElseIf Me._NumModele = NumeroModeleDocument.Document2 Then
-            If _Ag.TotalReproducteurs <= 100 Then GoTo Annuler
+            If _Cotis.TotalReproducteurs <= 100 Then GoTo Annuler
          End If
 
 suite:   ' Récupération du document Word
@@ -264,11 +264,11 @@ suite:   ' Récupération du document Word
 
          ' Prélèvement Bloc Cap
 
-         If _Ag.TotalCaprinsReproducteurs >= 20 And Me._NumModele = NumeroModeleDocument.Document2 Then
+         If _Cotis.TotalCaprinsReproducteurs >= 20 And Me._NumModele = NumeroModeleDocument.Document2 Then
             _Doc.FormFieldSetValue("InfoEnvoi", "Bc Cap. - Prel.")
-         ElseIf _Ag.TotalCaprinsReproducteurs >= 20 And Not Me._NumModele = NumeroModeleDocument.Document2 Then
+         ElseIf _Cotis.TotalCaprinsReproducteurs >= 20 And Not Me._NumModele = NumeroModeleDocument.Document2 Then
             _Doc.FormFieldSetValue("InfoEnvoi", "Bc Cap.")
-         ElseIf _Ag.TotalCaprinsReproducteurs < 20 And Me._NumModele = NumeroModeleDocument.Document2 Then
+         ElseIf _Cotis.TotalCaprinsReproducteurs < 20 And Me._NumModele = NumeroModeleDocument.Document2 Then
             _Doc.FormFieldSetValue("InfoEnvoi", "Prel.")
          Else
             _Doc.FormFieldSetValue("InfoEnvoi", String.Empty)
@@ -294,16 +294,16 @@ suite:   ' Récupération du document Word
 
          ' "F" prints the payment deadline and "P" the debit date from the billing request. Any
          ' other type leaves the text empty, so the field is written blank.
-         If _Ag.TypeFacture = "F" Then
+         If _Cotis.TypeFacture = "F" Then
             ' The years in this wording are fixed to this method; reusing it for another year
             ' means editing the text.
             _TextLibAppel = StringExtensions.ToFormatInvariant("comme en 2009, l’appel de cotisation ovine/caprine pour l’année 2010 à régler avant le {0}", _Facture.DateLimitePaiement.ToShortDateString)
-         ElseIf _Ag.TypeFacture = "P" Then
+         ElseIf _Cotis.TypeFacture = "P" Then
             _TextLibAppel = StringExtensions.ToFormatInvariant("l'avis de prélèvement de votre cotisation ovine/caprine 2010, dont la somme sera prélevée sur votre compte le {0}", _Facture.DemandeFacturation.DateReglement.ToShortDateString)
          End If
 
          _Doc.FormFieldSetValue("LibelleAppelCotis", _TextLibAppel)
-         _Doc.FormFieldSetValue("NbDocCirc", _Ag.NombreDocumentCirculationOC.ToNumberString)
+         _Doc.FormFieldSetValue("NbDocCirc", _Cotis.NombreDocumentCirculationOC.ToNumberString)
 
          ' Filled with the same values as Cheptel, NomEleveur and CPVille; both sets of fields are
          ' written.
@@ -313,13 +313,13 @@ suite:   ' Récupération du document Word
 
          ' Information sur le recensement
 
-         Dim _InfoRec As String = If(_Ag.AvecForfaitCvoOC, If(_Ag.AnneeRecensementOC Is Nothing, "A ce jour, aucun recensement ne nous a été transmis pour votre cheptel. " &
+         Dim _InfoRec As String = If(_Cotis.AvecForfaitCvoOC, If(_Cotis.AnneeRecensementOC Is Nothing, "A ce jour, aucun recensement ne nous a été transmis pour votre cheptel. " &
                                                                                                  "Votre C.V.O Equarissage est par conséquent basée sur un forfait de 3,00 € HT.",
                                                            StringExtensions.ToFormat("A ce jour, le dernier recensement que vous nous avez transmis correspond à l'année {0}. " &
                                                                                      "Cependant, ce recensement ne comportant ni reproducteurs, ni animaux engraissés, vous êtes redevable d'un forfait de 3,00 € HT.",
-                                                                                     _Ag.AnneeRecensementOC.Notation4Chiffres)),
+                                                                                     _Cotis.AnneeRecensementOC.Notation4Chiffres)),
                                                    StringExtensions.ToFormat("A ce jour, le dernier recensement que vous nous avez transmis correspond à l'année {0}. Le calcul du nombre d'UBE " &
-                                                                             "à partir de ce recensement est détaillé ci-dessous.", _Ag.AnneeRecensementOC.Notation4Chiffres))
+                                                                             "à partir de ce recensement est détaillé ci-dessous.", _Cotis.AnneeRecensementOC.Notation4Chiffres))
 
          ' With the flat fee, the text depends on whether a census year exists. Without the flat
          ' fee, the census year is printed unconditionally, so AnneeRecensementOC is expected to
@@ -327,25 +327,25 @@ suite:   ' Récupération du document Word
          _Doc.FormFieldSetValue("InfoDernierRec", _InfoRec)
 
          ' Détail Nombre UBE
-         _Doc.FormFieldSetValue("REOVLA", _Ag.OvinsLaitReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("REOVVI", _Ag.OvinsViandeReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("ENGOVI", _Ag.OvinsEngraissesAnneePassee.ToNumberString(0))
+         _Doc.FormFieldSetValue("REOVLA", _Cotis.OvinsLaitReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("REOVVI", _Cotis.OvinsViandeReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("ENGOVI", _Cotis.OvinsEngraissesAnneePassee.ToNumberString(0))
 
          ' Head counts are printed with no decimals and UBE values with two. Totals and UBE
          ' figures come ready from Cotisation and are not recomputed here.
-         _Doc.FormFieldSetValue("REOV", _Ag.TotalOvinsReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("UbeRepOv", _Ag.UbeOvinsReproducteurs.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeEngOv", _Ag.UbeOvinsEngraissement.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeOvi", _Ag.UbeTotalOvins.ToNumberString(2))
+         _Doc.FormFieldSetValue("REOV", _Cotis.TotalOvinsReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("UbeRepOv", _Cotis.UbeOvinsReproducteurs.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeEngOv", _Cotis.UbeOvinsEngraissement.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeOvi", _Cotis.UbeTotalOvins.ToNumberString(2))
 
-         _Doc.FormFieldSetValue("RECALA", _Ag.CaprinsLaitReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("RECAVI", _Ag.CaprinsViandeReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("ENGCAP", _Ag.CaprinsEngraissesAnneePassee.ToNumberString(0))
+         _Doc.FormFieldSetValue("RECALA", _Cotis.CaprinsLaitReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("RECAVI", _Cotis.CaprinsViandeReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("ENGCAP", _Cotis.CaprinsEngraissesAnneePassee.ToNumberString(0))
 
-         _Doc.FormFieldSetValue("RECA", _Ag.TotalCaprinsReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("UbeRepCa", _Ag.UbeCaprinsReproducteurs.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeEngCa", _Ag.UbeCaprinsEngraissement.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeCap", _Ag.UbeTotalCaprins.ToNumberString(2))
+         _Doc.FormFieldSetValue("RECA", _Cotis.TotalCaprinsReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("UbeRepCa", _Cotis.UbeCaprinsReproducteurs.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeEngCa", _Cotis.UbeCaprinsEngraissement.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeCap", _Cotis.UbeTotalCaprins.ToNumberString(2))
 
          ' Libération des objets
          _Doc = Nothing
@@ -367,11 +367,11 @@ Annuler:   ' Annulation de l'impression
       Private Shared Sub Write2011(e As DocumentWriteDataEventArgs(Of Cotisation, WordDocument))
 
          ' Objet principal
-         Dim _Ag As Cotisation = e.DataEntity
+         Dim _Cotis As Cotisation = e.DataEntity
 
          ' Sous objet facture
-         Dim _Facture As Facture = _Ag.Facture
-         Dim _Adresse As IAdresse = _Ag.Tiers.AdresseCourrier
+         Dim _Facture As Facture = _Cotis.Facture
+         Dim _Adresse As IAdresse = _Cotis.Tiers.AdresseCourrier
          Dim _NumCheptel As String = _Facture.Tiers.FormattedNumeroTiers
 
          ' Récupération du document Word
@@ -397,16 +397,16 @@ Annuler:   ' Annulation de l'impression
 
          Dim _TextLibAppel As String = String.Empty
 
-         If _Ag.TypeFacture = "F" Then
+         If _Cotis.TypeFacture = "F" Then
             ' The years in this wording are fixed to this method; reusing it for another year
             ' means editing the text.
             _TextLibAppel = StringExtensions.ToFormatInvariant("comme en 2010, l’appel de cotisation ovine/caprine pour l’année 2011 à régler avant le {0}", _Facture.DateLimitePaiement.ToShortDateString)
-         ElseIf _Ag.TypeFacture = "P" Then
+         ElseIf _Cotis.TypeFacture = "P" Then
             _TextLibAppel = StringExtensions.ToFormatInvariant("l'avis de prélèvement de votre cotisation ovine/caprine 2011, dont la somme sera prélevée sur votre compte le {0}", _Facture.DemandeFacturation.DateReglement.ToShortDateString)
          End If
 
          _Doc.FormFieldSetValue("LibelleAppelCotis", _TextLibAppel)
-         _Doc.FormFieldSetValue("NbDocCirc", _Ag.NombreDocumentCirculationOC.ToNumberString)
+         _Doc.FormFieldSetValue("NbDocCirc", _Cotis.NombreDocumentCirculationOC.ToNumberString)
 
          ' Filled with the same values as Cheptel, NomEleveur and CPVille; both sets of fields are
          ' written.
@@ -416,13 +416,13 @@ Annuler:   ' Annulation de l'impression
 
          ' Information sur le recensement
 
-         Dim _InfoRec As String = If(_Ag.AvecForfaitCvoOC, If(_Ag.AnneeRecensementOC Is Nothing, "A ce jour, aucun recensement ne nous a été transmis pour votre cheptel. " &
+         Dim _InfoRec As String = If(_Cotis.AvecForfaitCvoOC, If(_Cotis.AnneeRecensementOC Is Nothing, "A ce jour, aucun recensement ne nous a été transmis pour votre cheptel. " &
                                                                                                  "Votre C.V.O Equarissage est par conséquent basée sur un forfait de 3,00 € HT.",
                                                            StringExtensions.ToFormat("A ce jour, le dernier recensement que vous nous avez transmis correspond à l'année {0}. " &
                                                                                      "Cependant, ce recensement ne comportant ni reproducteurs, ni animaux engraissés, vous êtes redevable d'un forfait de 3,00 € HT.",
-                                                                                     _Ag.AnneeRecensementOC.Notation4Chiffres)),
+                                                                                     _Cotis.AnneeRecensementOC.Notation4Chiffres)),
                                                    StringExtensions.ToFormat("A ce jour, le dernier recensement que vous nous avez transmis correspond à l'année {0}. Le calcul du nombre d'UBE " &
-                                                                             "à partir de ce recensement est détaillé ci-dessous.", _Ag.AnneeRecensementOC.Notation4Chiffres))
+                                                                             "à partir de ce recensement est détaillé ci-dessous.", _Cotis.AnneeRecensementOC.Notation4Chiffres))
 
          ' With the flat fee, the text depends on whether a census year exists. Without the flat
          ' fee, the census year is printed unconditionally, so AnneeRecensementOC is expected to
@@ -430,25 +430,25 @@ Annuler:   ' Annulation de l'impression
          _Doc.FormFieldSetValue("InfoDernierRec", _InfoRec)
 
          ' Détail Nombre UBE
-         _Doc.FormFieldSetValue("REOVLA", _Ag.OvinsLaitReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("REOVVI", _Ag.OvinsViandeReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("ENGOVI", _Ag.OvinsEngraissesAnneePassee.ToNumberString(0))
+         _Doc.FormFieldSetValue("REOVLA", _Cotis.OvinsLaitReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("REOVVI", _Cotis.OvinsViandeReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("ENGOVI", _Cotis.OvinsEngraissesAnneePassee.ToNumberString(0))
 
          ' Head counts are printed with no decimals and UBE values with two. Totals and UBE
          ' figures come ready from Cotisation and are not recomputed here.
-         _Doc.FormFieldSetValue("REOV", _Ag.TotalOvinsReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("UbeRepOv", _Ag.UbeOvinsReproducteurs.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeEngOv", _Ag.UbeOvinsEngraissement.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeOvi", _Ag.UbeTotalOvins.ToNumberString(2))
+         _Doc.FormFieldSetValue("REOV", _Cotis.TotalOvinsReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("UbeRepOv", _Cotis.UbeOvinsReproducteurs.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeEngOv", _Cotis.UbeOvinsEngraissement.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeOvi", _Cotis.UbeTotalOvins.ToNumberString(2))
 
-         _Doc.FormFieldSetValue("RECALA", _Ag.CaprinsLaitReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("RECAVI", _Ag.CaprinsViandeReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("ENGCAP", _Ag.CaprinsEngraissesAnneePassee.ToNumberString(0))
+         _Doc.FormFieldSetValue("RECALA", _Cotis.CaprinsLaitReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("RECAVI", _Cotis.CaprinsViandeReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("ENGCAP", _Cotis.CaprinsEngraissesAnneePassee.ToNumberString(0))
 
-         _Doc.FormFieldSetValue("RECA", _Ag.TotalCaprinsReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("UbeRepCa", _Ag.UbeCaprinsReproducteurs.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeEngCa", _Ag.UbeCaprinsEngraissement.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeCap", _Ag.UbeTotalCaprins.ToNumberString(2))
+         _Doc.FormFieldSetValue("RECA", _Cotis.TotalCaprinsReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("UbeRepCa", _Cotis.UbeCaprinsReproducteurs.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeEngCa", _Cotis.UbeCaprinsEngraissement.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeCap", _Cotis.UbeTotalCaprins.ToNumberString(2))
 
          ' Libération des objets
          _Doc = Nothing
@@ -462,11 +462,11 @@ Annuler:   ' Annulation de l'impression
       Private Shared Sub Write2012(e As DocumentWriteDataEventArgs(Of Cotisation, WordDocument))
 
          ' Objet principal
-         Dim _Ag As Cotisation = e.DataEntity
+         Dim _Cotis As Cotisation = e.DataEntity
 
          ' Sous objet facture
-         Dim _Facture As Facture = _Ag.Facture
-         Dim _Adresse As IAdresse = _Ag.Tiers.AdresseCourrier
+         Dim _Facture As Facture = _Cotis.Facture
+         Dim _Adresse As IAdresse = _Cotis.Tiers.AdresseCourrier
          Dim _NumCheptel As String = _Facture.Tiers.FormattedNumeroTiers
 
          ' Récupération du document Word
@@ -492,16 +492,16 @@ Annuler:   ' Annulation de l'impression
 
          Dim _TextLibAppel As String = String.Empty
 
-         If _Ag.TypeFacture = "F" Then
+         If _Cotis.TypeFacture = "F" Then
             ' The years in this wording are fixed to this method; reusing it for another year
             ' means editing the text.
             _TextLibAppel = StringExtensions.ToFormatInvariant("comme en 2011, l’appel de cotisation ovine/caprine pour l’année 2012 à régler avant le {0}", _Facture.DateLimitePaiement.ToShortDateString)
-         ElseIf _Ag.TypeFacture = "P" Then
+         ElseIf _Cotis.TypeFacture = "P" Then
             _TextLibAppel = StringExtensions.ToFormatInvariant("l'avis de prélèvement de votre cotisation ovine/caprine 2012, dont la somme sera prélevée sur votre compte le {0}", _Facture.DemandeFacturation.DateReglement.ToShortDateString)
          End If
 
          _Doc.FormFieldSetValue("LibelleAppelCotis", _TextLibAppel)
-         _Doc.FormFieldSetValue("NbDocCirc", _Ag.NombreDocumentCirculationOC.ToNumberString)
+         _Doc.FormFieldSetValue("NbDocCirc", _Cotis.NombreDocumentCirculationOC.ToNumberString)
 
          ' Filled with the same values as Cheptel, NomEleveur and CPVille; both sets of fields are
          ' written.
@@ -511,13 +511,13 @@ Annuler:   ' Annulation de l'impression
 
          ' Information sur le recensement
 
-         Dim _InfoRec As String = If(_Ag.AvecForfaitCvoOC, If(_Ag.AnneeRecensementOC Is Nothing, "A ce jour, aucun recensement ne nous a été transmis pour votre cheptel. " &
+         Dim _InfoRec As String = If(_Cotis.AvecForfaitCvoOC, If(_Cotis.AnneeRecensementOC Is Nothing, "A ce jour, aucun recensement ne nous a été transmis pour votre cheptel. " &
                                                                                                  "Votre C.V.O Equarissage est par conséquent basée sur un forfait de 3,00 € HT.",
                                                            StringExtensions.ToFormat("A ce jour, le dernier recensement que vous nous avez transmis correspond à l'année {0}. " &
                                                                                      "Cependant, ce recensement ne comportant ni reproducteurs, ni animaux engraissés, vous êtes redevable d'un forfait de 3,00 € HT.",
-                                                                                     _Ag.AnneeRecensementOC.Notation4Chiffres)),
+                                                                                     _Cotis.AnneeRecensementOC.Notation4Chiffres)),
                                                    StringExtensions.ToFormat("A ce jour, le dernier recensement que vous nous avez transmis correspond à l'année {0}. Le calcul du nombre d'UBE " &
-                                                                             "à partir de ce recensement est détaillé ci-dessous.", _Ag.AnneeRecensementOC.Notation4Chiffres))
+                                                                             "à partir de ce recensement est détaillé ci-dessous.", _Cotis.AnneeRecensementOC.Notation4Chiffres))
 
          ' With the flat fee, the text depends on whether a census year exists. Without the flat
          ' fee, the census year is printed unconditionally, so AnneeRecensementOC is expected to
@@ -525,25 +525,25 @@ Annuler:   ' Annulation de l'impression
          _Doc.FormFieldSetValue("InfoDernierRec", _InfoRec)
 
          ' Détail Nombre UBE
-         _Doc.FormFieldSetValue("REOVLA", _Ag.OvinsLaitReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("REOVVI", _Ag.OvinsViandeReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("ENGOVI", _Ag.OvinsEngraissesAnneePassee.ToNumberString(0))
+         _Doc.FormFieldSetValue("REOVLA", _Cotis.OvinsLaitReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("REOVVI", _Cotis.OvinsViandeReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("ENGOVI", _Cotis.OvinsEngraissesAnneePassee.ToNumberString(0))
 
          ' Head counts are printed with no decimals and UBE values with two. Totals and UBE
          ' figures come ready from Cotisation and are not recomputed here.
-         _Doc.FormFieldSetValue("REOV", _Ag.TotalOvinsReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("UbeRepOv", _Ag.UbeOvinsReproducteurs.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeEngOv", _Ag.UbeOvinsEngraissement.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeOvi", _Ag.UbeTotalOvins.ToNumberString(2))
+         _Doc.FormFieldSetValue("REOV", _Cotis.TotalOvinsReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("UbeRepOv", _Cotis.UbeOvinsReproducteurs.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeEngOv", _Cotis.UbeOvinsEngraissement.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeOvi", _Cotis.UbeTotalOvins.ToNumberString(2))
 
-         _Doc.FormFieldSetValue("RECALA", _Ag.CaprinsLaitReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("RECAVI", _Ag.CaprinsViandeReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("ENGCAP", _Ag.CaprinsEngraissesAnneePassee.ToNumberString(0))
+         _Doc.FormFieldSetValue("RECALA", _Cotis.CaprinsLaitReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("RECAVI", _Cotis.CaprinsViandeReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("ENGCAP", _Cotis.CaprinsEngraissesAnneePassee.ToNumberString(0))
 
-         _Doc.FormFieldSetValue("RECA", _Ag.TotalCaprinsReproducteurs.ToNumberString(0))
-         _Doc.FormFieldSetValue("UbeRepCa", _Ag.UbeCaprinsReproducteurs.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeEngCa", _Ag.UbeCaprinsEngraissement.ToNumberString(2))
-         _Doc.FormFieldSetValue("UbeCap", _Ag.UbeTotalCaprins.ToNumberString(2))
+         _Doc.FormFieldSetValue("RECA", _Cotis.TotalCaprinsReproducteurs.ToNumberString(0))
+         _Doc.FormFieldSetValue("UbeRepCa", _Cotis.UbeCaprinsReproducteurs.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeEngCa", _Cotis.UbeCaprinsEngraissement.ToNumberString(2))
+         _Doc.FormFieldSetValue("UbeCap", _Cotis.UbeTotalCaprins.ToNumberString(2))
 
          ' Libération des objets
          _Doc = Nothing

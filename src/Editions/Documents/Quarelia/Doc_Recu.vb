@@ -47,7 +47,7 @@ Namespace Editions.Documents.Quarelia
             Dim prestation As Prestation = facture.Prestation
 
             ' Informations Client
-            Dim raisonSociale As String = facture.Tiers.FormattedNumeroTiers
+            Dim numeroTiers As String = facture.Tiers.FormattedNumeroTiers
 
             Dim chpt As Cheptel = Nothing
             ' Only a tiers of type Eleveur that is a Cheptel is addressed with the holding's mail
@@ -107,7 +107,7 @@ Namespace Editions.Documents.Quarelia
                 .FormFieldSetValue("Adresse", adrFact.AdresseSeuleFormatted.ToPrintString())
                 .FormFieldSetValue("CPVille", adrFact.CodePostalCommune)
                 .FormFieldSetValue("DtEdition", dateEdition.ToShortDateString())
-                .FormFieldSetValue("NumTiers", raisonSociale)
+                .FormFieldSetValue("NumTiers", numeroTiers)
                 ' With no accounting code, NumCompta is left blank rather than showing empty
                 ' brackets.
                 If String.IsNullOrEmpty(facture.Tiers.CodeOctagri) Then

@@ -357,11 +357,11 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
 
         ' Counts contracts still open at period end, either with no end date or ending after it.
         ' More than one raises error 2.
-        Dim NombreContrats As Integer = (From c As ContratPeseeCL In _Contrats Where (c.DateFinContrat = Nothing) OrElse (c.DateFinContrat > _DtFinPeriode)).Count
+        Dim NombreContratsOuverts As Integer = (From c As ContratPeseeCL In _Contrats Where (c.DateFinContrat = Nothing) OrElse (c.DateFinContrat > _DtFinPeriode)).Count
 
         'Pas de contrats considérés sur la période / Plusieurs contrats considérés sur la période
         If _Contrats.Count = 0 Then _Errors.Add(1, "Aucun contrat CL n'est actif sur la période.")
-        If NombreContrats > 1 Then _Errors.Add(2, "Plusieurs contrats CL sont ouverts au même moment sur la période.")
+        If NombreContratsOuverts > 1 Then _Errors.Add(2, "Plusieurs contrats CL sont ouverts au même moment sur la période.")
 
         'Contrat considéré avec une date de démarrage postèrieur au début de la période / et/ou une date de fin antérieure à la fin de la période
         If _Contrats.Count = 1 Then
@@ -1102,22 +1102,22 @@ Public ReadOnly Property Errors As ProcessErrorCollection Implements IProcessErr
         OnPropertyChanging("LocationPreleveurRobotCalcule") : OnPropertyChanging("LocationPreleveurRobot")
 
         'Calcul du nombre moyen de vaches présentes
-        Dim _temp As Integer = 0
+        Dim _totalVaches As Integer = 0
         Dim _divBy As Integer = 0
         If Not _Controle1.IsEmpty Then
-            _temp += _Controle1.NombreVachesPresentes
+            _totalVaches += _Controle1.NombreVachesPresentes
             _divBy += 1
         End If
         If Not _Controle2.IsEmpty Then
-            _temp += _Controle2.NombreVachesPresentes
+            _totalVaches += _Controle2.NombreVachesPresentes
             _divBy += 1
         End If
         If Not _Controle3.IsEmpty Then
-            _temp += _Controle3.NombreVachesPresentes
+            _totalVaches += _Controle3.NombreVachesPresentes
             _divBy += 1
         End If
         'Le besoin de troncature à 2 chiffres max apres la virgule pour le nombre moyen des vaches controlées est demandé en Problème n°1925
-        _NbVachesMoyenne = If(_divBy = 0, 0, Math.Floor(CDec(_temp / _divBy) * 100D) / 100D)
+        _NbVachesMoyenne = If(_divBy = 0, 0, Math.Floor(CDec(_totalVaches / _divBy) * 100D) / 100D)
         ' Each run resets the billed count, and every other billed value set below, to the
         ' computed one. A value typed through a Libelle setter therefore lasts only until a visit
         ' changes and Calculer runs again.
@@ -1591,10 +1591,10 @@ End Sub
         End Sub
 
         Private Sub LoadContratFromDate()
-            Dim _newContrat As TypageProtocolePeseeCL
+            Dim _newProtocole As TypageProtocolePeseeCL
             Select Case _DtControle
                 Case Nothing
-                    _newContrat = TypageProtocolePeseeCL.Vide
+                    _newProtocole = TypageProtocolePeseeCL.Vide
                 Case Else
                     ' A date outside the billing period is discarded by assigning Nothing through
                     ' the property. That nested call clears the protocol and marks the visit
@@ -1605,12 +1605,12 @@ End Sub
                     End If
 
                     Dim contratPassage As ContratPeseeCL = ContratPeseeCL.Load(_NumeroCheptel, _DtControle)
-                    _newContrat = If(contratPassage Is Nothing, TypageProtocolePeseeCL.Vide, contratPassage.TypeProtocolePeseeCL)
+                    _newProtocole = If(contratPassage Is Nothing, TypageProtocolePeseeCL.Vide, contratPassage.TypeProtocolePeseeCL)
             End Select
 
-            If Not _TypeProtocole = _newContrat Then
+            If Not _TypeProtocole = _newProtocole Then
                 OnPropertyChanging("TypeProtocole", "LibelleTypeProtocole")
-                _TypeProtocole = _newContrat
+                _TypeProtocole = _newProtocole
                 OnChanged(EventArgs.Empty)
                 OnPropertyChanged("TypeProtocole", "LibelleTypeProtocole")
             End If
