@@ -319,7 +319,7 @@ Namespace Editions.Documents.DorbeTec
                 Dim Ligne As Integer = 0
                 ' One format applies to every quantity. If any article has decimals, all of them
                 ' print with two decimals.
-                Dim Format2 As String = CStr(If(Facture.Articles.NombreElementsContainsDecimales(), "N2", "N0"))
+                Dim Format2 As String = If(Facture.Articles.NombreElementsContainsDecimales(), "N2", "N0")
 
                 For Each Article As Article In Articles
                     .TableauSetValeurCellule("Tableau_Articles", 2 + Ligne, 1, Article.NombreElement.ToCustomString(Format2))

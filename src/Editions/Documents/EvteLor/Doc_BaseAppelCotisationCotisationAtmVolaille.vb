@@ -194,7 +194,7 @@ Namespace Editions.Documents.EvteLor
                     If rangEdition = 0 Then
                         .FormFieldSetValue("DtLimite", facture.DateLimitePaiement.ToShortDateString())
                     Else
-                        .FormFieldSetValue("DtLimite", dateEdition.AddDays(CDbl(Cotisation.DonneDelaiPaiementRappel(rangEdition))).ToShortDateString())
+                        .FormFieldSetValue("DtLimite", dateEdition.AddDays(Cotisation.DonneDelaiPaiementRappel(rangEdition)).ToShortDateString())
                     End If
                     ' Payment slip part: the same values are repeated under numbered field names,
                     ' and each name must exist in the template.
