@@ -2,8 +2,8 @@ Imports Lordaren.Facturation
 Namespace Global.Lordaren.Elevage.Editions.Publipostages.Quarelia
 
     ''' <summary>
-    ''' Ovin/caprin information letter on movement notification. It sits in the Education folder,
-    ''' but its code 21901 belongs to the 21xxx ovin/caprin series.
+    ''' Ovin/caprin information letter on movement notification. Its code 21901 belongs to the
+    ''' 21xxx ovin/caprin series.
     ''' </summary>
     Public NotInheritable Class CourrierInformationNotifMvtOCQuarelia
         Inherits ElevageBaseArchivePublipostage(Of Objets.Arsoe.Cheptel)

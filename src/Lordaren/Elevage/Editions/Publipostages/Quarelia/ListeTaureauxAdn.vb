@@ -2,8 +2,8 @@ Imports Lordaren.Facturation
 Namespace Global.Lordaren.Elevage.Editions.Publipostages.Quarelia
 
     ''' <summary>
-    ''' This class sits in the Caprins folder but is titled and numbered as a C.P.B letter. Its
-    ''' code, 20202, fills the gap in the 20201 to 20208 run used in CourriersCpb.vb.
+    ''' This class is titled and numbered as a C.P.B letter. Its code, 20202, fills the gap in the
+    ''' 20201 to 20208 run used in CourriersCpb.vb.
     ''' </summary>
     Public NotInheritable Class ListeTaureauxAdn
         Inherits ElevageBaseArchivePublipostage(Of Objets.Arsoe.Cheptel)
