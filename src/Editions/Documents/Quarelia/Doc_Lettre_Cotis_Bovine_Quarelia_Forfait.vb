@@ -187,12 +187,12 @@ Namespace Editions.Documents.Quarelia
                 ' debit.
                 If Not fac.EstPrelevement Then
                     ' Recup�ration des adh�sions
-                    Dim dvAdhesion As AdhesionPrelAutoCollection = AdhesionPrelAutoCollection.Load(cotis.Tiers)
-                    If dvAdhesion IsNot Nothing OrElse dvAdhesion.Count > 0 Then
-                        For Each drv As AdhesionPrelAuto In dvAdhesion
+                    Dim adhesions As AdhesionPrelAutoCollection = AdhesionPrelAutoCollection.Load(cotis.Tiers)
+                    If adhesions IsNot Nothing OrElse adhesions.Count > 0 Then
+                        For Each adhesion As AdhesionPrelAuto In adhesions
                             ' Finding an active authorisation for the same organisme means no
                             ' request form is sent. The rejoin note is sent instead.
-                            If drv.EstActif And drv.CodeOrganisme = cotis.CodeOrganisme Then
+                            If adhesion.EstActif And adhesion.CodeOrganisme = cotis.CodeOrganisme Then
                                 adhesionPrelAuto = False
                                 Exit For
                             End If
